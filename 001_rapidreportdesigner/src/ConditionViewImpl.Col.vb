@@ -38,7 +38,7 @@ Partial Public Class Conditions
         ''' entered. Conditions.SetSql skips empty results, so a condition with only blank
         ''' values filters nothing.
         ''' </summary>
-        Public Function GetSql(runner As rapidreport.Runner, sg As SQLGap) As String
+        Public Function GetSql(runner As rapidreport.designer.Runner, sg As SQLGap) As String
             Dim fc As Fetch.Col = runner.Instance.Cols.GetByName(Query.GetAliasColName(Me.[Alias], Me.ColName))
 
             Dim sb As New StringBuilder

@@ -1,5 +1,5 @@
 Imports jp.co.teltarix.common
-Imports jp.co.teltarix.common.Json
+Imports teltarix.common.Json
 Imports jp.co.teltarix.tab
 Imports jp.co.teltarix.report
 Imports jp.co.teltarix.report.component

@@ -2,7 +2,7 @@ Imports teltarix.common
 Imports jp.co.teltarix.report
 Imports jp.co.teltarix.report.component
 
-Module DescUtil
+Module DesignerUtil
     Public Enum ECustomEdit
         NONE
         EXP_WITH_MOCK

@@ -737,24 +737,24 @@ Public Class Environment
         For Each desc As Hashtable In descs
             If desc.ContainsKey("method") Then
                 If Not TypeOf desc("method") Is ArrayList Then
-                    Me.StartupLog.Errors.Add(desc("_src") & ": methodにはリストを指定してください")
+                    Me.StartupLog.Errors.Add(desc("__src") & ": methodにはリストを指定してください")
                 Else
                     Dim methods As ArrayList = DirectCast(desc("method"), ArrayList)
                     For i As Integer = 0 To methods.Count - 1
                         If Not TypeOf methods(i) Is Hashtable Then
-                            Me.StartupLog.Errors.Add(desc("_src") & ": method[" & i & "]にはハッシュを指定してください")
+                            Me.StartupLog.Errors.Add(desc("__src") & ": method[" & i & "]にはハッシュを指定してください")
                         Else
                             Dim config As Hashtable = DirectCast(methods(i), Hashtable)
                             If Not config.ContainsKey("key") Then
-                                Me.StartupLog.Errors.Add(desc("_src") & ": method[" & i & "]にはkey要素が必要です")
+                                Me.StartupLog.Errors.Add(desc("__src") & ": method[" & i & "]にはkey要素が必要です")
                             Else
                                 If Not TypeOf config("key") Is String Then
-                                    Me.StartupLog.Errors.Add(desc("_src") & ": method[" & i & "].keyには文字列を指定してください")
+                                    Me.StartupLog.Errors.Add(desc("__src") & ": method[" & i & "].keyには文字列を指定してください")
                                 Else
                                     If loadedKeys.ContainsKey(config("key")) Then
-                                        Me.StartupLog.Errors.Add(desc("_src") & ": method[" & i & "] (key=" & config("key") & ") は重複しているため、反映されませんでした")
+                                        Me.StartupLog.Errors.Add(desc("__src") & ": method[" & i & "] (key=" & config("key") & ") は重複しているため、反映されませんでした")
                                     Else
-                                        Me._LoadMethodKeys_Aux(config, desc("_src"), i)
+                                        Me._LoadMethodKeys_Aux(config, desc("__src"), i)
                                         Me.StartupLog.Messages.Add("カスタムメソッド: " & config("key") & "を追加しました")
                                         loadedKeys.Add(config("key"), True)
                                     End If
@@ -897,22 +897,22 @@ Public Class Environment
         For Each desc As Hashtable In descs
             If desc.ContainsKey("operator") Then
                 If Not TypeOf desc("operator") Is ArrayList Then
-                    Me.StartupLog.Errors.Add(desc("_src") & ": operatorにはリストを指定してください")
+                    Me.StartupLog.Errors.Add(desc("__src") & ": operatorにはリストを指定してください")
                 Else
                     Dim ops As ArrayList = DirectCast(desc("operator"), ArrayList)
                     For i As Integer = 0 To ops.Count - 1
                         If Not TypeOf ops(i) Is Hashtable Then
-                            Me.StartupLog.Errors.Add(desc("_src") & ": operator[" & i & "]にはハッシュを指定してください")
+                            Me.StartupLog.Errors.Add(desc("__src") & ": operator[" & i & "]にはハッシュを指定してください")
                         Else
                             Dim config As Hashtable = DirectCast(ops(i), Hashtable)
                             If Not config.ContainsKey("key") Then
-                                Me.StartupLog.Errors.Add(desc("_src") & ": operator[" & i & "]にはkey要素が必要です")
+                                Me.StartupLog.Errors.Add(desc("__src") & ": operator[" & i & "]にはkey要素が必要です")
                             Else
                                 If Not TypeOf config("key") Is String Then
-                                    Me.StartupLog.Errors.Add(desc("_src") & ": operator[" & i & "].keyには文字列を指定してください")
+                                    Me.StartupLog.Errors.Add(desc("__src") & ": operator[" & i & "].keyには文字列を指定してください")
                                 Else
                                     If loadedKeys.ContainsKey(config("key")) Then
-                                        Me.StartupLog.Errors.Add(desc("_src") & ": Operator[" & i & "] (key=" & config("key") & ") は重複しているため、反映されませんでした")
+                                        Me.StartupLog.Errors.Add(desc("__src") & ": Operator[" & i & "] (key=" & config("key") & ") は重複しているため、反映されませんでした")
                                     Else
                                         Me._LoadOperatorKeys_Aux(config, desc("__src"), i)
                                         Me.StartupLog.Messages.Add("カスタムオペレータ: " & config("key") & "を追加しました")

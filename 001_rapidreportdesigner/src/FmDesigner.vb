@@ -791,7 +791,7 @@ Public Class FmDesigner
     End Sub
 
     ' バッファが更新された時の処理
-    Private Sub UDesigner_BufferUpdated()
+    Private Sub UDesigner_BufferUpdated() Handles UDesigner.BufferUpdated
         ' 単位の設定
         Select Case Controller.Env.ReportDesign.PaperDesign.ScaleUnit
             Case Report.EScaleUnit.POINT

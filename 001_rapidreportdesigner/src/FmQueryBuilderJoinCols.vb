@@ -40,7 +40,7 @@ Public Class FmQueryBuilderJoinCols
         Dim labeldef As CLayoutBuilder = New CLayoutBuilder
 
         With recdef.AddField("chk_select",New CCheckFieldProvider("取得"),labeldef.Next)
-            .Setting.HorizontalAlignment=EHAlign.CENTER
+            .Setting.HorizontalAlignment=UTable.EHAlign.CENTER
         End With
         recdef.AddField("display",New CCaptionFieldProvider("列名"),labeldef.Next)
         recdef.AddField("col_name",New CFieldProvider)

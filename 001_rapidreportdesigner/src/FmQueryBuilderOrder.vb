@@ -42,7 +42,7 @@ Public Class FmQueryBuilderOrder
         Dim layout = New CLayoutBuilder()
         builder.AddField("display", New CCaptionFieldProvider("列名"), layout.Next())
         ' The field keys must match the keys checked in the button click handlers.
-        builder.AddField("btn_select", New CButtonFieldProvider("選択", "選択"), layout.Next()).Setting.HorizontalAlignment = EHAlign.CENTER
+        builder.AddField("btn_select", New CButtonFieldProvider("選択", "選択"), layout.Next()).Setting.HorizontalAlignment = UTable.EHAlign.CENTER
         builder.AddField("alias", New CFieldProvider())
         builder.AddField("col_name", New CFieldProvider())
         Me.TblBaseCols.Content.SetRecordProvider(builder)
@@ -55,7 +55,7 @@ Public Class FmQueryBuilderOrder
         ' TblOrderCols
         Dim builder2 = New UInputTable.InputRecordProvider()
         Dim layout2 = New CLayoutBuilder()
-        builder2.AddField("btn_delete", New CButtonFieldProvider("削除", "削除"), layout2.Next()).Setting.HorizontalAlignment = EHAlign.CENTER
+        builder2.AddField("btn_delete", New CButtonFieldProvider("削除", "削除"), layout2.Next()).Setting.HorizontalAlignment = UTable.EHAlign.CENTER
         builder2.AddField("display", New CCaptionFieldProvider("列名", True), layout2.Next())
         builder2.AddField(SCM.String(10) _
                           .KeyIs("cmb_direction") _
@@ -109,7 +109,7 @@ Public Class FmQueryBuilderOrder
                 ' that deleting them from the sort list can show them again.
                 record.Visible = Not Me._IsOrderCol(Nothing, col_name)
             Next
-            For Each join In Me.Setup.QueryBuilder.Query().JoinTables
+            For Each join As Query.JoinTable In Me.Setup.QueryBuilder.Query().JoinTables
                 For Each col_name In join.ColNames
                     Dim record = Me.TblBaseCols.Content.AddRecord()
                     record.Fields("display").Value = Me._Display(join.Alias, col_name)
@@ -172,7 +172,7 @@ Public Class FmQueryBuilderOrder
             ' No is the default button, so pressing Enter does not delete the column.
             If (MessageBox.Show("この列をソート条件から削除します。よろしいですか？", "確認", MessageBoxButtons.YesNo, MessageBoxIcon.None, MessageBoxDefaultButton.Button2) = DialogResult.Yes) Then
                 Using Me.TblBaseCols.RenderBlock()
-                    For Each rec In Me.TblBaseCols.Content.Records()
+                    For Each rec In Me.TblBaseCols.Content.Records
                         ' Only the first matching row is shown again, since each alias and column
                         ' pair is added once.
                         If QueryBuilder.IsAliasEq(rec.Fields("alias").Value, record.Fields("alias").Value) AndAlso rec.Fields("col_name").Value.Equals(record.Fields("col_name").Value) Then
@@ -196,7 +196,7 @@ Public Class FmQueryBuilderOrder
         ' The list is rebuilt from the table's current row order, so the order after dragging
         ' becomes the sort priority.
         Me.Setup.OrderCols = New List(Of Query.OrderCol)
-        For Each rec In Me.TblOrderCols.Content.Records()
+        For Each rec In Me.TblOrderCols.Content.Records
             ' Any direction other than "desc" is saved as ascending.
             Me.Setup.OrderCols.Add(New Query.OrderCol(rec.Fields("alias").Value, rec.Fields("col_name").Value, rec.Fields("cmb_direction").Value.Equals("desc")))
         Next

@@ -63,10 +63,10 @@ Public Class FmSetupDBSelect
 
     Private Sub FmDataImportDBConnection_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim str As String
-        For Each str In Setup.Runner.Controller.Env.RecentConStringsOle()
+        For Each str In Setup.Runner.Controller.Env.RecentConStringsOle
             Me.CmbConStringOle.Items.Add(str)
         Next
-        For Each str In Setup.Runner.Controller.Env.RecentConStringsOdbc()
+        For Each str In Setup.Runner.Controller.Env.RecentConStringsOdbc
             Me.CmbConStringOdbc.Items.Add(str)
         Next
     End Sub

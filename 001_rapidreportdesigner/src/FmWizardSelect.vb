@@ -107,7 +107,7 @@ Public Class FmWizardSelect
                                 ' Only NONE and NUMBER columns can be totalled. Other types get a
                                 ' blank "_sum" field so the row still fills its layout slot, but
                                 ' it has no "sum" key, so nothing is saved for it.
-                                Case Fetch.EType.NONE, Fetch.EType.NUMBER
+                                Case Fetch.EType.UNKNOWN, Fetch.EType.NUMBER
                                     rc.AddField("sum", New CInputFieldProvider(teltarix.common.SCM.MSCM.Bool()), rcb.Next())
                                 Case Else
                                     rc.AddField("_sum", New teltarix.table.CFieldProvider, rcb.Next())

@@ -164,7 +164,7 @@ Module Main
                 Dim msg As String = "登録したキーの有効期限が切れています" &
                     ControlChars.NewLine &
                     "RapidReportRunner" & "を引き続きご利用いただくには、キーの購入が必要です"
-                If options.Mode = ExecuteOptions.EMode.ui Then
+                If options.Mode = ExecuteOptions.EMode.INTERACTIVE Then
                     MessageBox.Show(msg)
                     Dim reg As New FmRegist(ctrl)
                     reg.ShowDialog()
@@ -177,7 +177,7 @@ Module Main
                 If env.Licensing = Environment.ELicensing.OBSOLETE Then
                     Return 3
                 End If
-            ElseIf options.Mode = ExecuteOptions.EMode.ui Then
+            ElseIf options.Mode = ExecuteOptions.EMode.INTERACTIVE Then
                 ' The update check runs only in UI mode and only when the key is not obsolete.
                 DesignerUtil.RequestUpdateAsync(ctrl)
             End If
@@ -186,7 +186,7 @@ Module Main
             ' Preferences are saved only in UI mode and only after the runner returns without
             ' throwing. A save failure shows a message but leaves the runner's return code
             ' unchanged.
-            If options.Mode = ExecuteOptions.EMode.ui Then
+            If options.Mode = ExecuteOptions.EMode.INTERACTIVE Then
                 Try
                     ctrl.Env.UpdateSettingDesc()
                     Json.MJson.WriteTree(ctrl.Env.SettingDesc, AppPath() & "save.json")
@@ -196,7 +196,7 @@ Module Main
             End If
         Catch ex As Exception
             Dim msg As String = "エラーが発生しました"
-            If options.Mode = ExecuteOptions.EMode.ui Then
+            If options.Mode = ExecuteOptions.EMode.INTERACTIVE Then
                 MessageBox.Show(msg)
             Else
                 Console.WriteLine(msg)

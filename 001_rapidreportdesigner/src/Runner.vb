@@ -272,7 +272,7 @@ Public Class Runner
 
 	Public Function GetReportDesign() As ReportDesign
 		Dim desc As Hashtable = Me.Instance.ReportDesc
-		If Me.Controller.Env.Licensing = LicenseValidater.ELicensing.TRIAL Then
+		If Me.Controller.Env.Licensing = Environment.ELicensing.TRIAL Then
 			desc = DesignerUtil.AddTrialElement(Me.Instance.ReportDesc)
 		End If
 
@@ -428,7 +428,7 @@ Public Class Runner
 			fileName = "(新規)"
 		End If
 
-		If Me.Controller.Env.Licensing = LicenseValidater.ELicensing.TRIAL Then
+		If Me.Controller.Env.Licensing = Environment.ELicensing.TRIAL Then
 			Return fileName + " - RapidReportRunner[評価版]"
 		Else
 			Return fileName + " - RapidReportRunner"

@@ -776,7 +776,7 @@ Public Class CFieldProvider
         field.SetValueIfValidated(value)
     End Sub
 
-    Public Overridable Property Clipboard(ByVal field As CField) As String
+    Public Overridable Property Clipboard(ByVal field As CField) As String Implements IFieldProvider.Clipboard
         Get
             ' Nothing copies as an empty string.
             Return If(field.Value Is Nothing, "", field.Value.ToString)

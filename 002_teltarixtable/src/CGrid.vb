@@ -81,7 +81,7 @@ Partial Public Class UTable
                 Me.New(0, 0)
             End Sub
 
-            Public Sub New(ByVal row As Integer, ByVal col As Integer)
+            Public Sub New(Optional ByVal row As Integer = 0, Optional ByVal col As Integer = 0)
                 Me.New(row, col, 1, 1)
             End Sub
 

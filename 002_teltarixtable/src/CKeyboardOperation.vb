@@ -11,6 +11,9 @@ Public Class CKeyboardOperation
         NEXT_EDITABLE_FIELD
         NEXT_RECORD
         NEXT_CONTROL
+        LEAVE_SELECT = [NONE]
+        Move2Control = NEXT_CONTROL
+        ROW = NEXT_RECORD
     End Enum
 
     ''' <summary>
@@ -334,7 +337,7 @@ Public Class CKeyboardOperation
         If Not table.FocusField Is Nothing Then
             ' Ctrl+Home goes to the top record's default field and Ctrl+End to the last record's
             ' last field. A missing record or field leaves the focus unchanged.
-            Dim firstRec As UTable.CRecord = table.FocusField.TopLevelContent.LayoutCache.TopRecord()
+            Dim firstRec As UTable.CRecord = table.FocusField.TopLevelContent.LayoutCache.TopRecord
             If Not firstRec Is Nothing Then
                 Dim field As UTable.CField = firstRec.DefaultField()
                 If Not field Is Nothing Then
@@ -346,7 +349,7 @@ Public Class CKeyboardOperation
 
     Protected Overridable Sub endContent(ByVal table As UTable)
         If Not table.FocusField Is Nothing Then
-            Dim lastRec As UTable.CRecord = table.FocusField.TopLevelContent.LayoutCache.LastRecord()
+            Dim lastRec As UTable.CRecord = table.FocusField.TopLevelContent.LayoutCache.LastRecord
             If Not lastRec Is Nothing Then
                 Dim field As UTable.CField = lastRec.LastField()
                 If Not field Is Nothing Then

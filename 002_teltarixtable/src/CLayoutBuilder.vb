@@ -65,7 +65,7 @@ Public Class CLayoutBuilder
     ''' <summary>
     ''' A COL layer at (0, 0) with Next(2, 3) returns a region there and moves on to column 3.
     ''' </summary>
-    Public Function [Next](ByVal rows As Integer, ByVal cols As Integer) As CGrid.CRegion
+    Public Function [Next](Optional ByVal rows As Integer = 1, Optional ByVal cols As Integer = 1) As CGrid.CRegion
         Dim region As CGrid.CRegion
         Dim top As CLayer
 

@@ -11,4 +11,8 @@ Public Interface IEditor
     Function Control() As Control
     Event Leave(ByVal sender As Object, ByVal direction As String)
     Event ValueChanged(ByVal sender As Object)
+    Function Focusable() As Boolean
+    Sub ApplyStyle(ByVal entry As Hashtable)
+    Sub DropDown()
+    Sub ExteriorClicked()
 End Interface

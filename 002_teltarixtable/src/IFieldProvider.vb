@@ -21,6 +21,7 @@ Public Interface IFieldProvider
     Function ValueRegularize(ByVal value As Object, ByVal editor As IEditor) As Object
     Function CreateModifyField(ByVal field As CField) As CFieldModify
     Function Draggable() As Boolean
+    Property Clipboard(ByVal field As CField) As String
 
 #Region "AbstractField"
     Property Caption As String

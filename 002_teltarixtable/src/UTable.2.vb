@@ -10,58 +10,27 @@ Partial Public Class UTable
 
 #Region "member"
 
-    Protected _RenderBlock As CRenderBlock
 
-    Public ScrollBarWidth As Integer
 
 #End Region
 
 #Region "Event"
-    Public Event RecordCreated As RecordCreatedEventHandler
-    Public Event RecordAdded As RecordAddedEventHandler
-    Public Event RecordMoved As RecordMovedEventHandler
-    Public Event RecordRemoved As RecordRemovedEventHandler
-    Public Event RecordEnter As RecordEnterEventHandler
-    Public Event ContentValidated As ContentValidatedEventHandler
-    Public Event ContentEnter As ContentEnterEventHandler
-    Public Event Sorted As SortedEventHandler
-    Public Event FieldValidating As FieldValidatingEventHandler
-    Public Event FieldValidated As FieldValidatedEventHandler
-    Public Event FieldValueChanged As FieldValueChangedEventHandler
-    Public Event FieldEntering As FieldEnteringEventHandler
-    Public Event FieldEnter As FieldEnterEventHandler
-    Public Event FieldLeave As FieldLeaveEventHandler
-    Public Event FieldMouseDown As FieldMouseDownEventHandler
-    Public Event FieldMouseUp As FieldMouseUpEventHandler
-    Public Event FieldMouseMove As FieldMouseMoveEventHandler
-    Public Event FieldClick As FieldClickEventHandler
-    Public Event FieldDoubleClick As FieldDoubleClickEventHandler
-    Public Event FieldKeyDown As FieldKeyDownEventHandler
 #End Region
 
 #Region "Content"
-    Public HeaderContent As CContent
-    Public FooterContent As CContent
-    Public Content As CContent
 #End Region
 
 #Region "Setting"
-    Public Setting As CGlobalSetting
-    Public DefaultGridSize As CGrid.CSize
 
 #End Region
 
 #Region "LayoutCache"
-    Public LayoutCache As CLayoutCache
 #End Region
 
 
 
 #Region "ScrollB"
 
-    Private scrollPlaceHolderPanel As Panel
-    Public WithEvents VScrollBar As ScrollBar
-    Public WithEvents HScrollBar As ScrollBar
 
 #End Region
 

@@ -267,7 +267,7 @@ Partial Public Class CField
 #Region "Clipboard"
 
   Public Sub ClipboardCopy()
-    Dim val As String = Desc.Provider.Item(Me)
+    Dim val As String = Desc.Provider.Clipboard(Me)
     ' The copied text always ends with CR LF.
     System.Windows.Forms.Clipboard.SetText(_SanitizeClipboard(val) & Chr(13) & Chr(10))
   End Sub
@@ -285,7 +285,7 @@ Partial Public Class CField
     If values.Count > 0 Then
       Dim row As List(Of String) = values.Item(0)
       If row.Count > 0 Then
-        Desc.Provider.Item(Me) = row.Item(0)
+        Desc.Provider.Clipboard(Me) = row.Item(0)
       End If
     End If
   End Sub
@@ -557,11 +557,6 @@ Public Class CBorder
   Public Const _L As Integer = 4
   Public Const _R As Integer = 8
 
-End Class
-
-Public Class CResizing
-  Public Size As Integer
-  Public Col As Integer
 End Class
 
 Partial Public Class CContent

@@ -440,7 +440,7 @@ Partial Public Class UTable
         Me.Disposing = True
         ' Validated is raised once for each content and key. The dictionary and its lists must
         ' not change while these events run, or the enumeration throws.
-        For Each content In Me.EditedContents.Keys
+        For Each content As CContent In Me.EditedContents.Keys
           For Each key As Object In Me.EditedContents(content)
             content.raiseValidated(key)
           Next

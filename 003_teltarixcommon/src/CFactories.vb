@@ -379,7 +379,7 @@ Public Class COracleSQLFactory
             Return Nothing
         End Function
 
-        Public Property Value(Optional trans As CTransaction = Nothing) As Object
+        Public Property Value(Optional trans As CTransaction = Nothing) As Object Implements IValue.Value
             Get
                 ' Every read of Value consumes a new sequence number and overwrites
                 ' trans.LastInsertID, so reading it twice skips a number. trans must not be

@@ -21,7 +21,7 @@ Public Class CInput
     ''' <param name="e">バリデーション対象内容</param>
     ''' <param name="throwException">例外が発生した場合、スローするかどうか</param>
     ''' <remarks>ワーパーによるバリデート成否はe.Cancelで判断</remarks>
-    Public Event WrapperValidating As IInput.WrapperValidatingEventHandler
+    Public Event WrapperValidating As IInput.WrapperValidatingEventHandler Implements IInput.WrapperValidating
 
     Public Event StartSearch As IInput.StartSearchEventHandler Implements IInput.StartSearch
     Public Event Search As IInput.SearchEventHandler Implements IInput.Search
@@ -103,7 +103,7 @@ Public Class CInput
     End Function
 
     Private _Value As Object
-    Public Overridable Property Value(Optional ByVal trans As CTransaction = Nothing) As Object
+    Public Overridable Property Value(Optional ByVal trans As CTransaction = Nothing) As Object Implements IValue.Value
         Get
             Return _Value
         End Get
@@ -396,6 +396,9 @@ Public Class CInput
     Protected Overridable Function lastVal() As Object
         Return Me.Value()
     End Function
+
+    Public Sub ExteriorClicked() Implements IInput.ExteriorClicked
+    End Sub
 
     Public Overridable Sub Obsolete() Implements IInput.Obsolete
         Exclude = Nothing

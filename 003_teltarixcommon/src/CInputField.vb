@@ -27,7 +27,7 @@ Public Class CInputField
 
     Public Event SmartValidated(ByVal sender As Object) Implements IInput.SmartValidated
 
-    Public Event WrapperValidating As IInput.WrapperValidatingEventHandler
+    Public Event WrapperValidating As IInput.WrapperValidatingEventHandler Implements IInput.WrapperValidating
 
     Public Event StartSearch( _
         ByVal sender As Object, ByVal args As IInput.CStartSearchEventArgs, ByVal disposer As List(Of IDisposable)) Implements IInput.StartSearch
@@ -379,7 +379,7 @@ Public Class CInputField
 
     Public Sub RaiseSearch(Optional ByVal startArgs As IInput.CStartSearchEventArgs = Nothing) Implements IInput.RaiseSearch
         ' Search runs only when the field is editable; otherwise nothing happens.
-        If Me.Editable = table.UTable.EAllow.Enabled Then
+        If Me.Editable = teltarix.table.UTable.EAllow.Enabled Then
             Dim disposer As New List(Of IDisposable)
             Try
                 If startArgs Is Nothing Then
@@ -553,7 +553,7 @@ Public Class CInputField
     Public Function DropDownButtonEnabled() As Boolean
         ' The button shows only on editable fields whose provider offers a drop-down, or on
         ' multi-line fields that use the edit dialog.
-        If Me.DynamicSetting.Editable = table.UTable.EAllow.Enabled Then
+        If Me.DynamicSetting.Editable = teltarix.table.UTable.EAllow.Enabled Then
 
             If Me.InputFieldProvider.Provider.HasDropDown(Me.InputFieldProvider.SelectTable) Then
                 Return True
@@ -650,6 +650,13 @@ Public Class CInputField
         End Sub
     End Class
 
+
+    ''' <summary>
+    ''' A click outside the open editor closes its drop-down or pop-up.
+    ''' </summary>
+    Public Sub ExteriorClicked() Implements IInput.ExteriorClicked
+        If TypeOf Me.Editor Is IInputEditor Then CType(Me.Editor, IInnerControl).ExteriorClicked()
+    End Sub
 
     Public Overridable Sub Obsolete() Implements IInput.Obsolete
         Exclude = Nothing

@@ -194,7 +194,7 @@ Public MustInherit Class CInputFieldProviderBase
     Public Overrides Function ValueRegularize(ByVal value As Object, ByVal editor As IEditor) As Object
         ' The value is converted to the schema type first, then checked by the relation. An
         ' invalid value yields Nothing rather than an error.
-        Dim o As Object = CValue.Regularize(value, Me.Schema.ValueType())
+        Dim o As Object = CValue.Regularize(value, Me.Schema.ValueType)
 
         If Me.Schema.Relation.IsValid(o) Then
             Return Me.Schema.Relation.Regularize(o)
@@ -262,10 +262,10 @@ Public MustInherit Class CInputFieldProviderBase
 
     Public Overrides Property [Clipboard](ByVal field As CField) As String
         Get
-            Return Me.Provider.Item(field)
+            Return Me.Provider.Clipboard(field)
         End Get
         Set(ByVal value As String)
-            Me.Provider.Item(field) = value
+            Me.Provider.Clipboard(field) = value
         End Set
     End Property
 
@@ -273,7 +273,7 @@ Public MustInherit Class CInputFieldProviderBase
 
 #Region "Undo/Redo"
 
-    Public Overrides Function CreateFieldModify(ByVal field As CField) As CFieldModify
+    Public Overrides Function CreateModifyField(ByVal field As CField) As CFieldModify
         Return New _CFieldModify(field)
     End Function
 

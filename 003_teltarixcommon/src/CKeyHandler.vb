@@ -42,10 +42,10 @@ Public Class CKeyHandler
                     If Me.RecursiveValidating Then
                         Me.Fields([each]).Clear()
                     Else
-                        Me.Fields([each])(Nothing) = Me.Fields([each]).DefaultValue
+                        Me.Fields([each]).Value(Nothing) = Me.Fields([each]).DefaultValue
                     End If
                 Case Common.ELoadBehavior.LOAD_NOVALIDATE
-                    Me.Fields([each])(Nothing) = Me.Fields([each]).DefaultValue
+                    Me.Fields([each]).Value(Nothing) = Me.Fields([each]).DefaultValue
             End Select
         Next
     End Sub
@@ -108,7 +108,7 @@ Public Class CKeyHandler
 
         ' キーロード後、規定先のフィールドをロードセットする。
         If Me.IsKeyFill() Then
-            validatedRow = Me.DML().GetDataRow(Nothing)
+            validatedRow = Me.DML().GetDataRow(CType(Nothing, CTransaction))
             If validatedRow Is Nothing And Me.CancelOnValidating Then
                 e.Cancel = True
             End If
@@ -156,7 +156,7 @@ Public Class CKeyHandler
         If row IsNot Nothing Then
 
             ' キー項目の値をセット
-            Me.Owner(Nothing) = Cast.NullToNothing(row(Owner.Schema.Relation.FieldName))
+            Me.Owner.Value(Nothing) = Cast.NullToNothing(row(Owner.Schema.Relation.FieldName))
 
             Me.loadDataRow_aux(row)
         Else
@@ -182,14 +182,14 @@ Public Class CKeyHandler
         For Each [each] In Me.FieldList
             Select Case Me.FieldConfigs([each]).LoadBehavior
                 Case Common.ELoadBehavior.LOAD
-                    Me.Fields([each])(Nothing) = Cast.NullToNothing(row([each]))
+                    Me.Fields([each]).Value(Nothing) = Cast.NullToNothing(row([each]))
 
                     If Me.RecursiveValidating AndAlso TypeOf Me.Fields([each]) Is IInput Then
                         CType(Me.Fields([each]), IInput).RaiseValidate(False)
                     End If
 
                 Case Common.ELoadBehavior.LOAD_NOVALIDATE
-                    Me.Fields([each])(Nothing) = Cast.NullToNothing(row([each]))
+                    Me.Fields([each]).Value(Nothing) = Cast.NullToNothing(row([each]))
             End Select
         Next
 

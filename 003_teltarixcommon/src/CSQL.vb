@@ -385,7 +385,7 @@ Public Class CSQL
         If v.IsNull() Then
             Return ""
         Else
-            tv = v(Nothing)
+            tv = v.Value(Nothing)
         End If
 
         ' Hashes must be doubled before % and _ are escaped. Otherwise the added escape marks
@@ -511,7 +511,7 @@ Public Class CSQL
         If v.IsNull(trans) Then
             Return "NULL"
         Else
-            Return _ToSql(v(trans), v.ValueType)
+            Return _ToSql(v.Value(trans), v.ValueType)
         End If
     End Function
 

@@ -114,7 +114,7 @@ Public MustInherit Class CSQLFactory
         If String.IsNullOrEmpty(_getDateTimeSQL()) Then
             Return ToDateTimeValue(Now)
         Else
-            Return ToSQLValue(_getDateTimeSQL())
+            Return Cast.MCast.ToSQLValue(_getDateTimeSQL())
         End If
     End Function
     ''' <summary>
@@ -247,4 +247,11 @@ Public MustInherit Class CSQLFactory
     Public Overridable Function Exclude(ByVal ParamArray inputOrDMLs() As Object) As IExclude
         Return Nothing
     End Function
+    ''' <summary>
+    ''' The arguments joined by a CSQL of this factory, as a value of SQL type (see MCast).
+    ''' </summary>
+    Public Function ToSQLValue(ByVal ParamArray v() As Object) As IValue
+        Return Cast.MCast.ToSQLValue(Me, v)
+    End Function
+
 End Class

@@ -48,7 +48,7 @@ Public MustInherit Class CSearchHandlerBase
     ''' </summary>
     Private Sub _decide(target As IValue, value As Object)
         If CommonModule.IsValidValue(target) Then
-            target(Nothing) = value
+            target.Value(Nothing) = value
             If TypeOf target Is IInput Then
                 CType(target, IInput).RaiseValidate(False)
             End If

@@ -71,7 +71,7 @@ Friend Class CSetValue
 	Public Sub Proc(ByVal obj As Object) Implements IProcedure.Proc
 		If TypeOf obj Is IValue Then
 			' Assigns through the IValue indexer with no transaction.
-			CType(obj, IValue)(Nothing) = Me.value
+			CType(obj, IValue).Value(Nothing) = Me.value
 		End If
 	End Sub
 End Class

@@ -48,7 +48,7 @@ Public MustInherit Class CExcludeBase
 	Public Sub Add(dml As CDBTableDML) Implements IExclude.Add
 		' If the DML has no DataRow, nothing is recorded and no serial check or update happens for
 		' it.
-		Dim r As DataRow = dml.GetDataRow(Nothing)
+		Dim r As DataRow = dml.GetDataRow(CType(Nothing, CTransaction))
 		If r IsNot Nothing Then
 			' A DBNull serial becomes Nothing, and CDec(Nothing) is 0, so a row without a serial
 			' is recorded with serial 0.
@@ -86,7 +86,7 @@ Public MustInherit Class CSQLParam
 	''' <summary>
 	''' As an IValue this is always null and discards writes; only ParamName and Param carry data.
 	''' </summary>
-	Public Property Value(Optional trans As CTransaction = Nothing) As Object
+	Public Property Value(Optional trans As CTransaction = Nothing) As Object Implements IValue.Value
 		Get
 			Return Nothing
 		End Get

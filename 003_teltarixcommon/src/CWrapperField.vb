@@ -8,7 +8,7 @@ Imports teltarix.errors
 
 Public Class CWrapperField
     Inherits CField
-    Implements IInput
+    Implements IInput, IClearable
 
     ''' <summary>
     ''' Shadows hides any same-named CField member, so code that subscribes through a CField
@@ -123,10 +123,10 @@ Public Class CWrapperField
 
     Overrides Property Value As Object
         Get
-            Return Me(Nothing)
+            Return Me.Value(Nothing)
         End Get
         Set(value As Object)
-            Me(Nothing) = value
+            Me.Value(Nothing) = value
         End Set
     End Property
 
@@ -307,6 +307,10 @@ Public Class CWrapperField
     ''' Marking the field obsolete resets Exclude on the wrapped input, because the Exclude setter
     ''' forwards the value there.
     ''' </summary>
+    Sub ExteriorClicked() Implements IInput.ExteriorClicked
+        Me.Wrapper.ExteriorClicked()
+    End Sub
+
     Overridable Sub Obsolete() Implements IInput.Obsolete
         Me.Exclude = Nothing
     End Sub

@@ -11,7 +11,7 @@ Public Module CommonModule
 
 	Public Function AppPath() As String
 		' The trailing separator lets callers append a file name directly.
-		Return My.Application.Info.DirectoryPath & "\"
+		Return If(FrameworkSettings.MFrameworkSettings.AppDirectory, My.Application.Info.DirectoryPath) & "\"
 	End Function
 
     Public Function LO(ByVal ParamArray objs As Object()) As List(Of Object)
@@ -62,7 +62,7 @@ Public Module CommonModule
             For j As Integer = i + 1 To list.Count - 1
                 ' Only the first value that has duplicates is reported: that entry plus every
                 ' later equal entry. An empty list gives an empty result.
-                If list(i)(Nothing) = list(j)(Nothing) Then
+                If list(i).Value(Nothing) = list(j).Value(Nothing) Then
                     If resultList.Count = 0 Then
                         resultList.Add(list(i))
                     End If
@@ -86,7 +86,7 @@ Public Module CommonModule
                 ' Each row of list(j) must have at least as many fields as list(i). Rows count as
                 ' duplicates only when every field is equal.
                 For k As Integer = 0 To list(i).Count - 1
-                    If list(i)(k)(Nothing) <> list(j)(k)(Nothing) Then
+                    If list(i)(k).Value(Nothing) <> list(j)(k).Value(Nothing) Then
                         isDuplicated = False
                     End If
                 Next
@@ -272,7 +272,7 @@ Public Module CommonModule
 
     Public Function ToStartDate(v As IValue) As IValue
         If Not v.IsNull() Then
-            Dim d As DateTime = v(Nothing)
+            Dim d As DateTime = v.Value(Nothing)
             Select Case v.ValueType()
                 Case MEnum.EValueType.DATE
                     Return New CValue(MEnum.EValueType.DATETIME, d)
@@ -292,7 +292,7 @@ Public Module CommonModule
 
     Public Function ToEndDate(v As IValue) As IValue
         If Not v.IsNull() Then
-            Dim d As DateTime = v(Nothing)
+            Dim d As DateTime = v.Value(Nothing)
             Select Case v.ValueType()
                 Case MEnum.EValueType.DATE
                     ' The end is the start of the next period minus one second. For example, a
@@ -319,7 +319,7 @@ Public Module CommonModule
 
     Public Function ToFiscalStartDate(v As IValue, fiscalStartMonth As Integer) As IValue
         If Not v.IsNull() Then
-            Dim d As DateTime = v(Nothing)
+            Dim d As DateTime = v.Value(Nothing)
             ' A YEAR value always takes the fiscal year that starts in its own calendar year. For
             ' other types, months before the start month belong to the fiscal year that began the
             ' year before: with a start month of 4, month 2 maps to the previous year's April.
@@ -340,7 +340,7 @@ Public Module CommonModule
 
     Public Function ToFiscalEndDate(v As IValue, fiscalStartMonth As Integer) As IValue
         If Not v.IsNull() Then
-            Dim d As DateTime = v(Nothing)
+            Dim d As DateTime = v.Value(Nothing)
             If v.ValueType() = MEnum.EValueType.YEAR OrElse d.Month >= fiscalStartMonth Then
                 ' One second before the next fiscal start. With a start month of 4 and month 5,
                 ' this is March 31 of the following year at 23:59:59.

@@ -22,6 +22,8 @@ Public Interface IValue
 
   Function DefaultValue() As Object
 
+  Property Value(Optional ByVal trans As CTransaction = Nothing) As Object
+
   ''' <summary>
   ''' Required and IsNotReferred decide emptiness only through this call.
   ''' </summary>
@@ -42,6 +44,7 @@ Public Module MEnum
     UNI = 0
     ALL = 1
     NONE = 2
+    SELECT_ONLY = 3
   End Enum
 
   Public Enum EComboKeyRule
@@ -64,6 +67,8 @@ Public Module MEnum
     LABEL = 5
     CHECK = 6
     POSTAL = 7
+    NONE = 0
+    COMBOBOX = 4
   End Enum
 
   Public Enum EDateFormatPattern
@@ -78,6 +83,7 @@ Public Module MEnum
     CHANGE_VALUE = 0
     DECIDE = 1
     LEAVE = 2
+    MANUAL = 3
   End Enum
 
   Public Enum EHAlign

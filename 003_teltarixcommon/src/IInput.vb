@@ -116,6 +116,7 @@ Public Interface IInput
   ''' ラッパーのバリデート通知
   ''' </summary>
   ''' <remarks></remarks>
+  Event WrapperValidating As WrapperValidatingEventHandler
   Delegate Sub WrapperValidatingEventHandler(ByVal sender As Object, ByVal e As CancelEventArgs, ByVal throwException As Boolean)
 #End Region
 
@@ -150,6 +151,7 @@ Public Interface IInput
   ''' </summary>
   ''' <remarks></remarks>
   Sub Obsolete()
+  Sub ExteriorClicked()
 
   '''自身が保持するスキーマオブジェクト
   Property Schema() As CInputSchema

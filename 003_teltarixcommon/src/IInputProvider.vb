@@ -57,4 +57,6 @@ Public Interface IInputProvider
 
   '支配的な TableProvider
   Function TableProvider() As ITableProvider
+
+  Default Property Clipboard(ByVal field As CField) As String
 End Interface

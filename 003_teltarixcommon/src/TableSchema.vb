@@ -236,7 +236,7 @@ Public Class CDBTableDML
 		String.IsNullOrEmpty(Me.Where) AndAlso _
 		String.IsNullOrEmpty(Me.Order) Then
 
-			Return Me.TableSchema.SqlFactory.TableCacheDictionary(Me.TableSchema.TableName).Get(Me.Keys("ID")(Nothing))
+			Return Me.TableSchema.SqlFactory.TableCacheDictionary(Me.TableSchema.TableName).Get(Me.Keys("ID").Value(Nothing))
 		Else
 			' Only the first row is returned, and further matching rows are ignored.
 			Dim dt As System.Data.DataTable = Me.getDataTable_aux(trans, dbName)

@@ -654,8 +654,15 @@ Public Class UDateBox
     Private WithEvents button As UDropDownButton
     Public WithEvents CalendarForm As UCalendarForm
 
-    Public Sub DropDown()
+    Public Sub CreateCalendarForm()
         Me.CalendarForm = New UCalendarForm(Me)
+    End Sub
+
+    ''' <summary>
+    ''' A calendar made beforehand (CreateCalendarForm) is the one shown.
+    ''' </summary>
+    Public Sub DropDown()
+        If Me.CalendarForm Is Nothing Then Me.CreateCalendarForm()
         Me.CalendarForm.Show()
     End Sub
 
@@ -1841,11 +1848,23 @@ Public Class UDateBox
             Else
                 t = DateTime.Now
             End If
-            Me.target.Value = Me.cal.SelectionStart.Date + t.TimeOfDay
+            Dim day As Date = Me.cal.SelectionStart.Date
+            If Me._closeBeforeCall Then Me.SafeClose()
+            Me.target.Value = day + t.TimeOfDay
             Me.target.RaiseUserValueChanged()
             ' Closing is queued rather than done here, so the form is not disposed while its own
             ' calendar's event is still running.
-            Me.BeginInvoke(New System.Windows.Forms.MethodInvoker(AddressOf SafeClose))
+            If Not Me._closeBeforeCall Then Me.BeginInvoke(New System.Windows.Forms.MethodInvoker(AddressOf SafeClose))
+        End Sub
+
+        Private _closeBeforeCall As Boolean = False
+
+        ''' <summary>
+        ''' From now on a decided date closes the calendar first and then hands the date to the box,
+        ''' so the box's handlers run with the calendar already gone.
+        ''' </summary>
+        Public Sub SetCloseBeforeCallProperty()
+            Me._closeBeforeCall = True
         End Sub
 
         ''' <summary>

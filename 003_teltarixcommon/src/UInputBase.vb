@@ -93,7 +93,7 @@ Public MustInherit Class UInputBase
     End Sub
 
     <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
-    Public Property Schema() As CInputSchema
+    Public Property Schema() As CInputSchema Implements IInput.Schema
         Get
             Return _Schema
         End Get
@@ -211,7 +211,7 @@ Public MustInherit Class UInputBase
 
     'validation & searchhandler
 
-    Public Function ValidateHandler() As CValidateHandler
+    Public Function ValidateHandler() As CValidateHandler Implements IInput.ValidateHandler
         Dim handler As CValidateHandler = Nothing
 
         With Schema.Relation
@@ -227,7 +227,7 @@ Public MustInherit Class UInputBase
         Return handler
     End Function
 
-    Public Function KeyHandler() As CKeyHandler
+    Public Function KeyHandler() As CKeyHandler Implements IInput.KeyHandler
         Dim handler As CKeyHandler = Nothing
 
         With Schema.Relation
@@ -241,7 +241,7 @@ Public MustInherit Class UInputBase
         Return handler
     End Function
 
-    Public Function SearchHandler() As CSearchHandlerBase
+    Public Function SearchHandler() As CSearchHandlerBase Implements IInput.SearchHandler
         Dim handler As CSearchHandlerBase = Nothing
 
         With Schema.Relation
@@ -269,7 +269,7 @@ Public MustInherit Class UInputBase
     ''' Operasi disini hanya raise validate dengan event tambahan yang parameter. Setelah itu
     ''' jika tidak ada error pada control, diasumsikan bahwa !mIsEdited dan !mCannotLeave
     ''' </summary>
-    Public Function RaiseEditedValidate() As Boolean
+    Public Function RaiseEditedValidate() As Boolean Implements IEditedValidatable.RaiseEditedValidate
         Dim result As Boolean = False
 
         Try
@@ -295,7 +295,7 @@ Public MustInherit Class UInputBase
     End Function
 
     Public Function RaiseValidate(Optional ByVal throwException As Boolean = False, _
-                                  Optional ByVal startArgs As IInput.CStartValidateEventArgs = Nothing) As Boolean
+                                  Optional ByVal startArgs As IInput.CStartValidateEventArgs = Nothing) As Boolean Implements IInput.RaiseValidate
         Me.LastLoadedRow = Nothing
         Dim disposables As New List(Of IDisposable)
         Try
@@ -408,9 +408,9 @@ Public MustInherit Class UInputBase
         End Try
     End Function
 
-    Public Property LastLoadedRow As DataRow
+    Public Property LastLoadedRow As DataRow Implements IInput.LastLoadedRow
 
-    Public Sub RaiseSearch(Optional ByVal startArgs As IInput.CStartSearchEventArgs = Nothing)
+    Public Sub RaiseSearch(Optional ByVal startArgs As IInput.CStartSearchEventArgs = Nothing) Implements IInput.RaiseSearch
         Dim disposables As New List(Of IDisposable)
         Try
             Dim eventArgs As IInput.CStartSearchEventArgs = startArgs
@@ -444,7 +444,7 @@ Public MustInherit Class UInputBase
         End Try
     End Sub
 
-    Public Function ValueType() As MEnum.EValueType
+    Public Function ValueType() As MEnum.EValueType Implements IValue.ValueType
         Return Schema.Relation.ValueType
     End Function
 
@@ -552,22 +552,22 @@ Public MustInherit Class UInputBase
         End If
     End Sub
 
-    Public Function IsNull(Optional ByVal trans As CTransaction = Nothing) As Boolean
+    Public Function IsNull(Optional ByVal trans As CTransaction = Nothing) As Boolean Implements IValue.IsNull
         Return Me.Value(trans) Is Nothing
     End Function
 
     <[ReadOnly](True), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
-    Public Function Caption() As String
+    Public Function Caption() As String Implements IInput.Caption
         Return Me.Schema.Caption
     End Function
 
     <[ReadOnly](True), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
-    Public Function DefaultValue() As Object
+    Public Function DefaultValue() As Object Implements IValue.DefaultValue
         Return Me.Schema.Relation.DefaultValue
     End Function
 
     <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
-    Public Property IsChanged() As Boolean
+    Public Property IsChanged() As Boolean Implements IInput.IsChanged
         Get
             Return _IsChanged
         End Get
@@ -582,7 +582,7 @@ Public MustInherit Class UInputBase
     ''' untuk melakukan validasi tambahan. Validasi ini tidak transaction based.
     ''' </summary>
     <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
-    Public Property IsEdited() As Boolean
+    Public Property IsEdited() As Boolean Implements IInput.IsEdited
         Get
             Return _IsEdited
         End Get
@@ -592,7 +592,7 @@ Public MustInherit Class UInputBase
     End Property
 
     <Browsable(False)> _
-    Public Function Form() As UForm
+    Public Function Form() As UForm Implements IInput.Form
         If TypeOf Me.TopLevelControl Is UForm Then
             Return DirectCast(Me.TopLevelControl, UForm)
         Else
@@ -604,7 +604,7 @@ Public MustInherit Class UInputBase
         Me.Clear()
     End Sub
 
-    Public Sub Clear(Optional ByVal trans As CTransaction = Nothing)
+    Public Sub Clear(Optional ByVal trans As CTransaction = Nothing) Implements IValue.Clear
         Try
             ' A call made while Clearing is True returns at once. This stops the validation below
             ' from re-entering Clear on the same input.
@@ -623,7 +623,7 @@ Public MustInherit Class UInputBase
         End Try
     End Sub
 
-    Public Overloads Sub [Select]()
+    Public Overloads Sub [Select]() Implements IInput.Select
         ' Non-focusable inner controls never take focus through this overload.
         If InnerControl() IsNot Nothing AndAlso InnerControl().Focusable Then
             MyBase.Select()
@@ -822,18 +822,18 @@ Public MustInherit Class UInputBase
         End If
     End Sub
 
-    Public Function Keys() As System.Collections.Generic.Dictionary(Of String, IValue) Implements IValue.Keys
+    Public Function Keys() As System.Collections.Generic.Dictionary(Of String, IValue) Implements IInput.Keys
         Dim result As New Dictionary(Of String, IValue)
         result.Add(Me.Schema.Relation.FieldName, Me)
 
         Return result
     End Function
 
-    Public Function PresentationKeys() As System.Collections.Generic.Dictionary(Of String, IValue) Implements IAttributeControl.PresentationKeys
+    Public Function PresentationKeys() As System.Collections.Generic.Dictionary(Of String, IValue) Implements IInput.PresentationKeys
         Return Me.Keys
     End Function
 
-    Public Property StyleClass() As String Implements IDynamicStyle.StyleClass
+    Public Property StyleClass() As String
         Get
             Return _StyleClass
         End Get
@@ -950,7 +950,7 @@ Public MustInherit Class UInputBase
 
     Public _HasTrigger As Boolean = False
     <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
-    Public Function HasTrigger() As Boolean
+    Public Function HasTrigger() As Boolean Implements IInput.HasTrigger
         Return _HasTrigger
     End Function
 
@@ -962,7 +962,7 @@ Public MustInherit Class UInputBase
         Me.Clear()
     End Sub
 
-    Public Sub AddTrigger(ByVal trigger As IInput)
+    Public Sub AddTrigger(ByVal trigger As IInput) Implements IInput.AddTrigger
         _HasTrigger = True
         ' This input is no longer cleared directly on form clear. The trigger is marked to
         ' validate on form clear, and that validation reaches the handler above.
@@ -977,11 +977,11 @@ Public MustInherit Class UInputBase
         AddHandler trigger.SmartValidating, AddressOf Me._OnTriggerSmartValidating
     End Sub
 
-    Public Function LockBlock() As CLockBlock
+    Public Function LockBlock() As CLockBlock Implements IInput.LockBlock
         Return New CLockBlock(Me)
     End Function
 
-    Public Property Locked() As Boolean Implements IAttributeControl.Locked
+    Public Property Locked() As Boolean Implements IInput.Locked
         Get
             Return _Locked
         End Get
@@ -1045,15 +1045,15 @@ Public MustInherit Class UInputBase
         End Set
     End Property
 
-    Public Sub RaiseDMLCreating(ByVal dml As CDBTableDML)
+    Public Sub RaiseDMLCreating(ByVal dml As CDBTableDML) Implements IInput.RaiseDMLCreating
         RaiseEvent DMLCreating(Me, dml)
     End Sub
 
-    Public Sub RaiseDataRowLoading(ByVal row As System.Data.DataRow, ByRef cancel As Boolean)
+    Public Sub RaiseDataRowLoading(ByVal row As System.Data.DataRow, ByRef cancel As Boolean) Implements IInput.RaiseDataRowLoading
         RaiseEvent DataRowLoading(Me, row, cancel)
     End Sub
 
-    Public Sub RaiseDataRowLoaded(ByVal row As System.Data.DataRow)
+    Public Sub RaiseDataRowLoaded(ByVal row As System.Data.DataRow) Implements IInput.RaiseDataRowLoaded
         RaiseEvent DataRowLoaded(Me, row)
     End Sub
 

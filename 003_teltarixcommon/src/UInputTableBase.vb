@@ -297,7 +297,7 @@ Public MustInherit Class UInputTableBase
         If i.IsNull() Then
             Return MCast.NullToNothing(v) Is Nothing
         Else
-            Return i(Nothing).Equals(CValue.Regularize(v, i.ValueType()))
+            Return i.Value(Nothing).Equals(CValue.Regularize(v, i.ValueType()))
         End If
     End Function
 

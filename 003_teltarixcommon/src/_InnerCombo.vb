@@ -113,7 +113,7 @@ Public Class _innerCombo
 		selectValue()
 	End Sub
 
-  Public Function Focusable() As Boolean Implements IInnerControl.Focusable
+  Public Function Focusable() As Boolean Implements IInnerControl.Focusable, IEditor.Focusable
     Return True
   End Function
 
@@ -229,7 +229,7 @@ Public Class _innerCombo
 
 	End Sub
 
-	Public Property _Value As Object Implements IInnerControl.Value
+	Public Property _Value As Object Implements IInnerControl.Value, IEditor.Value
 		Get
 			' Free text that selects no row reads as Nothing here.
 			Return NullToNothing(Me.SelectedValue)
@@ -290,7 +290,7 @@ Public Class _innerCombo
   ' //   Accessor procedure definition
   ' //========================================
   ' //    nop
-  Public Sub ApplyStyle(ByVal entry As Hashtable) Implements IInnerControl.ApplyStyle
+  Public Sub ApplyStyle(ByVal entry As Hashtable) Implements IInnerControl.ApplyStyle, IEditor.ApplyStyle
     If Style.MStyle.HasSetting(entry, "borderstyle") Then
       Dim styleValue As Object = entry.Item("borderstyle")
       If styleValue = "3d" Then
@@ -320,11 +320,11 @@ Public Class _innerCombo
     Return _Control()
   End Function
 
-	Public Sub DropDown()
+	Public Sub DropDown() Implements IEditor.DropDown
 		Me.DroppedDown = True
 	End Sub
 
-  Public Sub ExteriorClicked() Implements IInnerControl.ExteriorClicked
+  Public Sub ExteriorClicked() Implements IInnerControl.ExteriorClicked, IEditor.ExteriorClicked
 
   End Sub
 

@@ -33,7 +33,7 @@ Public Class _innerRichCombo
 #End Region
 
 #Region "constructor"
-    Public Sub New(ByVal provider As IInputProvider, ByVal tableProvider As Table.ITableProvider, _
+    Public Sub New(ByVal provider As IInputProvider, ByVal tableProvider As ITableProvider, _
         ByVal isEditor As Boolean)
 
         MyBase.New(tableProvider)
@@ -79,7 +79,7 @@ Public Class _innerRichCombo
     ''' [I/F  IInnerControl]
     ''' </summary>
     Function Focusable() As Boolean _
-        Implements IInnerControl.Focusable
+        Implements IInnerControl.Focusable, Table.IEditor.Focusable
         Return True
     End Function
 #End Region
@@ -374,7 +374,7 @@ Public Class _innerRichCombo
 #End Region
 
     Public Sub ApplyStyle(ByVal entry As Hashtable) _
-        Implements IInnerControl.ApplyStyle
+        Implements IInnerControl.ApplyStyle, Table.IEditor.ApplyStyle
 
 
         ' Unrecognised borderstyle values leave the current border unchanged.
@@ -416,13 +416,13 @@ Public Class _innerRichCombo
     ''' Shadows hides the base DropDown member from callers typed as _innerRichCombo. Inside this
     ''' class, MyBase.DropDown still reaches the base one.
     ''' </summary>
-    Public Shadows Sub DropDown()
+    Public Shadows Sub DropDown() Implements Table.IEditor.DropDown
         If MyBase.DropDown Is Nothing Then Exit Sub
 
         MyBase.DropDown.DropDown()
     End Sub
     Public Sub ExteriorClicked() _
-        Implements IInnerControl.ExteriorClicked
+        Implements IInnerControl.ExteriorClicked, Table.IEditor.ExteriorClicked
         If MyBase.DropDown Is Nothing Then Exit Sub
 
         MyBase.DropDown.DropDownClose(False)

@@ -137,7 +137,7 @@ Imports teltarix.table
     ''' フォーカス可能かどうか
     ''' </summary>
     ''' <remarks></remarks>
-    Public Function Focusable() As Boolean Implements IInnerControl.Focusable
+    Public Function Focusable() As Boolean Implements IInnerControl.Focusable, IEditor.Focusable
         Return True
     End Function
 
@@ -318,7 +318,7 @@ Imports teltarix.table
         End Set
     End Property
 
-    Public Sub ApplyStyle(ByVal entry As Hashtable) Implements IInnerControl.ApplyStyle
+    Public Sub ApplyStyle(ByVal entry As Hashtable) Implements IInnerControl.ApplyStyle, IEditor.ApplyStyle
         If Style.MStyle.HasSetting(entry, "borderstyle") Then
             Dim style As Object = entry.Item("borderstyle")
             ' An unrecognised borderstyle value leaves the current border unchanged. Only a
@@ -354,7 +354,7 @@ Imports teltarix.table
     ''' DropdownボタンClick時に呼べない事現象への対応
     ''' </summary>
     ''' <remarks></remarks>
-    Public Overloads Sub DropDown()
+    Public Overloads Sub DropDown() Implements IEditor.DropDown
         ' The calendar form is created before SetCloseBeforeCallProperty is called on it and
         ' before the base opens the dropdown.
         Me.CreateCalendarForm()
@@ -367,7 +367,7 @@ Imports teltarix.table
     ''' カレンダーフォームを閉じる処理（スーパークラスの影響を受けないのでここで独自に制御）
     ''' </summary>
     ''' <remarks></remarks>
-    Public Overloads Sub ExteriorClicked() Implements IInnerControl.ExteriorClicked
+    Public Overloads Sub ExteriorClicked() Implements IInnerControl.ExteriorClicked, IEditor.ExteriorClicked
         ' The calendar form exists only after a dropdown, so an outside click before then does
         ' nothing.
         If (Me.CalendarForm IsNot Nothing) Then

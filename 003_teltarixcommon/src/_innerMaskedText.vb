@@ -278,7 +278,7 @@ Public Class _innerMaskedText
 		End Set
 	End Property
 
-	Public Sub ApplyStyle(ByVal entry As Hashtable) Implements IInnerControl.ApplyStyle
+	Public Sub ApplyStyle(ByVal entry As Hashtable) Implements IInnerControl.ApplyStyle, IEditor.ApplyStyle
 		If MStyle.HasSetting(entry, "borderstyle") Then
 			Dim st As Object = entry("borderstyle")
 			' An unrecognised value leaves the border unchanged. A missing setting falls back
@@ -313,13 +313,13 @@ Public Class _innerMaskedText
 		Return Me._Control()
 	End Function
 
-	Public Sub ShowDropDown()
+	Public Sub ShowDropDown() Implements IEditor.DropDown
 		If Me.DropDown IsNot Nothing Then
 			Me.DropDown.DropDown()
 		End If
 	End Sub
 
-	Public Sub ExteriorClicked() Implements IInnerControl.ExteriorClicked
+	Public Sub ExteriorClicked() Implements IInnerControl.ExteriorClicked, IEditor.ExteriorClicked
 
 	End Sub
 End Class

@@ -75,7 +75,7 @@ Public Class _innerPostal
     End Sub
 
 #End Region
-    Public Function Focusable() As Boolean Implements IInnerControl.Focusable
+    Public Function Focusable() As Boolean Implements IInnerControl.Focusable, IEditor.Focusable
         Return True
     End Function
 
@@ -195,7 +195,7 @@ Public Class _innerPostal
 
 #End Region
 
-    Public Shadows Property _Value() As Object Implements IInnerControl.Value
+    Public Shadows Property _Value() As Object Implements IInnerControl.Value, IEditor.Value
         Get
             Dim textValue As String = Cast.MCast.ToStr(Text)
             ' Empty text is returned as Nothing, not as an empty string.
@@ -214,7 +214,7 @@ Public Class _innerPostal
         End Set
     End Property
 
-    Public Sub ApplyStyle(ByVal entry As System.Collections.Hashtable) Implements IInnerControl.ApplyStyle
+    Public Sub ApplyStyle(ByVal entry As System.Collections.Hashtable) Implements IInnerControl.ApplyStyle, IEditor.ApplyStyle
         ' A missing borderstyle gives Fixed3D. An unrecognised value leaves the current border
         ' unchanged.
         If Style.MStyle.HasSetting(entry, "borderstyle") Then
@@ -240,7 +240,7 @@ Public Class _innerPostal
         Return Me
     End Function
 
-    Public Sub DropDown()
+    Public Sub DropDown() Implements IEditor.DropDown
 
     End Sub
 
@@ -250,7 +250,7 @@ Public Class _innerPostal
     Public Event InnerProcessDialogKey(ByVal sender As Object, ByVal keyData As System.Windows.Forms.Keys, ByRef isInputKey As Boolean) Implements IInnerControl.ProcessDialogKey
     Public Event InnerIsInputKey(ByVal sender As Object, ByVal keyData As System.Windows.Forms.Keys, ByRef isInputKey As Boolean) Implements IInnerControl.IsInputKey
 
-    Public Sub ExteriorClicked() Implements IInnerControl.ExteriorClicked
+    Public Sub ExteriorClicked() Implements IInnerControl.ExteriorClicked, IEditor.ExteriorClicked
 
     End Sub
 

@@ -135,7 +135,7 @@ Public Class _innerText
 
     End Sub
 
-    Public Function Focusable() As Boolean Implements IInputEditor.Focusable
+    Public Function Focusable() As Boolean Implements IInnerControl.Focusable, IEditor.Focusable
 
 
         Return True
@@ -376,7 +376,7 @@ Public Class _innerText
     ''' A missing borderstyle falls back to Fixed3D, but an unrecognised value leaves the
     ''' current border unchanged.
     ''' </summary>
-    Public Sub ApplyStyle(entry As Hashtable) Implements IInputEditor.ApplyStyle
+    Public Sub ApplyStyle(entry As Hashtable) Implements IInnerControl.ApplyStyle, IEditor.ApplyStyle
         If Style.MStyle.HasSetting(entry, "borderstyle") Then
             Select Case entry("borderstyle")
                 Case "3d"
@@ -417,7 +417,7 @@ Public Class _innerText
     ''' <summary>
     ''' Closes any open popup when the user clicks outside the control.
     ''' </summary>
-    Public Sub ExteriorClicked() Implements IInputEditor.ExteriorClicked
+    Public Sub ExteriorClicked() Implements IInnerControl.ExteriorClicked, IEditor.ExteriorClicked
         If DropDown IsNot Nothing Then DropDown.DropDownClose(False)
         If AutoSuggest IsNot Nothing Then AutoSuggest.DropDownClose()
     End Sub

@@ -527,6 +527,10 @@ End Class
 Namespace FrameworkSettings
 Public Module MFrameworkSettings
     Public PostalPath As String = "C:\postal\postal\"
+    ''' <summary>
+    ''' The folder AppPath gives; Nothing means the folder of the program.
+    ''' </summary>
+    Public AppDirectory As String = Nothing
     Public ControlSizeCoefficient As Decimal = 0.71D
     Public CannotLeaveOnError As Boolean = False
     Public CannotLeaveOnControlError As Boolean = False

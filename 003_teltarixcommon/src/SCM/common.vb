@@ -415,7 +415,7 @@ Public Class CWrapperInput
     Private Class _CLastVal
         Sub New(ByVal w As CWrapperInput)
             For Each k As String In w.InnerValues.Keys
-                Key.Add(k, w.InnerValues(k)(Nothing))
+                Key.Add(k, w.InnerValues(k).Value(Nothing))
             Next
         End Sub
         Public Key As New CSmartDictionary(Of String, Object)
@@ -476,7 +476,7 @@ Public Class CWrapperKey
     ''' Only a table with an ID column is looked up; otherwise the read is always Nothing. Any
     ''' null key field gives Nothing and drops the cache.
     ''' </summary>
-    Default Public Overloads Overrides Property Value(Optional ByVal trans As CTransaction = Nothing) As Object
+    Public Overloads Overrides Property Value(Optional ByVal trans As CTransaction = Nothing) As Object
         Get
             If keyDesc.TableSchema.hasId Then
                 Dim t As CDBTableDML = keyDesc.TableSchema._dml(True)
@@ -525,7 +525,7 @@ Public Class CWrapperKey
                     Dim dt As System.Data.DataTable = t.GetDataTable(trans)
                     If dt.Rows.Count > 0 Then
                         For Each k As String In keyDesc.FieldNames
-                            InnerValues(k)(trans) = Cast.MCast.NullToNothing(dt.Rows(0)(k))
+                            InnerValues(k).Value(trans) = Cast.MCast.NullToNothing(dt.Rows(0)(k))
                             If TypeOf InnerValues(k) Is IInput Then
                                 ' Each inner input is validated with WrapperValidateCancel set
                                 ' on its event arguments and no exception thrown on failure.
@@ -542,7 +542,7 @@ Public Class CWrapperKey
                 ' Reached for Nothing or for an ID with no matching row: every key field is
                 ' emptied and validated the same way, and the cache is dropped.
                 For Each k As String In keyDesc.FieldNames
-                    InnerValues(k)(trans) = Nothing
+                    InnerValues(k).Value(trans) = Nothing
                     If TypeOf InnerValues(k) Is IInput Then
                         Dim e As New IInput.CStartValidateEventArgs(False)
                         e.WrapperValidateCancel = True
@@ -582,7 +582,7 @@ Public Class CWrapperKey
         ' Throws if id cannot be converted to Decimal.
         c.Id = CType(id, Decimal)
         For Each k As String In keyDesc.FieldNames
-            Dim v As Object = InnerValues(k)(trans)
+            Dim v As Object = InnerValues(k).Value(trans)
             If v Is Nothing Then Return
             c.Keys.Add(k, v)
         Next

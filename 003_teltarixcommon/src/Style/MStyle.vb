@@ -383,13 +383,13 @@ Namespace Style
                 ' the other word lists below.
                 Select Case rec("halign")
                     Case "left"
-                        s.HorizontalAlignment = EHAlign.left
+                        s.HorizontalAlignment = UTable.EHAlign.left
                     Case "right"
-                        s.HorizontalAlignment = EHAlign.right
+                        s.HorizontalAlignment = UTable.EHAlign.right
                     Case "middle"
-                        s.HorizontalAlignment = EHAlign.middle
+                        s.HorizontalAlignment = UTable.EHAlign.middle
                     Case "default"
-                        s.HorizontalAlignment = EHAlign.default_
+                        s.HorizontalAlignment = UTable.EHAlign.default_
                 End Select
             End If
 

@@ -1,0 +1,311 @@
+Imports System.Collections.ObjectModel
+Imports System.IO
+Imports System.Reflection
+Imports System.Text
+Imports System.Windows.Forms
+Imports rapidreport.designer
+Imports teltarix.table
+Imports Xunit
+
+''' <summary>
+''' Jobs 17-25: fetch with conditions, typed rows, preview, print, PDF, Excel, console modes,
+''' data table and extensions. The database test reads TEST_PG_ODBC (tests/sampledb/start.sh).
+''' </summary>
+Public Class FetchOutputTests
+
+    Private ReadOnly _Dir As String = Path.Combine(Path.GetTempPath(), "fetchtests_" & Guid.NewGuid().ToString("N"))
+
+    Public Sub New()
+        Directory.CreateDirectory(_Dir)
+    End Sub
+
+    Private Shared Function NewRunner(Optional options As ExecuteOptions = Nothing) As Runner
+        teltarix.common.MFramework.InitializeFramework()
+        teltarix.common.Style.MStyle.Load(New Hashtable())
+        Dim env As New Environment(New Environment.StartupLogClass(), New List(Of Assembly), New List(Of Hashtable), Nothing, Nothing)
+        Dim runner As New Runner(New Controller(env), If(options, New ExecuteOptions()))
+        runner.NewInstance()
+        Return runner
+    End Function
+
+    ''' <summary>A report of the wizard's kind: a title band with the runner method, then one band per record.</summary>
+    Private Shared Function ReportDesc(title As String, ParamArray exps() As String) As Hashtable
+        Dim els As New ArrayList
+        For i As Integer = 0 To exps.Length - 1
+            els.Add(New Hashtable From {{"type", "field"}, {"exp", exps(i)},
+                {"layout", New Hashtable From {{"x1", i * 120}, {"y1", 0}, {"x2", i * 120 + 110}, {"y2", 20}}}})
+        Next
+        Dim head As New Hashtable From {{"size", New Hashtable From {{"initial", 30}}}, {"every_page", True},
+            {"elements", New ArrayList From {New Hashtable From {{"type", "text"}, {"text", title},
+                {"layout", New Hashtable From {{"x1", 0}, {"y1", 0}, {"x2", 500}, {"y2", 20}}}}}}}
+        Dim body As New Hashtable From {{"size", New Hashtable From {{"initial", 20}}}, {"elements", els}}
+        Dim detail As New Hashtable From {{"group", New Hashtable From {{"detail", True}, {"contents", New ArrayList From {body}}}}}
+        Return New Hashtable From {{"caption", "受注"},
+            {"paper", New Hashtable From {{"type", "a4"}, {"margin", New Hashtable From {{"top", 20}, {"left", 20}, {"bottom", 20}, {"right", 20}}}}},
+            {"group", New Hashtable From {{"contents", New ArrayList From {head, detail}}}}}
+    End Function
+
+    Private Shared Sub SetCols(runner As Runner)
+        runner.Instance.Cols = New Fetch.Cols()
+        runner.Instance.Cols.AddCol("id", Fetch.EType.NUMBER)
+        runner.Instance.Cols.AddCol("item", Fetch.EType.STRING)
+        runner.Instance.Cols.AddCol("qty", Fetch.EType.NUMBER)
+    End Sub
+
+    ''' <summary>Writes a Shift_JIS CSV of orders (header only when rows is empty).</summary>
+    Private Function Csv(name As String, ParamArray rows() As String) As String
+        Dim p As String = Path.Combine(_Dir, name)
+        File.WriteAllText(p, "id,item,qty" & vbCrLf & String.Join("", rows.Select(Function(r) r & vbCrLf)), Encoding.GetEncoding("shift_jis"))
+        Return p
+    End Function
+
+    ''' <summary>Saves a .rrrn reading a CSV, and returns its path.</summary>
+    Private Function CsvReport(csvPath As String, title As String) As String
+        Dim runner = NewRunner()
+        runner.Instance.DataSrcType = Runner.EDataSrcType.FILE
+        runner.Instance.DataSrcFile.Path = csvPath
+        SetCols(runner)
+        runner.Instance.ReportDesc = ReportDesc(title, ".id", ".item", ".qty")
+        Dim p As String = Path.Combine(_Dir, "orders.rrrn")
+        runner.Save(p)
+        Return p
+    End Function
+
+    Private Shared Function Main(ParamArray args() As String) As Integer
+        Return rapidreport.designer.Main.DesignerMain(New ReadOnlyCollection(Of String)(args))
+    End Function
+
+    Private Shared Function PdfText(p As String) As String
+        Return Encoding.ASCII.GetString(File.ReadAllBytes(p))
+    End Function
+
+    ' Jobs 17, 19: PostgreSQL fetch with two conditions joined by AND, shown in the preview.
+    <Fact>
+    Public Sub DbConditionsFetchIntoPreview()
+        Dim con As String = System.Environment.GetEnvironmentVariable("TEST_PG_ODBC")
+        Assert.False(String.IsNullOrEmpty(con), "TEST_PG_ODBC is not set (tests/sampledb/start.sh prints it)")
+        Dim rrrn As String = Path.Combine(_Dir, "db.rrrn")
+        Dim setup = NewRunner()
+        With setup.Instance
+            .DataSrcType = Runner.EDataSrcType.DB
+            .DataSrcDB.ConString = con
+            .DataSrcDB.Mode = DataSrcDB.EMode.BUILD
+            .DataSrcDB.Query = New Query(Query.EDBType.POSTGRES) With {.TableName = "orders"}
+            .DataSrcDB.Query.ColNames.AddRange({"id", "item", "qty"})
+            .DataSrcDB.Query.OrderCols.Add(New Query.OrderCol(Nothing, "id", False))
+        End With
+        SetCols(setup)
+        setup.Instance.ReportDesc = ReportDesc("#{runner.cond}", ".id", ".item", ".qty")
+        setup.Save(rrrn)
+        ' qty >= 20 and item like '%ん%': りんご (102) and みかん (104).
+        Dim conds As New Conditions
+        conds.Add(New Conditions.Col(True, Nothing, "qty", setup.Instance.Cols.GetByName("qty"), Conditions.EMethod.LARGER_EQ, Conditions.EJoinType.AND))
+        conds(0).Params.Add(20D)
+        conds.Add(New Conditions.Col(True, Nothing, "item", setup.Instance.Cols.GetByName("item"), Conditions.EMethod.LIKE, Conditions.EJoinType.AND))
+        conds(1).Params.AddRange({"ん", Nothing, Nothing, Nothing})
+        setup.SaveParam(New Hashtable From {{"db_build", conds.GetParam()}})
+
+        Dim runner = NewRunner(New ExecuteOptions With {.ReportRunnerFilePath = rrrn})
+        Dim shown As FmPrintPreview = Nothing, ids As New List(Of Object), pages As Integer = -1, condRows As Integer = -1
+        Using robot As New DataSourceTests.Robot()
+            robot.On(Of FmFetchDBBuild)(Sub(f)
+                                            condRows = f.TblCond.Content.Records.Count
+                                            f.BtnPreview.PerformClick()
+                                        End Sub)
+            robot.On(Of FmPrintPreview)(Sub(f)
+                                            shown = f
+                                            pages = f.PrintPreview.PageCount
+                                            For i As Integer = 0 To f.DataCompound.DataSource.Size - 1
+                                                ids.Add(f.DataCompound.DataSource.Get(i, "id"))
+                                            Next
+                                            Shot("preview_db.png")
+                                            f.Close()
+                                        End Sub)
+            robot.On(Of FmFetchDBBuild)(Sub(f) f.BtnClose.PerformClick())
+            Assert.Equal(0, runner.Run())
+            Assert.False(robot.TimedOut, String.Join("/", robot.Messages))
+        End Using
+        Assert.Equal(3, condRows)
+        Assert.Equal(New Object() {102, 104}, ids.Select(Function(v) CObj(CInt(v))).ToArray())
+        Assert.Equal(1, pages)
+        Assert.Contains("を含む", runner.Controller.Env.GetRunnerMethod().Instance.Cond)
+        ' The run saved the conditions again beside the .rrrn.
+        Assert.Equal(2, DirectCast(runner.LoadParam()("db_build"), ArrayList).Count)
+    End Sub
+
+    ' Job 17: the WHERE clause from conditions joined by AND and OR.
+    <Fact>
+    Public Sub ConditionsJoinAndOrInWhereClause()
+        Dim runner = NewRunner()
+        SetCols(runner)
+        Dim conds As New Conditions
+        conds.Add(New Conditions.Col(True, Nothing, "qty", runner.Instance.Cols.GetByName("qty"), Conditions.EMethod.BETWEEN, Conditions.EJoinType.AND))
+        conds(0).Params.AddRange({10D, 100D})
+        conds.Add(New Conditions.Col(True, Nothing, "item", runner.Instance.Cols.GetByName("item"), Conditions.EMethod.EQ, Conditions.EJoinType.OR))
+        conds(1).Params.AddRange({"a", Nothing})
+        conds.Add(New Conditions.Col(True, Nothing, "id", runner.Instance.Cols.GetByName("id"), Conditions.EMethod.ISNULL, Conditions.EJoinType.AND))
+        conds.Add(New Conditions.Col(False, Nothing, "id", runner.Instance.Cols.GetByName("id"), Conditions.EMethod.NOTNULL, Conditions.EJoinType.AND))
+        Dim sb As New StringBuilder("where 1 = 1")
+        conds.SetSql(runner, SQLGap.GetInstance(Query.EDBType.POSTGRES), sb)
+        Dim sql As String = System.Text.RegularExpressions.Regex.Replace(sb.ToString(), "\s+", " ")
+        Assert.Equal("where 1 = 1 and ""PRIMARY__"".""qty"" between 10 and 100 and ( ""PRIMARY__"".""item"" = 'a' or ""PRIMARY__"".""id"" is null ) ", sql)
+    End Sub
+
+    ' Job 18: typed rows: several added at once through FmRecordCount, one copied, one removed.
+    <Fact>
+    Public Sub EditRowsAddCopyRemoveAndPreview()
+        Dim setup = NewRunner()
+        setup.Instance.DataSrcType = Runner.EDataSrcType.EDIT
+        SetCols(setup)
+        setup.Instance.ReportDesc = ReportDesc("typed", ".id", ".item", ".qty")
+        Dim rrrn As String = Path.Combine(_Dir, "edit.rrrn")
+        setup.Save(rrrn)
+        Dim runner = NewRunner(New ExecuteOptions With {.ReportRunnerFilePath = rrrn})
+        Dim size As Integer = -1
+        Using robot As New DataSourceTests.Robot()
+            robot.On(Of FmFetchEdit)(Sub(f)
+                                         f.GetType().GetMethod("BtnAddRecord_MouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f,
+                                             {f.BtnAddRecord, New MouseEventArgs(MouseButtons.Left, 1, 60, 5, 0)})
+                                         f.BtnAddRecord.PerformClick()
+                                     End Sub)
+            robot.On(Of FmRecordCount)(Sub(f)
+                                           f.NumRecordCount.Value = 3
+                                           f.BtnOK.PerformClick()
+                                       End Sub)
+            robot.On(Of FmFetchEdit)(Sub(f)
+                                         Dim recs = f.TblData.Content.Records
+                                         For i As Integer = 0 To 2
+                                             recs(i).Fields("id").Value = CStr(i + 1)
+                                             recs(i).Fields("item").Value = "品" & i
+                                             recs(i).Fields("qty").Value = CStr((i + 1) * 10)
+                                         Next
+                                         recs(1).Fields("item").Focus()
+                                         f.TblData.CopyRecord()
+                                         recs(0).Fields("item").Focus()
+                                         f.TblData.RemoveRecord()
+                                         f.BtnPreview.PerformClick()
+                                     End Sub)
+            robot.On(Of FmPrintPreview)(Sub(f)
+                                            size = f.DataCompound.DataSource.Size
+                                            f.Close()
+                                        End Sub)
+            robot.On(Of FmFetchEdit)(Sub(f) f.BtnClose.PerformClick())
+            Assert.Equal(0, runner.Run())
+            Assert.False(robot.TimedOut, String.Join("/", robot.Messages))
+        End Using
+        Assert.Equal(3, size)
+        Dim data As ArrayList = runner.LoadParam()("edit")("data")
+        Assert.Equal({"2", "2", "3"}, data.Cast(Of ArrayList)().Select(Function(r) CStr(r(0))).ToArray())
+    End Sub
+
+    ' Jobs 21, 23, 25: console -pdf with a saved .rrrn and a params file; the runner method in a text.
+    <Fact>
+    Public Sub ConsolePdfWithParamsFile()
+        Dim rrrn = CsvReport(Csv("a.csv", "1,x,5"), "#{runner.format} #{runner.file_name}")
+        Dim params As String = Path.Combine(_Dir, "p.json")
+        teltarix.common.Json.MJson.WriteTree(New Hashtable From {{"file", New Hashtable From {
+            {"path", Csv("b.csv", "7,apple,250", "8,pear,12")}, {"sheet_name", Nothing}, {"pos_col", 0}, {"pos_row", 0}}}}, params, False, True)
+        Dim pdf As String = Path.Combine(_Dir, "out.pdf")
+        Assert.Equal(0, Main(rrrn, params, "-pdf", pdf))
+        Dim text = PdfText(pdf)
+        Assert.StartsWith("%PDF", text)
+        Assert.Contains("apple", text)
+        Assert.Contains("250", text)
+        Assert.Contains("pdf b.csv", text)
+        Assert.DoesNotContain("(x)", text)
+    End Sub
+
+    ' Jobs 22, 23: console -excel writes the values into cells.
+    <Fact>
+    Public Sub ConsoleExcelWritesCells()
+        Dim rrrn = CsvReport(Csv("a.csv", "7,apple,250", "8,pear,12"), "#{runner.format}")
+        Dim xlsx As String = Path.Combine(_Dir, "out")
+        Assert.Equal(0, Main(rrrn, "-excel", xlsx))
+        Dim cells As New List(Of String)
+        Using fs As New FileStream(xlsx & ".xlsx", FileMode.Open, FileAccess.Read)
+            Dim sheet = New NPOI.XSSF.UserModel.XSSFWorkbook(fs).GetSheetAt(0)
+            For r As Integer = 0 To sheet.LastRowNum
+                If sheet.GetRow(r) Is Nothing Then Continue For
+                For Each c In sheet.GetRow(r).Cells
+                    cells.Add(c.ToString())
+                Next
+            Next
+        End Using
+        Assert.Contains("excel", cells)
+        Assert.Contains("pear", cells)
+        Assert.Contains("250", cells)
+    End Sub
+
+    ' Job 23: a report with no data returns 1, a broken .rrrn returns 4.
+    <Fact>
+    Public Sub ConsoleNoDataAndBrokenReport()
+        Dim rrrn = CsvReport(Csv("empty.csv"), "t")
+        Assert.Equal(1, Main(rrrn, "-pdf", Path.Combine(_Dir, "none.pdf")))
+        Assert.False(File.Exists(Path.Combine(_Dir, "none.pdf")))
+        Dim broken As String = Path.Combine(_Dir, "broken.rrrn")
+        File.WriteAllText(broken, "{""datasrc_type"": ""file"", ")
+        Assert.Equal(4, Main(broken, "-excel", Path.Combine(_Dir, "x.xlsx")))
+    End Sub
+
+    ' Job 25: an extension assembly in the ext folder adds a method and an operator used in expressions.
+    <Fact>
+    Public Sub ExtensionMethodAndOperatorInExpressions()
+        Dim ext As String = Path.Combine(_Dir, "ext")
+        Directory.CreateDirectory(ext)
+        File.Copy(Path.Combine(TestUtil.AppDir(), "ExtSample.dll"), Path.Combine(ext, "ExtSample.dll"))
+        File.WriteAllText(Path.Combine(ext, "sample.json"),
+            "{""method"": [{""key"": ""greet"", ""class"": ""ExtSample.GreetMethod""}], ""operator"": [{""key"": ""twice"", ""class"": ""ExtSample.TwiceOperator""}]}")
+        Dim rrrn = CsvReport(Csv("a.csv", "7,apple,250"), "#{greet.World} #{(twice .item)}")
+        Dim pdf As String = Path.Combine(_Dir, "ext.pdf")
+        Assert.Equal(0, Main(rrrn, "-ext", ext, "-pdf", pdf))
+        Assert.Contains("Hello, World appleapple", PdfText(pdf))
+    End Sub
+
+    ' Job 20: printing without the dialog goes to the default printer (CUPS-PDF on the test machine).
+    <Fact>
+    Public Sub PrintNoDialogGoesToPrinter()
+        Dim printer = New System.Drawing.Printing.PrinterSettings()
+        Assert.True(printer.IsValid, "no default printer (install CUPS with printer-driver-cups-pdf, see README)")
+        Dim outDir As String = Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.UserProfile), "PDF")
+        Dim before As Integer = If(Directory.Exists(outDir), Directory.GetFiles(outDir).Length, 0)
+        Dim rrrn = CsvReport(Csv("a.csv", "7,apple,250"), "#{runner.format}")
+        Assert.Equal(0, Main(rrrn, "-print-nodialog"))
+        Dim sw = Stopwatch.StartNew()
+        While sw.ElapsedMilliseconds < 20000 AndAlso (Not Directory.Exists(outDir) OrElse Directory.GetFiles(outDir).Length = before)
+            Threading.Thread.Sleep(200)
+        End While
+        Assert.True(Directory.GetFiles(outDir).Length > before, "the printer wrote no file into " & outDir)
+    End Sub
+
+    ' Job 24: the data table ticks rows into a FilterDataSource and exports them.
+    <Fact>
+    Public Sub DataTableFiltersTickedRows()
+        Dim runner = NewRunner()
+        SetCols(runner)
+        Dim dt As New DataTable
+        dt.Columns.Add("id", GetType(Integer)) : dt.Columns.Add("item") : dt.Columns.Add("qty", GetType(Integer))
+        dt.Rows.Add(1, "a", 10) : dt.Rows.Add(2, "b", 20) : dt.Rows.Add(3, "c", 30)
+        Dim baseDc As New DataCompound(New jp.co.teltarix.report.data.ReportDataSource(dt), New ArrayList)
+        Dim fm As New FmDataTable(runner, baseDc, New DataCompound(New FilterDataSource(baseDc.DataSource, New List(Of Integer) From {0, 2}), baseDc.GlobalScope))
+        Using robot As New DataSourceTests.Robot()
+            robot.On(Of FmDataTable)(Sub(f)
+                                         f.TblData.Content.Records(0).Fields("_chk_select").Value = False
+                                         f.BtnOK.PerformClick()
+                                     End Sub)
+            fm.ShowDialog()
+        End Using
+        Dim ds = DirectCast(fm.Result.DataCompound.DataSource, FilterDataSource)
+        Assert.Equal({2}, ds.Indexes.ToArray())
+        Assert.Equal("c", ds.Get(0, "item"))
+    End Sub
+
+    Private Shared Sub Shot(name As String)
+        Try
+            Application.DoEvents()
+            Dim p = Process.Start(New ProcessStartInfo("import", "-window root " & Path.Combine(Path.GetTempPath(), name)) With {.UseShellExecute = False})
+            p.WaitForExit(10000)
+        Catch ex As Exception
+        End Try
+    End Sub
+
+End Class
