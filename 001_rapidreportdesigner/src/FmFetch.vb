@@ -25,6 +25,20 @@ Public Class FmFetch
         Me.Text = runner.GetTitle()
     End Sub
 
+    ''' <summary>
+    ''' 実行ボタンを下端に並べ直す。派生フォームの InitializeComponent が基底のボタンをもう一度
+    ''' 拡大縮小する（Mono）ため、位置を画面の大きさから決める。
+    ''' </summary>
+    Private Sub FmFetch_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        Dim x As Integer = Me.ClientSize.Width - 12
+        For Each b As Button In New Button() {BtnClose, BtnExcel, BtnPdf, BtnPrint, BtnPreview}
+            x -= b.Width
+            b.Location = New Point(x, Me.ClientSize.Height - 12 - b.Height)
+            x -= 6
+        Next
+        BtnDesign.Location = New Point(12, Me.ClientSize.Height - 12 - BtnDesign.Height)
+    End Sub
+
     '-------------------------------------------------
     ' パラメータの作成
     ' 内容：派生クラスが画面の内容をパラメータに書き込む

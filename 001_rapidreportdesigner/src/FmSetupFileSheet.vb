@@ -36,8 +36,11 @@ Public Class FmSetupFileSheet
             Me.LstSheets.Items.Add(Me._Book.GetSheetName(i))
         Next
         If Me.LstSheets.Items.Count > 0 Then
-            Dim i As Integer = Me.LstSheets.Items.IndexOf(Me._DefaultSheetName)
-            Me.LstSheets.SelectedIndex = Math.Max(i, 0)
+            Dim i As Integer = 0
+            If Me._DefaultSheetName IsNot Nothing Then
+                i = Math.Max(Me.LstSheets.Items.IndexOf(Me._DefaultSheetName), 0)
+            End If
+            Me.LstSheets.SelectedIndex = i
         End If
         Me.LstSheets.Select()
     End Sub

@@ -41,7 +41,8 @@ Public Class UPostal
             Return MyBase.Text.Replace("-", "").Trim
         End Get
         Set(ByVal Value As String)
-            MyBase.Text = Value
+            ' Nothing is written as empty text: Mono's MaskedTextBox throws on a null Text.
+            MyBase.Text = If(Value, "")
         End Set
     End Property
 

@@ -427,7 +427,7 @@ Namespace jp.co.teltarix.report.operator
             Return ret
         End Function
 
-        Private Shared Function _Compare(ByVal a As Object, ByVal b As Object) As Integer
+        Public Shared Function Compare(ByVal a As Object, ByVal b As Object) As Integer
             If a Is Nothing OrElse b Is Nothing Then Return If(a Is Nothing, 0, 1) - If(b Is Nothing, 0, 1)
             Dim na = method.BuiltinMethods.ToNumber(a), nb = method.BuiltinMethods.ToNumber(b)
             If na IsNot Nothing AndAlso nb IsNot Nothing Then Return Decimal.Compare(na, nb)
@@ -469,7 +469,7 @@ Namespace jp.co.teltarix.report.operator
                 Case "&"
                     Return String.Concat(vals.Select(Function(v) If(v Is Nothing, "", v.ToString())))
                 Case "=", "!=", "<", ">", "<=", ">="
-                    Dim c As Integer = _Compare(vals(0), vals(1))
+                    Dim c As Integer = Compare(vals(0), vals(1))
                     Select Case Me.Key
                         Case "=" : Return c = 0
                         Case "!=" : Return c <> 0

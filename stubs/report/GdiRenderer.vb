@@ -78,19 +78,12 @@ Namespace jp.co.teltarix.report.renderer
             End Select
             Return StringAlignment.Near
         End Function
-
-        ''' <summary>Texts are right-aligned by default when they are numbers.</summary>
-        Public Shared Function HAlign(ByVal design As ElementDesign, ByVal value As Object) As StringAlignment
-            If design.Get("halign") Is Nothing AndAlso value IsNot Nothing AndAlso
-                (TypeOf value Is Decimal OrElse TypeOf value Is Integer OrElse TypeOf value Is Double OrElse TypeOf value Is Long) Then
-                Return StringAlignment.Far
-            End If
-            Return HAlign(design)
-        End Function
     End Class
 
-    ''' <summary>(In this namespace, as the program names it unqualified.)</summary>
-    ''' <summary>Draws a field or text element: its box (rect), then its text.</summary>
+    ''' <summary>
+    ''' Draws a field or text element: its box (rect), then its text. (In this namespace, as the
+    ''' program names it with the renderer import only.)
+    ''' </summary>
     Public Class GdiFieldRenderer
         Implements gdi.elementrenderer.IElementRenderer
 
@@ -104,7 +97,7 @@ Namespace jp.co.teltarix.report.renderer
                     sf.Alignment = RenderUtil.HAlign(design)
                     sf.LineAlignment = RenderUtil.VAlign(design)
                     Using b As New SolidBrush(RenderUtil.ParseColor(design.Get("color"), Color.Black))
-                        env.Graphics.DrawString(text, font, b, r, sf)
+                        env.Graphics.DrawString(text, font, b, RectangleF.Inflate(r, -1.5F, 0), sf)
                     End Using
                 End Using
             End Using
@@ -223,6 +216,9 @@ Namespace jp.co.teltarix.report.renderer.gdi
             Me.Setting = setting
             Dim paper = pages.Report.Design.PaperDesign
             Me.PrintDocument.DefaultPageSettings.Landscape = paper.Landscape
+            ' Paper sizes are in hundredths of an inch, portrait.
+            Me.PrintDocument.DefaultPageSettings.PaperSize = New PaperSize("report",
+                CInt(ReportUtil.ToPoint(paper.Size.Width, paper.ScaleUnit) / 72 * 100), CInt(ReportUtil.ToPoint(paper.Size.Height, paper.ScaleUnit) / 72 * 100))
             AddHandler Me.PrintDocument.BeginPrint, Sub(s, e) Me._Next = 0
             AddHandler Me.PrintDocument.PrintPage, AddressOf Me._PrintPage
         End Sub

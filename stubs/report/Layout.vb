@@ -59,7 +59,23 @@ Namespace jp.co.teltarix.report
             Dim f As New Frame With {.Group = g, .Container = container, .ContainerScope = scope,
                                      .SegTop = Me._Y, .Bottom = bottom, .Left = Me._Area.Left, .Right = Me._Area.Right}
             Me._Frames.Add(f)
-            If g.Detail Then
+            Me._Sort(g, scope)
+            Dim keys As ArrayList = TryCast(g.Desc("keys"), ArrayList)
+            If Not g.Detail AndAlso keys IsNot Nothing AndAlso keys.Count > 0 Then
+                ' Break keys: the contents once for each run of records with the same key values.
+                Dim st As Integer = scope.DataFrom
+                While st < scope.DataTo
+                    Dim en As Integer = st + 1
+                    While en < scope.DataTo AndAlso Me._SameKeys(keys, st, en)
+                        en += 1
+                    End While
+                    If st > scope.DataFrom AndAlso g.PageBreak Then Me._BreakPage()
+                    For Each c As ContentDesign In g.ContentDesigns
+                        Me._LayoutContent(c, New Scope(st, en), f)
+                    Next
+                    st = en
+                End While
+            ElseIf g.Detail Then
                 For i As Integer = scope.DataFrom To scope.DataTo - 1
                     If i > scope.DataFrom AndAlso (g.PageBreak OrElse (g.MaxCount > 0 AndAlso f.RecordsOnPage >= g.MaxCount)) Then
                         Me._BreakPage()
@@ -97,6 +113,33 @@ Namespace jp.co.teltarix.report
             End If
         End Sub
 
+        Private Function _SameKeys(ByVal keys As ArrayList, ByVal a As Integer, ByVal b As Integer) As Boolean
+            For Each k As Object In keys
+                Dim key As String = CStr(k).Trim().TrimStart("^"c).Trim()
+                If [operator].BuiltinOperators.Compare(Me._Report.DataSource.Get(a, key), Me._Report.DataSource.Get(b, key)) <> 0 Then Return False
+            Next
+            Return True
+        End Function
+
+        ''' <summary>sort_keys: the group's records in key order ("^key" descending).</summary>
+        Private Sub _Sort(ByVal g As GroupDesign, ByVal scope As Scope)
+            Dim keys As ArrayList = TryCast(g.Desc("sort_keys"), ArrayList)
+            Dim ds As OrderedDataSource = TryCast(Me._Report.DataSource, OrderedDataSource)
+            If keys Is Nothing OrElse keys.Count = 0 OrElse ds Is Nothing OrElse scope.DataTo - scope.DataFrom < 2 Then Return
+            Dim idx As List(Of Integer) = Enumerable.Range(scope.DataFrom, scope.DataTo - scope.DataFrom).ToList()
+            idx.Sort(Function(a As Integer, b As Integer) As Integer
+                         For Each k As Object In keys
+                             Dim key As String = CStr(k).Trim()
+                             Dim desc As Boolean = key.StartsWith("^")
+                             If desc Then key = key.Substring(1).Trim()
+                             Dim c As Integer = [operator].BuiltinOperators.Compare(ds.Get(a, key), ds.Get(b, key))
+                             If c <> 0 Then Return If(desc, -c, c)
+                         Next
+                         Return a.CompareTo(b)
+                     End Function)
+            ds.Reorder(scope.DataFrom, idx)
+        End Sub
+
         ''' <summary>Places a sub-group holder's own elements over the band it took on this page.</summary>
         Private Sub _CloseSegment(ByVal f As Frame)
             If f.Container Is Nothing Then Return
@@ -132,8 +175,14 @@ Namespace jp.co.teltarix.report
         Private Sub _Place(ByVal c As ContentDesign, ByVal scope As Scope, ByVal region As Region)
             Dim preMap = Me._Report.Design.Setting.ElementPreprocessorMap
             For Each e As ElementDesign In c.GetElementDesigns()
-                ' An element with visible false is left out of the output.
-                If TypeOf e.Get("visible") Is Boolean AndAlso Not CBool(e.Get("visible")) Then Continue For
+                ' "visible" (a display condition: an expression or true/false) false leaves the element out.
+                Dim vis As Object = e.Get("visible")
+                If TypeOf vis Is String AndAlso CStr(vis).Trim() <> "" Then
+                    vis = (New Evaluator(Me._Report, scope, Me._Page.Index, -1)).Eval(CStr(vis))
+                    If vis Is Nothing OrElse (TypeOf vis Is String AndAlso (CStr(vis) = "" OrElse CStr(vis).ToLower() = "false")) Then vis = False
+                    If TypeOf vis Is Decimal Then vis = CDec(vis) <> 0
+                End If
+                If TypeOf vis Is Boolean AndAlso Not CBool(vis) Then Continue For
                 Dim type As String = e.Get("type")
                 Dim descs As New List(Of Hashtable)
                 If type IsNot Nothing AndAlso preMap.ContainsKey(type) Then
@@ -153,6 +202,33 @@ Namespace jp.co.teltarix.report
                 Next
             Next
         End Sub
+    End Class
+
+    ''' <summary>A data source seen through an order of its records (sort_keys reorder it).</summary>
+    Public Class OrderedDataSource
+        Implements data.IReportDataSource
+
+        Public BaseDataSource As data.IReportDataSource
+        Private _Order As Integer()
+
+        Public Sub New(ByVal baseDataSource As data.IReportDataSource)
+            Me.BaseDataSource = baseDataSource
+            Me._Order = Enumerable.Range(0, If(baseDataSource Is Nothing, 0, baseDataSource.Size())).ToArray()
+        End Sub
+
+        ''' <summary>Positions from.. take the records now at the given positions, in that order.</summary>
+        Public Sub Reorder(ByVal from As Integer, ByVal positions As List(Of Integer))
+            Dim recs = positions.Select(Function(p) Me._Order(p)).ToArray()
+            recs.CopyTo(Me._Order, from)
+        End Sub
+
+        Public Function [Get](ByVal i As Integer, ByVal key As String) As Object Implements data.IReportDataSource.Get
+            Return Me.BaseDataSource.Get(Me._Order(i), key)
+        End Function
+
+        Public Function Size() As Integer Implements data.IReportDataSource.Size
+            Return Me._Order.Length
+        End Function
     End Class
 
 End Namespace

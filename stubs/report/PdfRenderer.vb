@@ -61,21 +61,32 @@ Namespace jp.co.teltarix.report.renderer.pdf
                 If halign = StringAlignment.Center Then x = r.X + (r.Width - w) / 2
                 If halign = StringAlignment.Far Then x = r.Right - w - 1
                 Dim baseline As Single = top + lineH * i + size * 0.95F
-                Dim ascii As Boolean = line.All(Function(ch) AscW(ch) >= 32 AndAlso AscW(ch) < 127)
-                Dim str As String
-                Dim font As String
-                If ascii Then
-                    font = If(bold, "/F3", "/F1")
-                    str = "(" & line.Replace("\", "\\").Replace("(", "\(").Replace(")", "\)") & ")"
-                Else
-                    font = "/F2"
-                    Dim sb As New StringBuilder("<")
-                    For Each b As Byte In Encoding.BigEndianUnicode.GetBytes(line)
-                        sb.Append(b.ToString("X2"))
-                    Next
-                    str = sb.Append(">").ToString()
-                End If
-                Me.Content.AppendLine("BT " & _Rgb(c) & " rg " & font & " " & N(size) & " Tf " & N(x) & " " & N(Me.PageHeight - baseline) & " Td " & str & " Tj ET")
+                ' ASCII runs in Helvetica, other runs in the Japanese CID font (UTF-16 hex).
+                Dim runStart As Integer = 0
+                While runStart < line.Length
+                    Dim ascii As Boolean = AscW(line(runStart)) >= 32 AndAlso AscW(line(runStart)) < 127
+                    Dim runEnd As Integer = runStart
+                    While runEnd < line.Length AndAlso (AscW(line(runEnd)) >= 32 AndAlso AscW(line(runEnd)) < 127) = ascii
+                        runEnd += 1
+                    End While
+                    Dim run As String = line.Substring(runStart, runEnd - runStart)
+                    Dim str As String
+                    Dim font As String
+                    If ascii Then
+                        font = If(bold, "/F3", "/F1")
+                        str = "(" & run.Replace("\", "\\").Replace("(", "\(").Replace(")", "\)") & ")"
+                    Else
+                        font = "/F2"
+                        Dim sb As New StringBuilder("<")
+                        For Each b As Byte In Encoding.BigEndianUnicode.GetBytes(run)
+                            sb.Append(b.ToString("X2"))
+                        Next
+                        str = sb.Append(">").ToString()
+                    End If
+                    Me.Content.AppendLine("BT " & _Rgb(c) & " rg " & font & " " & N(size) & " Tf " & N(x) & " " & N(Me.PageHeight - baseline) & " Td " & str & " Tj ET")
+                    x += TextWidth(run, size)
+                    runStart = runEnd
+                End While
             Next
         End Sub
     End Class

@@ -35,6 +35,57 @@ Namespace jp.co.teltarix.report.renderer.gdi
             Me.BackColor = Color.Gray
         End Sub
 
+        Private _VBar As VScrollBar = Nothing
+        Private _HBar As HScrollBar = Nothing
+
+        ''' <summary>The area pages are drawn in: the client area less the scroll bars shown.</summary>
+        Protected Function ViewSize() As Size
+            Dim w As Integer = Me.ClientSize.Width, h As Integer = Me.ClientSize.Height
+            If Me._VBar IsNot Nothing AndAlso Me._VBar.Visible Then w -= Me._VBar.Width
+            If Me._HBar IsNot Nothing AndAlso Me._HBar.Visible Then h -= Me._HBar.Height
+            Return New Size(Math.Max(1, w), Math.Max(1, h))
+        End Function
+
+        ''' <summary>Scroll bars appear once pages are set (a subclass that draws by itself gets none).</summary>
+        Private Sub _UpdateBars()
+            If Me._Pages Is Nothing Then Return
+            If Me._VBar Is Nothing Then
+                Me._VBar = New VScrollBar With {.Dock = DockStyle.Right, .Visible = False}
+                Me._HBar = New HScrollBar With {.Dock = DockStyle.Bottom, .Visible = False}
+                AddHandler Me._VBar.Scroll, Sub(sender, e)
+                                                Me.ScrollY = e.NewValue
+                                                Me.Invalidate()
+                                            End Sub
+                AddHandler Me._HBar.Scroll, Sub(sender, e)
+                                                Me.ScrollX = e.NewValue
+                                                Me.Invalidate()
+                                            End Sub
+                Me.Controls.Add(Me._VBar)
+                Me.Controls.Add(Me._HBar)
+            End If
+            Dim size As SizeF = Me.GetPaperPointSize()
+            Dim z As Single = Me.Zoom
+            Dim cw As Integer = CInt(size.Width * z + PageMargin * 2), ch As Integer = CInt(size.Height * z + PageMargin * 2)
+            Me._VBar.Visible = ch > Me.ClientSize.Height
+            Me._HBar.Visible = cw > Me.ViewSize().Width
+            Dim view As Size = Me.ViewSize()
+            Me.ScrollX = Math.Max(0, Math.Min(Me.ScrollX, cw - view.Width))
+            Me.ScrollY = Math.Max(0, Math.Min(Me.ScrollY, ch - view.Height))
+            Me._VBar.Maximum = ch
+            Me._VBar.LargeChange = Math.Max(1, view.Height)
+            Me._VBar.SmallChange = 20
+            Me._VBar.Value = CInt(Me.ScrollY)
+            Me._HBar.Maximum = cw
+            Me._HBar.LargeChange = Math.Max(1, view.Width)
+            Me._HBar.SmallChange = 20
+            Me._HBar.Value = CInt(Me.ScrollX)
+        End Sub
+
+        Protected Overrides Sub OnResize(ByVal e As EventArgs)
+            MyBase.OnResize(e)
+            Me._UpdateBars()
+        End Sub
+
         Public Sub SetUp(ByVal pages As ReportPages, ByVal setting As GdiRendererSetting, ByVal background As Printer.PreviewBackgroundSettingClass)
             If setting IsNot Nothing Then Me.Setting = setting
             Me.BackgroundSetting = background
@@ -51,6 +102,7 @@ Namespace jp.co.teltarix.report.renderer.gdi
                 Me._PageIndex = 0
                 Me.ScrollX = 0
                 Me.ScrollY = 0
+                Me._UpdateBars()
                 RaiseEvent PagesChanged(Me, EventArgs.Empty)
                 RaiseEvent PageChanged(Me, EventArgs.Empty)
                 Me.Invalidate()
@@ -75,6 +127,7 @@ Namespace jp.co.teltarix.report.renderer.gdi
                 If value <> Me._PageIndex Then
                     Me._PageIndex = value
                     Me.ScrollY = 0
+                    Me._UpdateBars()
                     RaiseEvent PageChanged(Me, EventArgs.Empty)
                     Me.Invalidate()
                 End If
@@ -98,7 +151,8 @@ Namespace jp.co.teltarix.report.renderer.gdi
             Get
                 Dim size As SizeF = Me.GetPaperPointSize()
                 If size.Width <= 0 OrElse size.Height <= 0 Then Return Me._Zoom
-                Dim fw As Single = (Me.ClientSize.Width - PageMargin * 2) / size.Width
+                Dim bar As Integer = If(Me._VBar IsNot Nothing, SystemInformation.VerticalScrollBarWidth, 0)
+                Dim fw As Single = (Me.ClientSize.Width - bar - PageMargin * 2) / size.Width
                 Dim fh As Single = (Me.ClientSize.Height - PageMargin * 2) / size.Height
                 If Me._AutoZoomFit Then Return Math.Max(0.05F, Math.Min(fw, fh))
                 If Me._AutoZoomFitWidth Then Return Math.Max(0.05F, fw)
@@ -137,6 +191,7 @@ Namespace jp.co.teltarix.report.renderer.gdi
         Protected Overridable Sub OnZoomChanged()
             Me.ScrollX = 0
             Me.ScrollY = 0
+            Me._UpdateBars()
             Me.Invalidate()
             Me.RaiseZoomChanged()
         End Sub
@@ -157,15 +212,17 @@ Namespace jp.co.teltarix.report.renderer.gdi
         Protected Function GetPageOrigin() As PointF
             Dim size As SizeF = Me.GetPaperPointSize()
             Dim z As Single = Me.Zoom
-            Dim x As Single = Math.Max(PageMargin, (Me.ClientSize.Width - size.Width * z) / 2)
+            Dim x As Single = Math.Max(PageMargin, (Me.ViewSize().Width - size.Width * z) / 2)
             Return New PointF(x - Me.ScrollX, PageMargin - Me.ScrollY)
         End Function
 
         Public Sub ScrollBy(ByVal dx As Single, ByVal dy As Single)
             Dim size As SizeF = Me.GetPaperPointSize()
             Dim z As Single = Me.Zoom
-            Me.ScrollX = Math.Max(0, Math.Min(Me.ScrollX + dx, size.Width * z + PageMargin * 2 - Me.ClientSize.Width))
-            Me.ScrollY = Math.Max(0, Math.Min(Me.ScrollY + dy, size.Height * z + PageMargin * 2 - Me.ClientSize.Height))
+            Dim view As Size = Me.ViewSize()
+            Me.ScrollX = Math.Max(0, Math.Min(Me.ScrollX + dx, size.Width * z + PageMargin * 2 - view.Width))
+            Me.ScrollY = Math.Max(0, Math.Min(Me.ScrollY + dy, size.Height * z + PageMargin * 2 - view.Height))
+            Me._UpdateBars()
             Me.Invalidate()
         End Sub
 
@@ -418,13 +475,14 @@ Namespace jp.co.teltarix.report.renderer.gdi
                 Dim after = hits.Where(Function(i) i > cur).ToList()
                 target = If(after.Count > 0, after.First(), hits.First())
             End If
-            If hits.Contains(cur) AndAlso Me._FirstSearch Then target = cur
-            Me._FirstSearch = False
+            ' A new text first shows its hits on the current page, if it has any.
+            If hits.Contains(cur) AndAlso text <> Me._LastText Then target = cur
+            Me._LastText = text
             Me.PrintPreview.PageIndex = target
             Return True
         End Function
 
-        Private _FirstSearch As Boolean = True
+        Private _LastText As String = Nothing
 
         Public Overrides Sub UpdateView()
         End Sub
@@ -599,13 +657,33 @@ Namespace jp.co.teltarix.report.renderer.gdi
             If Me._PrintPreview Is Nothing Then Return
             Me._Updating = True
             Me.Maximum = Math.Max(0, Me._PrintPreview.PageCount - 1)
-            Me.Value = Math.Max(0, Math.Min(Me._PrintPreview.PageIndex, Me.Maximum))
+            MyBase.Value = Math.Max(0, Math.Min(Me._PrintPreview.PageIndex, Me.Maximum))
             Me._Updating = False
         End Sub
 
+        ''' <summary>(Mono's TrackBar raises no ValueChanged when Value is set in code.)</summary>
+        Public Shadows Property Value As Integer
+            Get
+                Return MyBase.Value
+            End Get
+            Set(ByVal value As Integer)
+                MyBase.Value = value
+                Me._Follow()
+            End Set
+        End Property
+
         Protected Overrides Sub OnValueChanged(ByVal e As EventArgs)
             MyBase.OnValueChanged(e)
-            If Not Me._Updating AndAlso Me._PrintPreview IsNot Nothing Then Me._PrintPreview.PageIndex = Me.Value
+            Me._Follow()
+        End Sub
+
+        Protected Overrides Sub OnScroll(ByVal e As EventArgs)
+            MyBase.OnScroll(e)
+            Me._Follow()
+        End Sub
+
+        Private Sub _Follow()
+            If Not Me._Updating AndAlso Me._PrintPreview IsNot Nothing Then Me._PrintPreview.PageIndex = MyBase.Value
         End Sub
     End Class
 

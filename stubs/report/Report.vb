@@ -93,7 +93,7 @@ Namespace jp.co.teltarix.report
         End Sub
 
         Public Sub Fill(ByVal dataSource As IReportDataSource)
-            Me.DataSource = dataSource
+            Me.DataSource = New OrderedDataSource(dataSource)
             Me.Pages = (New Layouter(Me)).Run()
             ' Values are taken once every page is known, so totals of pages are right.
             For Each page As ReportPage In Me.Pages

@@ -108,6 +108,15 @@ Public Class TestForm
     End Sub
 
     ''' <summary>Shows the form with the given controls stacked, so UForm's load runs.</summary>
+    ''' <summary>Runs the message loop for the given time (timers, queued closes).</summary>
+    Public Shared Sub Pump(ms As Integer)
+        Dim sw = Stopwatch.StartNew
+        Do While sw.ElapsedMilliseconds < ms
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+    End Sub
+
     Public Shared Function Open(ParamArray controls() As Control) As TestForm
         MFramework.InitializeFramework()
         Dim f As New TestForm With {.Width = 640, .Height = 480, .StartPosition = FormStartPosition.Manual}

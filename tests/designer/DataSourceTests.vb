@@ -25,9 +25,13 @@ Public Class DataSourceTests
         Public ReadOnly Errors As New List(Of String)
         Public TimedOut As Boolean = False
 
-        ''' <summary>Every step ran, without an exception, before the time limit.</summary>
-        Public Sub AssertDone()
+        ''' <summary>
+        ''' Every step ran, without an exception, before the time limit; with noMessages, no message
+        ''' box came up either.
+        ''' </summary>
+        Public Sub AssertDone(Optional noMessages As Boolean = True)
             Assert.Empty(Errors)
+            If noMessages Then Assert.Empty(Messages)
             Assert.False(TimedOut, "timed out; messages: " & String.Join(" / ", Messages))
             Assert.Equal(0, _Steps.Count)
         End Sub
@@ -116,6 +120,11 @@ Public Class DataSourceTests
     <Fact>
     Public Sub PostgresQueryBuilderJoinAndOrderReachesDesign()
         Dim runner = NewRunner()
+        ' A saved query that no longer fits the schema is reported and replaced by a new one.
+        Dim saved As New Query(Query.EDBType.POSTGRES) With {.TableName = "orders"}
+        saved.ColNames.Add("gone")
+        runner.Instance.DataSrcDB.Query = saved
+        Dim invalid As String = Nothing
         Using robot As New Robot()
             robot.On(Of FmSetupDBSelect)(Sub(f)
                                               C(Of ComboBox)(f, "CmbConStringOdbc").Text = Odbc("TEST_PG_ODBC")
@@ -125,6 +134,10 @@ Public Class DataSourceTests
                                                    C(Of RadioButton)(f, "RadPostgres").Checked = True
                                                    Click(f, "BtnSelect")
                                                End Sub)
+            robot.On(Of FmQueryBuilderInvalid)(Sub(f)
+                                                    invalid = C(Of TextBox)(f, "TxtErrors").Text
+                                                    Click(f, "BtnNewQuery")
+                                                End Sub)
             robot.On(Of FmQueryBuilderTable)(Sub(f) CallPrivate(f, "TblTableName_FieldButtonClick",
                 FindRecord(C(Of UTable)(f, "TblTableName"), "table_name", "orders").Fields("btn_select")))
             robot.On(Of FmQueryBuilderCols)(Sub(f) Click(f, "BtnOk"))
@@ -159,8 +172,9 @@ Public Class DataSourceTests
             Call New SetupDB(runner).Run()
             robot.AssertDone()
         End Using
+        Assert.Equal("列 orders.gone が見つかりません。", invalid.Trim())
         Assert.Equal(Runner.EStep.DESIGN, runner.Step)
-        Assert.Equal("id,customer_id,item,qty,price,order_date,c_id,c_name,c_city", ColNames(runner))
+        Assert.Equal("id,customer_id,item,qty,price,order_date,c_name,c_city", ColNames(runner))
         Dim src = runner.Instance.DataSrcDB
         Dim sql = src.Query.CreateQuery(runner, src.GetDataProvider(), Nothing)
         Assert.Contains("inner join ""customers"" ""c"" on ""PRIMARY__"".""customer_id"" = ""c"".""id""", sql)
@@ -169,16 +183,22 @@ Public Class DataSourceTests
         Assert.Equal(250, CInt(dt.Rows(0)("qty")))
     End Sub
 
-    ' Jobs 5, 7, 8: MariaDB through ODBC, a typed query; its columns get a caption.
+    ' Jobs 5, 7, 8: MariaDB through ODBC with the string builder, a typed query; a column gets a caption.
     <Fact>
     Public Sub MariaDbTypedQueryReachesDesign()
         Dim runner = NewRunner()
         Const sql As String = "select o.item, c.name, o.order_date from orders o join customers c on c.id = o.customer_id order by o.id"
         Using robot As New Robot()
+            ' The string goes through the builder, which puts the right database in.
             robot.On(Of FmSetupDBSelect)(Sub(f)
-                                              C(Of ComboBox)(f, "CmbConStringOdbc").Text = Odbc("TEST_MY_ODBC")
-                                              Click(f, "BtnQueryEdit")
+                                              C(Of ComboBox)(f, "CmbConStringOdbc").Text = Odbc("TEST_MY_ODBC").Replace("Database=sample", "Database=nosuch")
+                                              Click(f, "BtnConStringOdbc")
                                           End Sub)
+            robot.On(Of FmConStringOdbc)(Sub(f)
+                                              C(Of TextBox)(f, "TxtDatabase").Text = "sample"
+                                              Click(f, "BtnOk")
+                                          End Sub)
+            robot.On(Of FmSetupDBSelect)(Sub(f) Click(f, "BtnQueryEdit"))
             robot.On(Of FmSetupDBQueryEdit)(Sub(f)
                                                  C(Of TextBox)(f, "TxtQuery").Text = sql
                                                  Click(f, "BtnNext")
@@ -213,6 +233,28 @@ Public Class DataSourceTests
         Assert.Equal({"列 orders.gone が見つかりません。", "列 customers.name と、列 orders.customer_id の型が一致していません。"}, q.Validate(schema).ToArray())
     End Sub
 
+    ' Job 6 without a server: the SQL that Query builds for Oracle and SQL Server, and their literals.
+    <Fact>
+    Public Sub OracleAndSqlServerQueryText()
+        Dim q As New Query(Query.EDBType.SQLSERVER) With {.TableName = "orders"}
+        q.ColNames.Add("id")
+        Dim join As New Query.JoinTable() With {.TableName = "customers", .Alias = "c"}
+        join.ColNames.Add("name")
+        join.JoinCols.Add(New Query.JoinCol("id", Nothing, "customer_id"))
+        q.JoinTables.Add(join)
+        q.OrderCols.Add(New Query.OrderCol("c", "name", True))
+        Assert.Equal("select|[PRIMARY__].[id]|,[c].[name] [c_name]|from [orders] [PRIMARY__]|left join [customers] [c] on [PRIMARY__].[customer_id] = [c].[id]|order by|[c].[name] desc|",
+                     q.CreateQuery(Nothing, Nothing, Nothing).Replace(vbCr, "").Replace(vbLf, "|"))
+        q = New Query(q.GetDesc()) With {.DbType = Query.EDBType.ORACLE}
+        Assert.Equal("select|""PRIMARY__"".""id""|,""c"".""name"" ""c_name""|from ""orders"" ""PRIMARY__""|left join ""customers"" ""c"" on ""PRIMARY__"".""customer_id"" = ""c"".""id""|order by|""c"".""name"" desc|",
+                     q.CreateQuery(Nothing, Nothing, Nothing).Replace(vbCr, "").Replace(vbLf, "|"))
+        Dim d As New Date(2024, 4, 1, 13, 5, 0)
+        Assert.Equal("to_date('2024/04/01','yyyy/mm/dd')", SQLGap.GetInstance(Query.EDBType.ORACLE).ToLiteral(Fetch.EType.DATE, d))
+        Assert.Equal("to_date('2024/04/01 13:05:00','yyyy/mm/dd hh24:mi:ss')", New SQLGapOracle().ToDateTimeLiteral(d))
+        Assert.Equal("'2024/04/01'", SQLGap.GetInstance(Query.EDBType.SQLSERVER).ToLiteral(Fetch.EType.DATE, d))
+        Assert.Equal("'O''Brien'", SQLGap.GetInstance(Query.EDBType.SQLSERVER).ToLiteral(Fetch.EType.STRING, "O'Brien"))
+    End Sub
+
     ' Job 5: a wrong connection string is refused with the program's message and setup stays open.
     <Fact>
     Public Sub WrongConnectionStringIsRefused()
@@ -224,7 +266,7 @@ Public Class DataSourceTests
                                           End Sub)
             robot.On(Of FmSetupDBSelect)(Sub(f) Click(f, "BtnBack"))
             Call New SetupDB(runner).Run()
-            robot.AssertDone()
+            robot.AssertDone(False)
             Assert.StartsWith("エラーが発生しました", Assert.Single(robot.Messages))
         End Using
         Assert.Equal(Runner.EStep.SETUP_SELECT, runner.Step)
@@ -266,7 +308,7 @@ Public Class DataSourceTests
                                               Click(f, "BtnBack")
                                           End Sub)
             Call New SetupDB(runner).Run()
-            robot.AssertDone()
+            robot.AssertDone(False)
             Assert.Equal({"パスワードが一致しません", "パスワードが正しくありません"}, robot.Messages.ToArray())
         End Using
         Assert.Equal(Runner.EStep.SETUP_SELECT, runner.Step)
@@ -354,7 +396,7 @@ Public Class DataSourceTests
                                              Click(f, "BtnNext")
                                          End Sub)
             Call New SetupEdit(runner).Run()
-            robot.AssertDone()
+            robot.AssertDone(False)
             Assert.Equal({"列が入力されていません"}, robot.Messages.ToArray())
         End Using
         Assert.Equal(Runner.EStep.DESIGN, runner.Step)

@@ -326,8 +326,18 @@ Public Class DesignerCanvasTests
 
     <Fact>
     Public Sub ElementsEditedAsTextInNotepadAreCommitted()
-        Dim root = IO.Path.GetFullPath(IO.Path.Combine(AppDir(), "..", "..", "..", ".."))
-        System.Environment.SetEnvironmentVariable("PATH", IO.Path.Combine(root, "stubs", "notepad") & IO.Path.PathSeparator & System.Environment.GetEnvironmentVariable("PATH"))
+        ' The Notepad stand-in (stubs/notepad) is looked for above the test's folder or the
+        ' current one, and put on the PATH.
+        For Each start In {AppDir(), IO.Directory.GetCurrentDirectory()}
+            Dim dir = New IO.DirectoryInfo(start)
+            While dir IsNot Nothing AndAlso Not IO.File.Exists(IO.Path.Combine(dir.FullName, "stubs", "notepad", "notepad"))
+                dir = dir.Parent
+            End While
+            If dir IsNot Nothing Then
+                System.Environment.SetEnvironmentVariable("PATH", IO.Path.Combine(dir.FullName, "stubs", "notepad") & IO.Path.PathSeparator & System.Environment.GetEnvironmentVariable("PATH"))
+                Exit For
+            End If
+        Next
         Dim fm = Open(NewRunner(REPORT))
         Try
             Dim c = fm.Controller

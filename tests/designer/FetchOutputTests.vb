@@ -62,7 +62,7 @@ Public Class FetchOutputTests
     ''' <summary>Saves a .rrrn reading a CSV, and returns its path.</summary>
     Private Function CsvReport(csvPath As String, title As String) As String
         Dim runner = NewRunner()
-        runner.Instance.DataSrcType = Runner.EDataSrcType.FILE
+        runner.Instance.DataSrcType = rapidreport.designer.Runner.EDataSrcType.FILE
         runner.Instance.DataSrcFile.Path = csvPath
         SetCols(runner)
         runner.Instance.ReportDesc = ReportDesc(title, ".id", ".item", ".qty")
@@ -71,8 +71,11 @@ Public Class FetchOutputTests
         Return p
     End Function
 
+    ' Runs the program's start with a command line; any window that opens is closed.
     Private Shared Function Main(ParamArray args() As String) As Integer
-        Return rapidreport.designer.Main.DesignerMain(New ReadOnlyCollection(Of String)(args))
+        Dim ret As Integer = -1
+        TestUtil.WithFormCloser(Sub() ret = rapidreport.designer.Main.DesignerMain(New ReadOnlyCollection(Of String)(args)))
+        Return ret
     End Function
 
     Private Shared Function PdfText(p As String) As String
@@ -87,7 +90,7 @@ Public Class FetchOutputTests
         Dim rrrn As String = Path.Combine(_Dir, "db.rrrn")
         Dim setup = NewRunner()
         With setup.Instance
-            .DataSrcType = Runner.EDataSrcType.DB
+            .DataSrcType = rapidreport.designer.Runner.EDataSrcType.DB
             .DataSrcDB.ConString = con
             .DataSrcDB.Mode = DataSrcDB.EMode.BUILD
             .DataSrcDB.Query = New Query(Query.EDBType.POSTGRES) With {.TableName = "orders"}
@@ -151,11 +154,76 @@ Public Class FetchOutputTests
         Assert.Equal("where 1 = 1 and ""PRIMARY__"".""qty"" between 10 and 100 and ( ""PRIMARY__"".""item"" = 'a' or ""PRIMARY__"".""id"" is null ) ", sql)
     End Sub
 
+    ' Job 17: the query edited before the fetch (FmFetchDBEdit) replaces the saved one.
+    <Fact>
+    Public Sub DbEditedQueryFetch()
+        Dim con As String = System.Environment.GetEnvironmentVariable("TEST_PG_ODBC")
+        Assert.False(String.IsNullOrEmpty(con), "TEST_PG_ODBC is not set (tests/sampledb/start.sh prints it)")
+        Dim setup = NewRunner()
+        With setup.Instance
+            .DataSrcType = rapidreport.designer.Runner.EDataSrcType.DB
+            .DataSrcDB.ConString = con
+            .DataSrcDB.Mode = DataSrcDB.EMode.EDIT
+            .DataSrcDB.QueryString = "select id, item, qty from orders order by id"
+        End With
+        SetCols(setup)
+        setup.Instance.ReportDesc = ReportDesc("q", ".id", ".item", ".qty")
+        Dim rrrn As String = Path.Combine(_Dir, "dbedit.rrrn")
+        setup.Save(rrrn)
+        Dim runner = NewRunner(New ExecuteOptions With {.ReportRunnerFilePath = rrrn})
+        Dim ids As New List(Of Integer), reset As Boolean = False
+        Using robot As New DataSourceTests.Robot()
+            robot.On(Of FmFetchDBEdit)(Sub(f)
+                                           f.TxtQuery.Text = "select id, item, qty from orders where qty > 100 order by id"
+                                           reset = f.BtnReset.Enabled
+                                           f.BtnPreview.PerformClick()
+                                       End Sub)
+            robot.On(Of FmPrintPreview)(Sub(f)
+                                            For i As Integer = 0 To f.DataCompound.DataSource.Size - 1
+                                                ids.Add(CInt(f.DataCompound.DataSource.Get(i, "id")))
+                                            Next
+                                            f.Close()
+                                        End Sub)
+            robot.On(Of FmFetchDBEdit)(Sub(f) f.BtnClose.PerformClick())
+            Assert.Equal(0, runner.Run())
+            Assert.False(robot.TimedOut, String.Join("/", robot.Messages))
+        End Using
+        Assert.True(reset)
+        Assert.Equal({105}, ids.ToArray())
+        Assert.Contains("qty > 100", CStr(runner.LoadParam()("db_edit")("query_string")))
+    End Sub
+
+    ' Job 18: another CSV picked again in FmFetchFile is the one fetched.
+    <Fact>
+    Public Sub FileFetchPicksAnotherCsv()
+        Dim rrrn = CsvReport(Csv("a.csv", "1,x,5"), "f")
+        Dim other = Csv("b.csv", "7,apple,250", "8,pear,12")
+        Dim runner = NewRunner(New ExecuteOptions With {.ReportRunnerFilePath = rrrn})
+        Dim items As New List(Of String)
+        Using robot As New DataSourceTests.Robot()
+            robot.On(Of FmFetchFile)(Sub(f)
+                                         f.GetType().GetMethod("_LoadCsv", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {other})
+                                         f.BtnPreview.PerformClick()
+                                     End Sub)
+            robot.On(Of FmPrintPreview)(Sub(f)
+                                            For i As Integer = 0 To f.DataCompound.DataSource.Size - 1
+                                                items.Add(CStr(f.DataCompound.DataSource.Get(i, "item")))
+                                            Next
+                                            f.Close()
+                                        End Sub)
+            robot.On(Of FmFetchFile)(Sub(f) f.BtnClose.PerformClick())
+            Assert.Equal(0, runner.Run())
+            Assert.False(robot.TimedOut, String.Join("/", robot.Messages))
+        End Using
+        Assert.Equal({"apple", "pear"}, items.ToArray())
+        Assert.Equal(other, CStr(runner.LoadParam()("file")("path")))
+    End Sub
+
     ' Job 18: typed rows: several added at once through FmRecordCount, one copied, one removed.
     <Fact>
     Public Sub EditRowsAddCopyRemoveAndPreview()
         Dim setup = NewRunner()
-        setup.Instance.DataSrcType = Runner.EDataSrcType.EDIT
+        setup.Instance.DataSrcType = rapidreport.designer.Runner.EDataSrcType.EDIT
         SetCols(setup)
         setup.Instance.ReportDesc = ReportDesc("typed", ".id", ".item", ".qty")
         Dim rrrn As String = Path.Combine(_Dir, "edit.rrrn")
@@ -236,10 +304,17 @@ Public Class FetchOutputTests
         Assert.Contains("250", cells)
     End Sub
 
-    ' Job 23: a report with no data returns 1, a broken .rrrn returns 4.
+    ' Job 23: -preview returns 0 when the preview is closed, -print returns 2 when the print dialog
+    ' is cancelled, a report with no data returns 1, a broken .rrrn returns 4.
     <Fact>
-    Public Sub ConsoleNoDataAndBrokenReport()
-        Dim rrrn = CsvReport(Csv("empty.csv"), "t")
+    Public Sub ConsoleReturnCodes()
+        Dim rrrn = CsvReport(Csv("a.csv", "7,apple,250"), "t")
+        Dim seen As New List(Of String)
+        TestUtil.WithFormCloser(Sub() Assert.Equal(0, rapidreport.designer.Main.DesignerMain(New ReadOnlyCollection(Of String)({rrrn, "-preview"}))),
+                                Sub(f) seen.Add(f.GetType().Name))
+        Assert.Contains("FmPrintPreview", seen)
+        Assert.Equal(2, Main(rrrn, "-print"))
+        rrrn = CsvReport(Csv("empty.csv"), "t")
         Assert.Equal(1, Main(rrrn, "-pdf", Path.Combine(_Dir, "none.pdf")))
         Assert.False(File.Exists(Path.Combine(_Dir, "none.pdf")))
         Dim broken As String = Path.Combine(_Dir, "broken.rrrn")
@@ -252,7 +327,8 @@ Public Class FetchOutputTests
     Public Sub ExtensionMethodAndOperatorInExpressions()
         Dim ext As String = Path.Combine(_Dir, "ext")
         Directory.CreateDirectory(ext)
-        File.Copy(Path.Combine(TestUtil.AppDir(), "ExtSample.dll"), Path.Combine(ext, "ExtSample.dll"))
+        ' The test assembly's own folder (not the runner's shadow copy) holds ExtSample.dll.
+        File.Copy(Path.Combine(Path.GetDirectoryName(New Uri(GetType(FetchOutputTests).Assembly.CodeBase).LocalPath), "ExtSample.dll"), Path.Combine(ext, "ExtSample.dll"))
         File.WriteAllText(Path.Combine(ext, "sample.json"),
             "{""method"": [{""key"": ""greet"", ""class"": ""ExtSample.GreetMethod""}], ""operator"": [{""key"": ""twice"", ""class"": ""ExtSample.TwiceOperator""}]}")
         Dim rrrn = CsvReport(Csv("a.csv", "7,apple,250"), "#{greet.World} #{(twice .item)}")

@@ -17,6 +17,7 @@ Public Class PropertyTableTests
         Dim env As New Environment(New Environment.StartupLogClass(), New List(Of Assembly), New List(Of Hashtable), Nothing, Nothing)
         Dim runner As New Runner(New Controller(env), New ExecuteOptions())
         runner.NewInstance()
+        runner.Instance.DataSrcType = Runner.EDataSrcType.EDIT
         runner.Instance.Cols = New Fetch.Cols()
         runner.Instance.Cols.AddCol("name", Fetch.EType.STRING)
         runner.Instance.Cols.AddCol("price", Fetch.EType.NUMBER)

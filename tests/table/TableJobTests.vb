@@ -138,7 +138,8 @@ Public Class TableJobTests
             t.SetVScrollValue(0)
             t.Mouse("wheel", New Point(50, 50), System.Windows.Forms.MouseButtons.None)
             Assert.Equal(60, t.VScrollBar.Value)
-            Assert.Equal(New Rectangle(40, -20, 120, 20), t.RenderCache.FindField(t.F(0, "name")).Rect)
+            Assert.Equal(New Rectangle(40, 20, 120, 20), t.RenderCache.FindField(t.F(3, "name")).Rect)
+            Assert.Null(t.RenderCache.FindField(t.F(2, "name")))
             t.SetVScrollValue(100000)
             Assert.Equal(t.VScrollBar.Maximum - t.VScrollBar.LargeChange + 1, t.VScrollBar.Value)
         End Using

@@ -6,13 +6,13 @@ Namespace SCM
     Public Module MSCM
         ''' <summary>
         ''' Each preset gets its own Options dictionary, so adding options to one schema does not
-        ''' affect another.
+        ''' affect another. Without a length a string takes 50 and an ID 10 (as a table schema's ID).
         ''' </summary>
-        Public Function [String](ByVal length As Integer, Optional ByVal imeMode As System.Windows.Forms.ImeMode = System.Windows.Forms.ImeMode.Disable, Optional ByVal multiLine As Boolean = False, Optional ByVal regex As String = Nothing) As CInputSchema
+        Public Function [String](Optional ByVal length As Integer = 50, Optional ByVal imeMode As System.Windows.Forms.ImeMode = System.Windows.Forms.ImeMode.Disable, Optional ByVal multiLine As Boolean = False, Optional ByVal regex As String = Nothing) As CInputSchema
             Return New CInputSchema With {.ValueType = MEnum.EValueType.STRING, .Length = length, .ImeMode = imeMode, .MultiLine = multiLine, .Regex = regex, .Options = New System.Collections.Generic.Dictionary(Of String, String)}
         End Function
 
-        Public Function Id(ByVal length As Integer, Optional ByVal zeroPadding As Boolean = False) As CInputSchema
+        Public Function Id(Optional ByVal length As Integer = 10, Optional ByVal zeroPadding As Boolean = False) As CInputSchema
             Return New CInputSchema With {.ValueType = MEnum.EValueType.ID, .Length = length, .ZeroPadding = zeroPadding, .Options = New System.Collections.Generic.Dictionary(Of String, String)}
         End Function
 
