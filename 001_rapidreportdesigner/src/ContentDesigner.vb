@@ -206,7 +206,7 @@ Public Class ContentDesigner
     Dim r = Rect()
     Dim size = TryCast(_ContentDesign.Desc("size"), Hashtable)
     If size IsNot Nothing AndAlso size.ContainsKey("initial") AndAlso Not CBool(If(size("rev_initial"), False)) Then
-      Dim tol = 3 / Designer.Scale()
+      Dim tol = 3 / Designer.PixelsPerUnit()
       If Math.Abs(e.Y - r.Bottom) <= tol AndAlso e.X >= r.Left AndAlso e.X <= r.Right Then
         Command = New ContentResizeCommand(Me, e.Pos)
         Designer.ActiveCommand = Command
@@ -351,7 +351,7 @@ Public Class ContentSelectCommand
   Public Sub MouseUp(e As DesignerMouseEventArgs) Implements IContentCommand.MouseUp
     _Current = e.Pos
     Dim b = Band()
-    If b.Width * _Owner.Designer.Scale() < 3 AndAlso b.Height * _Owner.Designer.Scale() < 3 Then
+    If b.Width * _Owner.Designer.PixelsPerUnit() < 3 AndAlso b.Height * _Owner.Designer.PixelsPerUnit() < 3 Then
       Exit Sub
     End If
     Dim sel As New List(Of Hashtable)

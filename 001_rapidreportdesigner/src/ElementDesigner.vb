@@ -40,7 +40,7 @@ Public Class ElementDesigner
   Public Function HitHandle(location As Point) As Integer
     Dim hs = GetHandles()
     For i = 0 To hs.Length - 1
-      If Math.Abs(location.X - hs(i).X) <= UDesigner.HANDLE + 1 AndAlso Math.Abs(location.Y - hs(i).Y) <= UDesigner.HANDLE + 1 Then
+      If Math.Abs(location.X - hs(i).X) <= UDesigner.GRIP + 1 AndAlso Math.Abs(location.Y - hs(i).Y) <= UDesigner.GRIP + 1 Then
         Return i
       End If
     Next
@@ -63,7 +63,7 @@ Public Class ElementDesigner
     End Using
     Dim fill = If(Designer.ElementLock, Brushes.Gray, Brushes.White)
     For Each h In GetHandles()
-      Dim hr = New Rectangle(CInt(h.X) - UDesigner.HANDLE, CInt(h.Y) - UDesigner.HANDLE, UDesigner.HANDLE * 2, UDesigner.HANDLE * 2)
+      Dim hr = New Rectangle(CInt(h.X) - UDesigner.GRIP, CInt(h.Y) - UDesigner.GRIP, UDesigner.GRIP * 2, UDesigner.GRIP * 2)
       g.FillRectangle(fill, hr)
       g.DrawRectangle(Pens.Blue, hr)
     Next
@@ -89,7 +89,7 @@ Public Class ElementDesigner
       Exit Sub
     End If
     Dim r = Rect()
-    Dim tol = 3 / Designer.Scale()
+    Dim tol = 3 / Designer.PixelsPerUnit()
     r.Inflate(tol, tol)
     If r.Contains(e.Pos) Then
       Command = New ElementMoveCommand(ContentDesigner, New List(Of Hashtable) From {ElementDesc}, e)

@@ -51,7 +51,7 @@ Public Class ElementsDesigner
     If Designer.ElementLock OrElse e.Control Then
       Exit Sub
     End If
-    Dim tol = 3 / Designer.Scale()
+    Dim tol = 3 / Designer.PixelsPerUnit()
     For Each d In ElementDescs
       Dim r = ContentDesigner.ElementRect(d)
       r.Inflate(tol, tol)

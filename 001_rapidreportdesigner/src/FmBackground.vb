@@ -92,7 +92,7 @@ Public Class FmBackground
     End Sub
 
     Private Sub Num_ValueChanged(sender As Object, e As EventArgs) Handles NumX.ValueChanged, NumY.ValueChanged, NumScale.ValueChanged, NumAlpha.ValueChanged
-        If _Loading Then
+        If _Loading OrElse Controller Is Nothing Then
             Exit Sub
         End If
         Dim bs = Controller.Env.BackgroundSetting

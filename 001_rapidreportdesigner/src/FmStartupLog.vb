@@ -15,6 +15,7 @@ Public Class FmStartupLog
         Me.TxtError.Text = Me.Env.StartupLog.GetError()
         Me.TxtMessage.Text = Me.Env.StartupLog.GetMessage()
         Me.ChkSkip.Checked = Me.Env.DesignerSetting.SkipStartupLog
+        Me.ActiveControl = Me.BtnClose
     End Sub
 
     ''' <summary>

@@ -37,22 +37,38 @@ Public MustInherit Class ModifyBase
     tree.Load()
   End Sub
 
+  ''' <summary>
+  ''' A change of the whole design (no inner change) leaves the property table empty until the
+  ''' selection after it.
+  ''' </summary>
   Public Sub CommitProperty(table As UPropertyTable) Implements IModify.CommitProperty
-    Inner.CommitProperty(table, Baggage)
+    If Inner IsNot Nothing Then
+      Inner.CommitProperty(table, Baggage)
+    Else
+      table.Properties = Nothing
+    End If
   End Sub
 
   Public Sub RevertProperty(table As UPropertyTable) Implements IModify.RevertProperty
-    Inner.RevertProperty(table, Baggage)
+    If Inner IsNot Nothing Then
+      Inner.RevertProperty(table, Baggage)
+    Else
+      table.Properties = Nothing
+    End If
   End Sub
 
   Public Sub AfterCommit(controller As Controller) Implements IModify.AfterCommit
     SelectTarget(controller, True)
-    Inner.AfterCommit(controller)
+    If Inner IsNot Nothing Then
+      Inner.AfterCommit(controller)
+    End If
   End Sub
 
   Public Sub AfterRevert(controller As Controller) Implements IModify.AfterRevert
     SelectTarget(controller, False)
-    Inner.AfterRevert(controller)
+    If Inner IsNot Nothing Then
+      Inner.AfterRevert(controller)
+    End If
   End Sub
 
   Public Function ToDesc() As Hashtable Implements IModify.ToDesc, IModifyTransaction.ToDesc

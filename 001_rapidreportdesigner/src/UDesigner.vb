@@ -15,7 +15,7 @@ Public Class UDesigner
   ''' <summary>Space in pixels around the page.</summary>
   Public Const PAD As Integer = 16
   ''' <summary>Half the size of a resize handle, in pixels.</summary>
-  Public Const HANDLE As Integer = 3
+  Public Const GRIP As Integer = 3
 
   ''' <summary>
   ''' A content's place on the page in the report's scale unit. Depth counts the groups above it.
@@ -95,17 +95,22 @@ Public Class UDesigner
       Return _Zoom
     End Get
     Set(value As Single)
-      If value <= 0 Then
-        Exit Property
-      End If
-      If _Zoom <> value Then
-        _Zoom = value
-        UpdateBuffer()
-        Render()
-        OnZoomChanged()
-      End If
+      ' A zoom chosen by hand ends fitting to the window.
+      _AutoZoomFit = False
+      _AutoZoomFitWidth = False
+      _SetZoom(value)
     End Set
   End Property
+
+  Private Sub _SetZoom(value As Single)
+    If value <= 0 OrElse _Zoom = value Then
+      Exit Sub
+    End If
+    _Zoom = value
+    UpdateBuffer()
+    Render()
+    OnZoomChanged()
+  End Sub
 
   Public Overrides Property AutoZoomFit As Boolean
     Get
@@ -149,7 +154,7 @@ Public Class UDesigner
   End Function
 
   ''' <summary>Pixels per scale unit at the current zoom.</summary>
-  Public Function Scale() As Single
+  Public Function PixelsPerUnit() As Single
     Return UnitToPoint() * _Zoom
   End Function
 
@@ -171,11 +176,11 @@ Public Class UDesigner
 
   ''' <summary>The control x of a page x given in the scale unit.</summary>
   Public Function ToDisplayX2(x As Single) As Single
-    Return OffsetX + x * Scale()
+    Return OffsetX + x * PixelsPerUnit()
   End Function
 
   Public Function ToDisplayY2(y As Single) As Single
-    Return OffsetY + y * Scale()
+    Return OffsetY + y * PixelsPerUnit()
   End Function
 
   Public Function ToDisplayRect(r As RectangleF) As RectangleF
@@ -186,7 +191,7 @@ Public Class UDesigner
 
   ''' <summary>The page point (scale unit) under a control point.</summary>
   Public Function ToPage(p As Point) As PointF
-    Dim s = Scale()
+    Dim s = PixelsPerUnit()
     Return New PointF((p.X - OffsetX) / s, (p.Y - OffsetY) / s)
   End Function
 
@@ -214,9 +219,9 @@ Public Class UDesigner
     Dim pw = PageWidth * UnitToPoint()
     Dim ph = PageHeight * UnitToPoint()
     If _AutoZoomFit Then
-      Zoom = CSng(Math.Min(w / pw, h / ph))
+      _SetZoom(CSng(Math.Min(w / pw, h / ph)))
     ElseIf _AutoZoomFitWidth Then
-      Zoom = CSng(w / pw)
+      _SetZoom(CSng(w / pw))
     End If
   End Sub
 
@@ -260,7 +265,12 @@ Public Class UDesigner
     Invalidate()
   End Sub
 
+  ''' <summary>The wheel scrolls (with Shift across); with Ctrl it zooms.</summary>
   Protected Overrides Sub OnMouseWheel(e As MouseEventArgs)
+    If (ModifierKeys And Keys.Control) = Keys.Control Then
+      Zoom = Math.Max(0.1F, Math.Min(8.0F, _Zoom * If(e.Delta > 0, 1.1F, 1 / 1.1F)))
+      Exit Sub
+    End If
     Dim bar As ScrollBar = If((ModifierKeys And Keys.Shift) = Keys.Shift, CType(_HScroll, ScrollBar), CType(_VScroll, ScrollBar))
     If bar.Visible Then
       Dim v = bar.Value - Math.Sign(e.Delta) * bar.SmallChange * 3
@@ -442,7 +452,7 @@ Public Class UDesigner
       UpdateReport()
     End If
     Dim rd = Controller.Env.ReportDesign
-    Dim s = Scale()
+    Dim s = PixelsPerUnit()
     Dim w = Math.Max(1, CInt(Math.Ceiling(PageWidth * s)) + 1)
     Dim h = Math.Max(1, CInt(Math.Ceiling(PageHeight * s)) + 1)
     Dim old = PageBuffer
@@ -471,7 +481,8 @@ Public Class UDesigner
             Dim r = cl.Rect
             g.DrawLine(p, r.Left * s, r.Bottom * s, r.Right * s, r.Bottom * s)
             Dim caption = UComponentTree.ContentCaption(cl.ContentDesign)
-            g.DrawString(caption, f, Brushes.SlateGray, r.Left * s + 1 + cl.Depth * 8, r.Top * s + 1)
+            ' Nested contents often share their top edge, so each level's caption sits a line lower.
+            g.DrawString(caption, f, Brushes.SlateGray, r.Left * s + 1, r.Top * s + 1 + cl.Depth * f.GetHeight(g))
           Next
         End Using
       End Using
@@ -590,7 +601,7 @@ Public Class UDesigner
     If cl Is Nothing Then
       Exit Sub
     End If
-    Dim s = Scale()
+    Dim s = PixelsPerUnit()
     If GridX * s < 8 OrElse GridY * s < 8 Then
       Exit Sub
     End If
@@ -731,7 +742,7 @@ Public Class UDesigner
     If elements Is Nothing Then
       Return Nothing
     End If
-    Dim tol = 3 / Scale()
+    Dim tol = 3 / PixelsPerUnit()
     For i = elements.Count - 1 To 0 Step -1
       Dim desc = TryCast(elements(i), Hashtable)
       If desc Is Nothing Then

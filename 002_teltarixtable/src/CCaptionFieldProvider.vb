@@ -2,8 +2,9 @@ Imports System.Drawing
 
 ''' <summary>
 ''' A caption cell: drawn in the caption colours and style, not focusable. With no value it shows
-''' its Caption. A left click on a caption of the header sorts the content by the caption's field
-''' when sorting is allowed; a draggable caption drags its record.
+''' its Caption. A left press and release on a caption of the header sorts the content by the
+''' caption's field when sorting is allowed (a press on a column border resizes instead and never
+''' reaches the caption); a draggable caption drags its record.
 ''' </summary>
 Public Class CCaptionFieldProvider
     Inherits CFieldProvider
@@ -52,7 +53,7 @@ Public Class CCaptionFieldProvider
     End Function
 
     Public Overrides Sub FieldInitialize(ByVal field As CField)
-        AddHandler field.Click, AddressOf _Click
+        AddHandler field.MouseUp, AddressOf _MouseUp
     End Sub
 
     Protected Function captionText(ByVal field As CField) As String
@@ -106,8 +107,8 @@ Public Class CCaptionFieldProvider
     ''' Sorts ascending, or descending when the content is already sorted ascending by this
     ''' caption.
     ''' </summary>
-    Private Sub _Click(ByVal field As CField, ByVal location As Point, ByVal e As System.Windows.Forms.MouseEventArgs)
-        If e.Button <> System.Windows.Forms.MouseButtons.Left Then Return
+    Private Sub _MouseUp(ByVal field As CField, ByVal location As Point, ByVal e As System.Windows.Forms.MouseEventArgs)
+        If e.Button <> System.Windows.Forms.MouseButtons.Left OrElse location.X < 0 Then Return
         If field.Content IsNot field.Table.HeaderContent OrElse Not Sortable(field) Then Return
         If field.Table.Editor IsNot Nothing Then Return
         Dim t As UTable = field.Table

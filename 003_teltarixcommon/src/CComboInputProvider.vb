@@ -56,7 +56,7 @@ Public Class CComboInputProvider
         If value Is Nothing Then Return Nothing
         If selectTable IsNot Nothing Then
             For Each r As DataRow In selectTable.Rows
-                If value.Equals(Cast.MCast.NullToNothing(r(Me.Schema.Relation.FieldName))) Then
+                If value.Equals(Me.Schema.Regularize(Cast.MCast.NullToNothing(r(Me.Schema.Relation.FieldName)))) Then
                     Return URichComboBox.DisplayString(r, Me.DisplayFields, Me.DisplayProviders, Me.Schema.Relation.ComboSplitString)
                 End If
             Next

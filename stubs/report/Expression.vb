@@ -81,11 +81,21 @@ Namespace jp.co.teltarix.report.expression
         Private _s As String
         Private _p As Integer
 
+        Private Shared ReadOnly _Cache As New Dictionary(Of String, IExpression)
+
+        ''' <summary>Parsed trees are kept by text (they do not change), since pages are evaluated at each drawing.</summary>
         Public Shared Function Parse(ByVal text As String) As IExpression
+            SyncLock _Cache
+                If _Cache.ContainsKey(text) Then Return _Cache(text)
+            End SyncLock
             Dim p As New Parser With {._s = text, ._p = 0}
             Dim e As IExpression = p._Read()
             p._SkipSpace()
             If p._p < p._s.Length Then Throw New EvalException("式の書式が不正です: " & text)
+            SyncLock _Cache
+                If _Cache.Count > 10000 Then _Cache.Clear()
+                _Cache(text) = e
+            End SyncLock
             Return e
         End Function
 
@@ -294,7 +304,7 @@ Namespace jp.co.teltarix.report.expression
         ''' <summary>The value of a field in record i; Nothing outside the data.</summary>
         Public Function GetValue(ByVal i As Integer, ByVal key As String) As Object
             Dim ds = Me.Report.DataSource
-            If ds Is Nothing OrElse i < 0 OrElse i >= ds.Size() Then Return Nothing
+            If ds Is Nothing OrElse key Is Nothing OrElse i < 0 OrElse i >= ds.Size() Then Return Nothing
             Return ds.Get(i, key)
         End Function
 
@@ -361,6 +371,11 @@ Namespace jp.co.teltarix.report.method
                     If param IsNot Nothing AndAlso evaluator.Report.GlobalScope.ContainsKey(param) Then Return evaluator.Report.GlobalScope(param)
                     Return Nothing
             End Select
+            If Me.Key = "count" AndAlso param Is Nothing Then
+                ' count alone: the number of records.
+                If evaluator.Scope Is Nothing Then Return 0D
+                Return CDec(Math.Max(0, evaluator.Scope.DataTo - evaluator.Scope.DataFrom))
+            End If
             Dim nums As New List(Of Decimal)
             Dim count As Integer = 0
             For Each v As Object In evaluator.GetValues(param)
@@ -372,7 +387,6 @@ Namespace jp.co.teltarix.report.method
                 Case "sum"
                     Return nums.Sum()
                 Case "count"
-                    If param Is Nothing Then Return CDec(evaluator.GetValues(Nothing).Count)
                     Return CDec(count)
                 Case "avg"
                     If nums.Count = 0 Then Return If(Report.Compatibility._4_13_2_AverageZero, 0D, Nothing)

@@ -1,6 +1,5 @@
 ' Stand-in for the outside report engine library (jp.co.teltarix.report.renderer and
 ' .renderer.gdi): draws report pages into a System.Drawing Graphics (preview, print, designer).
-Imports System.Drawing.Drawing2D
 Imports System.Drawing.Printing
 Imports jp.co.teltarix.report.component
 
@@ -157,6 +156,7 @@ Namespace jp.co.teltarix.report.renderer.gdi
         ''' <summary>Draws one page; the caller sets the Graphics' transform (PageUnit Point and any zoom).</summary>
         Public Sub RenderPage(ByVal g As Graphics, ByVal report As Report, ByVal page As ReportPage)
             Dim env As New RenderingEnv(g, Me.Setting)
+            If report.Pages IsNot Nothing AndAlso report.Pages.Contains(page) Then report.EvaluatePage(page)
             ' Elements marked background go first, so other elements stand above them.
             For Each pass As Boolean In {True, False}
                 For Each item As PageItem In page.Items

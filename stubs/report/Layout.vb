@@ -69,7 +69,7 @@ Namespace jp.co.teltarix.report
                     While en < scope.DataTo AndAlso Me._SameKeys(keys, st, en)
                         en += 1
                     End While
-                    If st > scope.DataFrom AndAlso g.PageBreak Then Me._BreakPage()
+                    If st > scope.DataFrom AndAlso g.PageBreak AndAlso Not Me.Endless Then Me._BreakPage()
                     For Each c As ContentDesign In g.ContentDesigns
                         Me._LayoutContent(c, New Scope(st, en), f)
                     Next
@@ -77,7 +77,7 @@ Namespace jp.co.teltarix.report
                 End While
             ElseIf g.Detail Then
                 For i As Integer = scope.DataFrom To scope.DataTo - 1
-                    If i > scope.DataFrom AndAlso (g.PageBreak OrElse (g.MaxCount > 0 AndAlso f.RecordsOnPage >= g.MaxCount)) Then
+                    If i > scope.DataFrom AndAlso Not Me.Endless AndAlso (g.PageBreak OrElse (g.MaxCount > 0 AndAlso f.RecordsOnPage >= g.MaxCount)) Then
                         Me._BreakPage()
                     End If
                     Dim rec As New Scope(i, i + 1)
@@ -105,7 +105,11 @@ Namespace jp.co.teltarix.report
                 End If
                 Me._Place(c, scope, New Region(f.Left, Me._Y, f.Right, Me._Y + h))
                 Me._Y += h
-                If c.EveryPage Then f.EveryPage.Add(New KeyValuePair(Of ContentDesign, Scope)(c, scope))
+                If c.EveryPage Then
+                    ' Once per content: a later record or run replaces the earlier one.
+                    f.EveryPage.RemoveAll(Function(ep) ep.Key Is c)
+                    f.EveryPage.Add(New KeyValuePair(Of ContentDesign, Scope)(c, scope))
+                End If
             Else
                 Dim innerBottom As Single = f.Bottom
                 If c.HasSize Then innerBottom = Me._Y + c.GetHeight(Me._Y, f.Bottom)

@@ -48,13 +48,25 @@ Namespace jp.co.teltarix.report.renderer.pdf
 
         Public Sub DrawText(ByVal text As String, ByVal r As RectangleF, ByVal size As Single, ByVal bold As Boolean,
                             ByVal halign As StringAlignment, ByVal valign As StringAlignment, ByVal c As Color)
-            Dim lines As String() = text.Replace(vbCrLf, vbLf).Split(ChrW(10))
+            ' Lines break at line feeds and where the next character would pass the right edge.
+            Dim lines As New List(Of String)
+            For Each para As String In text.Replace(vbCrLf, vbLf).Split(ChrW(10))
+                Dim cur As New StringBuilder
+                For Each ch As Char In para
+                    If cur.Length > 0 AndAlso r.Width > 0 AndAlso TextWidth(cur.ToString() & ch, size) > r.Width - 2 Then
+                        lines.Add(cur.ToString())
+                        cur.Clear()
+                    End If
+                    cur.Append(ch)
+                Next
+                lines.Add(cur.ToString())
+            Next
             Dim lineH As Single = size * 1.2F
-            Dim total As Single = lineH * lines.Length
+            Dim total As Single = lineH * lines.Count
             Dim top As Single = r.Y
             If valign = StringAlignment.Center Then top = r.Y + (r.Height - total) / 2
             If valign = StringAlignment.Far Then top = r.Bottom - total
-            For i As Integer = 0 To lines.Length - 1
+            For i As Integer = 0 To lines.Count - 1
                 Dim line As String = lines(i)
                 Dim w As Single = TextWidth(line, size)
                 Dim x As Single = r.X + 1

@@ -33,10 +33,8 @@ Namespace jp.co.teltarix.report
             Me.Setting = setting
             Me.PaperDesign = New PaperDesign(desc("paper"))
             Dim g As Hashtable = desc("group")
-            If g Is Nothing Then
-                g = New Hashtable From {{"contents", New ArrayList From {New Hashtable}}}
-                desc("group") = g
-            End If
+            ' The definition is kept as it is; a report without a group lays out nothing.
+            If g Is Nothing Then g = New Hashtable
             Me.GroupDesign = New GroupDesign(Me, g, Nothing)
         End Sub
 
@@ -97,9 +95,17 @@ Namespace jp.co.teltarix.report
             Me.Pages = (New Layouter(Me)).Run()
             ' Values are taken once every page is known, so totals of pages are right.
             For Each page As ReportPage In Me.Pages
-                For Each item As PageItem In page.Items
-                    item.Data = item.Evaluate(Me, page, Me.Pages.Count)
-                Next
+                Me.EvaluatePage(page)
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' Takes the values of a page's elements again; the renderers call it just before they draw
+        ''' a page, so methods that answer by the moment (runner.format) are right in each output.
+        ''' </summary>
+        Public Sub EvaluatePage(ByVal page As ReportPage)
+            For Each item As PageItem In page.Items
+                item.Data = item.Evaluate(Me, page, Me.Pages.Count)
             Next
         End Sub
 
@@ -154,6 +160,7 @@ Namespace jp.co.teltarix.report
         Public Sub Render(ByVal r As Global.jp.co.teltarix.report.renderer.IRenderer)
             r.BeginReport(Me.Report)
             For Each page As ReportPage In Me
+                Me.Report.EvaluatePage(page)
                 r.RenderPage(Me.Report, page)
             Next
             r.EndReport(Me.Report)

@@ -53,14 +53,13 @@ Namespace jp.co.teltarix.report.renderer.xlsx
         ''' <summary>The Excel-sheet form: the report laid out as one endless page, headers once.</summary>
         Public Sub RenderSheet(ByVal report As Report)
             If Me.Sheet Is Nothing Then Me.NewSheet("report")
-            Dim items As New List(Of PageItem)
-            For Each page As ReportPage In (New Layouter(report) With {.Endless = True}).Run()
+            Dim pages As List(Of ReportPage) = (New Layouter(report) With {.Endless = True}).Run()
+            For Each page As ReportPage In pages
                 For Each item As PageItem In page.Items
-                    item.Data = item.Evaluate(report, page, 1)
-                    items.Add(item)
+                    item.Data = item.Evaluate(report, page, pages.Count)
                 Next
+                Me._RenderItems(report, page.Items)
             Next
-            Me._RenderItems(report, items)
         End Sub
 
         Private Sub _RenderItems(ByVal report As Report, ByVal items As List(Of PageItem))

@@ -5,16 +5,16 @@ Imports teltarix.table
 Imports Xunit
 
 ''' <summary>
-''' Jobs 5-10: each data source is set up through the program's own dialogs, driven by Robot, until
-''' the runner reaches the designer step with the columns of a real source. The database jobs read
-''' TEST_PG_ODBC / TEST_MY_ODBC (tests/sampledb/start.sh prints them).
+''' Jobs 5-10: each data source is set up through the program's own dialogs, driven by Robot, from the
+''' runner's first screen (FmSetupSelect) until FmDesigner opens with the columns of a real source.
+''' The database jobs read TEST_PG_ODBC / TEST_MY_ODBC (tests/sampledb/start.sh prints them).
 ''' </summary>
 Public Class DataSourceTests
 
     ''' <summary>
     ''' Drives modal dialogs from a timer: each step waits for its form type on top, then acts on it
     ''' through BeginInvoke so that the dialog it opens runs its own loop. Message boxes are closed and
-    ''' their text kept.
+    ''' their text kept; the designer's save prompt is answered No.
     ''' </summary>
     Friend Class Robot
         Implements IDisposable
@@ -24,6 +24,8 @@ Public Class DataSourceTests
         Public ReadOnly Messages As New List(Of String)
         Public ReadOnly Errors As New List(Of String)
         Public TimedOut As Boolean = False
+        ''' <summary>The columns seen when the designer opened its wizard (EndAtDesigner).</summary>
+        Public DesignerCols As String = Nothing
 
         ''' <summary>
         ''' Every step ran, without an exception, before the time limit; with noMessages, no message
@@ -64,11 +66,49 @@ Public Class DataSourceTests
                 Return
             End If
             If top.GetType().Name = "MessageBoxForm" Then
-                Messages.Add(CStr(top.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(top)))
-                top.BeginInvoke(New MethodInvoker(AddressOf top.Close))
+                Dim text = CStr(top.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(top))
+                If text = "現在の設定内容を保存しますか？" Then
+                    ' Mono's box keeps its buttons in order Yes, No, Cancel.
+                    Dim no = CType(top.GetType().GetField("buttons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(top), Button())(1)
+                    top.BeginInvoke(New MethodInvoker(AddressOf no.PerformClick))
+                Else
+                    Messages.Add(text)
+                    top.BeginInvoke(New MethodInvoker(AddressOf top.Close))
+                End If
                 Return
             End If
             If _Steps.Count > 0 AndAlso _Steps.Peek()(top) Then _Steps.Dequeue()
+        End Sub
+
+        ''' <summary>Mono's open/save dialog: the file name typed in and accepted.</summary>
+        Public Sub OnFileDialog(path As String)
+            _Steps.Enqueue(Function(f As Form)
+                               If f.GetType().Name <> "DialogForm" Then Return False
+                               f.BeginInvoke(New MethodInvoker(Sub()
+                                                                   f.Controls.OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso Not c.Text.Contains("*")).Text = path
+                                                                   CType(f.AcceptButton, Button).PerformClick()
+                                                               End Sub))
+                               Return True
+                           End Function)
+        End Sub
+
+        ''' <summary>FmSetupSelect: the data source button that starts the setup.</summary>
+        Public Sub StartAt(button As String)
+            [On](Of FmSetupSelect)(Sub(f) CType(f.Controls.Find(button, True)(0), Button).PerformClick())
+        End Sub
+
+        ''' <summary>
+        ''' The designer step: FmDesigner opens the wizard from its load; the columns are taken there,
+        ''' then the wizard is left and the designer closed without saving, which ends the run.
+        ''' </summary>
+        Public Sub EndAtDesigner(runner As Runner)
+            [On](Of FmWizardStart)(Sub(f)
+                                       If Application.OpenForms.OfType(Of FmDesigner)().Any() Then
+                                           DesignerCols = ColNames(runner)
+                                       End If
+                                       f.Close()
+                                   End Sub)
+            [On](Of FmDesigner)(Sub(f) f.Close())
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
@@ -85,9 +125,14 @@ Public Class DataSourceTests
         C(Of Button)(f, name).PerformClick()
     End Sub
 
-    ''' <summary>Calls a form's own handler or helper that a dialog or a grid click would reach.</summary>
-    Private Shared Sub CallPrivate(f As Object, name As String, ParamArray args() As Object)
-        f.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, args)
+    ''' <summary>
+    ''' Clicks the button field button in the grid named tableName, on the record whose key field holds
+    ''' value (the last record when key is Nothing), through the grid's own button-click event.
+    ''' </summary>
+    Private Shared Sub ClickField(f As Form, tableName As String, key As String, value As Object, button As String)
+        Dim tbl = C(Of UTable)(f, tableName)
+        Dim rec = If(key Is Nothing, tbl.Content.Records(tbl.Content.Records.Count - 1), FindRecord(tbl, key, value))
+        GetType(UTable).GetMethod("raiseFieldButtonClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(tbl, {rec.Fields(button)})
     End Sub
 
     Private Shared Function FindRecord(table As UTable, key As String, value As Object) As UTable.CRecord
@@ -125,7 +170,9 @@ Public Class DataSourceTests
         saved.ColNames.Add("gone")
         runner.Instance.DataSrcDB.Query = saved
         Dim invalid As String = Nothing
+        Dim designerCols As String = Nothing
         Using robot As New Robot()
+            robot.StartAt("BtnDataBase")
             robot.On(Of FmSetupDBSelect)(Sub(f)
                                               C(Of ComboBox)(f, "CmbConStringOdbc").Text = Odbc("TEST_PG_ODBC")
                                               Click(f, "BtnQueryBuilder")
@@ -138,16 +185,10 @@ Public Class DataSourceTests
                                                     invalid = C(Of TextBox)(f, "TxtErrors").Text
                                                     Click(f, "BtnNewQuery")
                                                 End Sub)
-            robot.On(Of FmQueryBuilderTable)(Sub(f) CallPrivate(f, "TblTableName_FieldButtonClick",
-                FindRecord(C(Of UTable)(f, "TblTableName"), "table_name", "orders").Fields("btn_select")))
+            robot.On(Of FmQueryBuilderTable)(Sub(f) ClickField(f, "TblTableName", "table_name", "orders", "btn_select"))
             robot.On(Of FmQueryBuilderCols)(Sub(f) Click(f, "BtnOk"))
-            robot.On(Of FmQueryBuilder)(Sub(f)
-                                            Dim tbl = C(Of UTable)(f, "TblSqlBuilder")
-                                            Dim rec = tbl.Content.Records(tbl.Content.Records.Count - 1)
-                                            CallPrivate(f, "TblSqlBuilder_FieldButtonClick", rec.Fields("btn_addjoin"))
-                                        End Sub)
-            robot.On(Of FmQueryBuilderJoinTable)(Sub(f) CallPrivate(f, "TblTableName_FieldButtonClick",
-                FindRecord(C(Of UTable)(f, "TblTableName"), "table_name", "customers").Fields("btn_select")))
+            robot.On(Of FmQueryBuilder)(Sub(f) ClickField(f, "TblSqlBuilder", Nothing, Nothing, "btn_addjoin"))
+            robot.On(Of FmQueryBuilderJoinTable)(Sub(f) ClickField(f, "TblTableName", "table_name", "customers", "btn_select"))
             robot.On(Of FmQueryBuilderJoinCond)(Sub(f)
                                                     Dim col = C(Of ComboBox)(f, "CmbCol"), ref = C(Of ComboBox)(f, "CmbRef")
                                                     col.SelectedIndex = col.FindStringExact("id")
@@ -162,19 +203,20 @@ Public Class DataSourceTests
                                                 End Sub)
             robot.On(Of FmQueryBuilder)(Sub(f) Click(f, "BtnOrder"))
             robot.On(Of FmQueryBuilderOrder)(Sub(f)
-                                                 CallPrivate(f, "TblBaseCols_FieldButtonClick",
-                                                     FindRecord(C(Of UTable)(f, "TblBaseCols"), "col_name", "qty").Fields("btn_select"))
+                                                 ClickField(f, "TblBaseCols", "col_name", "qty", "btn_select")
                                                  C(Of UTable)(f, "TblOrderCols").Content.Records(0).Fields("cmb_direction").Value = "desc"
                                                  Click(f, "BtnOk")
                                              End Sub)
             robot.On(Of FmQueryBuilder)(Sub(f) Click(f, "BtnOK"))
             robot.On(Of FmSetupDBCols)(Sub(f) Click(f, "BtnNext"))
-            Call New SetupDB(runner).Run()
+            robot.EndAtDesigner(runner)
+            runner.Step = Runner.EStep.SETUP_SELECT
+            runner.Run()
+            designerCols = robot.DesignerCols
             robot.AssertDone()
         End Using
         Assert.Equal("列 orders.gone が見つかりません。", invalid.Trim())
-        Assert.Equal(Runner.EStep.DESIGN, runner.Step)
-        Assert.Equal("id,customer_id,item,qty,price,order_date,c_name,c_city", ColNames(runner))
+        Assert.Equal("id,customer_id,item,qty,price,order_date,c_name,c_city", designerCols)
         Dim src = runner.Instance.DataSrcDB
         Dim sql = src.Query.CreateQuery(runner, src.GetDataProvider(), Nothing)
         Assert.Contains("inner join ""customers"" ""c"" on ""PRIMARY__"".""customer_id"" = ""c"".""id""", sql)
@@ -183,12 +225,17 @@ Public Class DataSourceTests
         Assert.Equal(250, CInt(dt.Rows(0)("qty")))
     End Sub
 
-    ' Jobs 5, 7, 8: MariaDB through ODBC with the string builder, a typed query; a column gets a caption.
+    ' Jobs 5, 7, 8: MariaDB through ODBC with the string builder, a typed query saved to and loaded from
+    ' a Shift_JIS .sql file; a column gets a caption.
     <Fact>
     Public Sub MariaDbTypedQueryReachesDesign()
         Dim runner = NewRunner()
-        Const sql As String = "select o.item, c.name, o.order_date from orders o join customers c on c.id = o.customer_id order by o.id"
+        Const sql As String = "select o.item 品名, c.name, o.order_date from orders o join customers c on c.id = o.customer_id order by o.id"
+        Dim sqlPath = IO.Path.Combine(IO.Path.GetTempPath(), "datasource-test.sql")
+        IO.File.Delete(sqlPath)
+        Dim designerCols As String = Nothing
         Using robot As New Robot()
+            robot.StartAt("BtnDataBase")
             ' The string goes through the builder, which puts the right database in.
             robot.On(Of FmSetupDBSelect)(Sub(f)
                                               C(Of ComboBox)(f, "CmbConStringOdbc").Text = Odbc("TEST_MY_ODBC").Replace("Database=sample", "Database=nosuch")
@@ -199,24 +246,36 @@ Public Class DataSourceTests
                                               Click(f, "BtnOk")
                                           End Sub)
             robot.On(Of FmSetupDBSelect)(Sub(f) Click(f, "BtnQueryEdit"))
+            ' Saved to a .sql file and loaded back from it.
             robot.On(Of FmSetupDBQueryEdit)(Sub(f)
                                                  C(Of TextBox)(f, "TxtQuery").Text = sql
-                                                 Click(f, "BtnNext")
+                                                 Click(f, "BtnSave")
                                              End Sub)
+            robot.OnFileDialog(sqlPath)
+            robot.On(Of FmSetupDBQueryEdit)(Sub(f)
+                                                 C(Of TextBox)(f, "TxtQuery").Text = ""
+                                                 Click(f, "BtnLoad")
+                                             End Sub)
+            robot.OnFileDialog(sqlPath)
+            robot.On(Of FmSetupDBQueryEdit)(Sub(f) Click(f, "BtnNext"))
             robot.On(Of FmSetupDBCols)(Sub(f)
                                             FindRecord(C(Of UTable)(f, "TblCols"), "name", "name").Fields("caption").Value = "得意先"
                                             Click(f, "BtnNext")
                                         End Sub)
-            Call New SetupDB(runner).Run()
-            robot.AssertDone()
+            robot.EndAtDesigner(runner)
+            runner.Step = Runner.EStep.SETUP_SELECT
+            runner.Run()
+            designerCols = robot.DesignerCols
+            robot.AssertDone(False)
+            Assert.Equal({sqlPath & "を保存しました"}, robot.Messages.ToArray())
         End Using
-        Assert.Equal(Runner.EStep.DESIGN, runner.Step)
-        Assert.Equal("item,name,order_date", ColNames(runner))
+        Assert.Equal(sql, IO.File.ReadAllText(sqlPath, Text.Encoding.GetEncoding("shift_jis")))
+        Assert.Equal("品名,name,order_date", designerCols)
         Assert.Equal("得意先", runner.Instance.Cols.GetByName("name").Caption)
         Assert.Equal(Fetch.EType.DATE, runner.Instance.Cols.GetByName("order_date").Type)
         Assert.Contains(sql, runner.Controller.Env.RecentQueries.Cast(Of String))
         Dim dt = runner.Instance.DataSrcDB.GetDataProvider().GetDataTable(sql)
-        Assert.Equal("ボルト", dt.Rows(0)("item"))
+        Assert.Equal("ボルト", dt.Rows(0)("品名"))
     End Sub
 
     ' SQLGapMySql reads the MariaDB schema; the query builder validates a saved query against it.
@@ -323,27 +382,30 @@ Public Class DataSourceTests
     ' Job 9: a Shift_JIS CSV gives its heading row as columns.
     <Fact>
     Public Sub ShiftJisCsvReachesDesign()
-        Dim path = IO.Path.Combine(IO.Path.GetTempPath(), "h-data-test.csv")
+        Dim path = IO.Path.Combine(IO.Path.GetTempPath(), "datasource-test.csv")
         IO.File.WriteAllText(path, "品名,数量,""単価""" & vbCrLf & "りんご,3,100" & vbCrLf, Text.Encoding.GetEncoding("shift_jis"))
         Dim runner = NewRunner()
+        Dim designerCols As String = Nothing
         Using robot As New Robot()
-            robot.On(Of FmSetupFile)(Sub(f)
-                                         CallPrivate(f, "_LoadCsv", path)
-                                         Click(f, "BtnNext")
-                                     End Sub)
+            robot.StartAt("BtnFile")
+            robot.On(Of FmSetupFile)(Sub(f) Click(f, "BtnPath"))
+            robot.OnFileDialog(path)
+            robot.On(Of FmSetupFile)(Sub(f) Click(f, "BtnNext"))
             robot.On(Of FmSetupFileCols)(Sub(f) Click(f, "BtnNext"))
-            Call New SetupFile(runner).Run()
+            robot.EndAtDesigner(runner)
+            runner.Step = Runner.EStep.SETUP_SELECT
+            runner.Run()
+            designerCols = robot.DesignerCols
             robot.AssertDone()
         End Using
-        Assert.Equal(Runner.EStep.DESIGN, runner.Step)
-        Assert.Equal("品名,数量,単価", ColNames(runner))
+        Assert.Equal("品名,数量,単価", designerCols)
         Assert.Equal(path, runner.Instance.DataSrcFile.Path)
     End Sub
 
     ' Job 9: an XLSX sheet is chosen, then the heading cell; the columns start there.
     <Fact>
     Public Sub XlsxSheetAndHeadingCellReachDesign()
-        Dim path = IO.Path.Combine(IO.Path.GetTempPath(), "h-data-test.xlsx")
+        Dim path = IO.Path.Combine(IO.Path.GetTempPath(), "datasource-test.xlsx")
         Using book As New NPOI.XSSF.UserModel.XSSFWorkbook()
             book.CreateSheet("表紙").CreateRow(0).CreateCell(0).SetCellValue("見出しではない")
             Dim sheet = book.CreateSheet("明細")
@@ -359,8 +421,11 @@ Public Class DataSourceTests
             End Using
         End Using
         Dim runner = NewRunner()
+        Dim designerCols As String = Nothing
         Using robot As New Robot()
-            robot.On(Of FmSetupFile)(Sub(f) CallPrivate(f, "_LoadXlsx", path))
+            robot.StartAt("BtnFile")
+            robot.On(Of FmSetupFile)(Sub(f) Click(f, "BtnPath"))
+            robot.OnFileDialog(path)
             robot.On(Of FmSetupFileSheet)(Sub(f)
                                               C(Of ListBox)(f, "LstSheets").SelectedItem = "明細"
                                               Click(f, "BtnSelect")
@@ -371,21 +436,26 @@ Public Class DataSourceTests
                                         End Sub)
             robot.On(Of FmSetupFile)(Sub(f) Click(f, "BtnNext"))
             robot.On(Of FmSetupFileCols)(Sub(f) Click(f, "BtnNext"))
-            Call New SetupFile(runner).Run()
+            robot.EndAtDesigner(runner)
+            runner.Step = Runner.EStep.SETUP_SELECT
+            runner.Run()
+            designerCols = robot.DesignerCols
             robot.AssertDone()
         End Using
-        Assert.Equal(Runner.EStep.DESIGN, runner.Step)
-        Assert.Equal("品名,数量", ColNames(runner))
+        Assert.Equal("品名,数量", designerCols)
         With runner.Instance.DataSrcFile
             Assert.Equal(("明細", 1, 1), (.SheetName, .PosRow, .PosCol))
         End With
     End Sub
 
-    ' Job 10: columns typed into the grid; a blank name is skipped, and none at all is refused.
+    ' Job 10 from the runner's start: typed-in columns (a blank name is skipped, none at all is
+    ' refused) take the program on to the designer.
     <Fact>
-    Public Sub TypedInColumnsReachDesignAndEmptyIsRefused()
+    Public Sub TypedInColumnsReachDesignerFromStart()
         Dim runner = NewRunner()
+        Dim cols As String = Nothing
         Using robot As New Robot()
+            robot.StartAt("BtnEdit")
             robot.On(Of FmSetupEditCols)(Sub(f)
                                              Dim tbl = C(Of UDataTableBase)(f, "TblCols")
                                              tbl.AddRecord()
@@ -395,12 +465,14 @@ Public Class DataSourceTests
                                              tbl.AddRecord()
                                              Click(f, "BtnNext")
                                          End Sub)
-            Call New SetupEdit(runner).Run()
+            robot.EndAtDesigner(runner)
+            runner.Step = Runner.EStep.SETUP_SELECT
+            runner.Run()
+            cols = robot.DesignerCols
             robot.AssertDone(False)
             Assert.Equal({"列が入力されていません"}, robot.Messages.ToArray())
         End Using
-        Assert.Equal(Runner.EStep.DESIGN, runner.Step)
-        Assert.Equal("氏名,住所", ColNames(runner))
+        Assert.Equal("氏名,住所", cols)
     End Sub
 
 End Class

@@ -24,6 +24,7 @@ Public Class DesignerCanvasTests
         Dim env As New Environment(New Environment.StartupLogClass(), New List(Of Assembly), New List(Of Hashtable), Nothing, Nothing)
         Dim runner As New Runner(New Controller(env), New ExecuteOptions())
         runner.NewInstance()
+        runner.Instance.DataSrcType = Runner.EDataSrcType.EDIT
         runner.Instance.Cols = New Fetch.Cols()
         runner.Instance.Cols.AddCol("name", Fetch.EType.STRING)
         runner.Instance.Cols.AddCol("price", Fetch.EType.NUMBER)
@@ -72,15 +73,35 @@ Public Class DesignerCanvasTests
         Mouse(d, "OnMouseUp", x2, y2)
     End Sub
 
+    ''' <summary>Pixels that are not white in a part of a bitmap.</summary>
+    Private Shared Function Ink(bmp As Drawing.Bitmap, x1 As Integer, y1 As Integer, x2 As Integer, y2 As Integer) As Integer
+        Dim n = 0
+        For x = x1 To x2
+            For y = y1 To y2
+                If bmp.GetPixel(x, y).G < 250 Then n += 1
+            Next
+        Next
+        Return n
+    End Function
+
     Private Shared Sub Click(d As UDesigner, x As Single, y As Single)
         Drag(d, x, y, x, y)
     End Sub
 
     ''' <summary>
-    ''' Runs body while a timer pushes the named button of each dialog type once; any other dialog
-    ''' (a message box) is closed.
+    ''' Runs body while a timer pushes the named button of (or acts on) each dialog type once; any
+    ''' other dialog (a message box) is closed.
     ''' </summary>
     Private Shared Function Drive(body As Action, buttons As Dictionary(Of String, String)) As List(Of String)
+        Dim actions As New Dictionary(Of String, Action(Of Form))
+        For Each kv In buttons
+            Dim name = kv.Value
+            actions(kv.Key) = Sub(f) DirectCast(f.Controls.Find(name, True)(0), Button).PerformClick()
+        Next
+        Return Drive(body, actions)
+    End Function
+
+    Private Shared Function Drive(body As Action, actions As Dictionary(Of String, Action(Of Form))) As List(Of String)
         Dim seen As New List(Of String)
         Dim handled As New HashSet(Of Form)
         Using t As New Timer()
@@ -91,8 +112,8 @@ Public Class DesignerCanvasTests
                         If Not f.Visible OrElse TypeOf f Is FmDesigner OrElse Not handled.Add(f) Then Continue For
                         Dim name = f.GetType().Name
                         seen.Add(name)
-                        If buttons.ContainsKey(name) Then
-                            DirectCast(f.Controls.Find(buttons(name), True)(0), Button).PerformClick()
+                        If actions.ContainsKey(name) Then
+                            actions(name)(f)
                         Else
                             f.Close()
                         End If
@@ -177,6 +198,34 @@ Public Class DesignerCanvasTests
     End Sub
 
     <Fact>
+    Public Sub BackgroundNotSelectableAndFixedContentLimitWhatAClickSelects()
+        Dim fm = Open(NewRunner(REPORT))
+        Try
+            Dim c = fm.Controller
+            Dim d = fm.UDesigner
+            Elem(c, 0)("background") = True
+            fm.ChkBgNotSelectable.Checked = True
+            Click(d, 70, 30)
+            Assert.Null(d.SelectedElements)
+            Assert.Same(Content(c, 0), d.SelectedContent())
+            Click(d, 70, 60)
+            Assert.Same(Elem(c, 1), d.SelectedElements.Single())
+            ' With the content fixed, a click on the body keeps the head.
+            fm.ChkSelectContentFix.Checked = True
+            Click(d, 300, 200)
+            Assert.Same(Content(c, 0), d.SelectedContent())
+            ' Showing only the selected content: the head's field text goes when the body is
+            ' selected.
+            fm.ChkVisibleOnlySelected.Checked = True
+            Assert.True(Ink(d.PageBuffer, 22, 52, 118, 68) > 0)
+            c.SelectContent(Content(c, 1))
+            Assert.Equal(0, Ink(d.PageBuffer, 22, 52, 118, 68))
+        Finally
+            Close(fm)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub MouseMovesAndResizesAnElementAndUndoRedoAndSavePointRestoreIt()
         Dim runner = NewRunner(REPORT)
         Dim fm = Open(runner)
@@ -222,6 +271,23 @@ Public Class DesignerCanvasTests
     End Sub
 
     <Fact>
+    Public Sub ContentHeightIsDraggedAtItsBottomEdge()
+        Dim fm = Open(NewRunner(REPORT))
+        Try
+            Dim c = fm.Controller
+            Dim d = fm.UDesigner
+            Click(d, 300, 60)
+            Drag(d, 300, 120, 300, 140)
+            Assert.Equal(120.0F, CSng(Content(c, 0).Desc("size")("initial")))
+            Assert.Equal(140.0F, d.FindLayout(Content(c, 1)).Rect.Top)
+            c.Undo()
+            Assert.Equal(120.0F, d.FindLayout(Content(c, 1)).Rect.Top)
+        Finally
+            Close(fm)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub CopyPasteAndCutOfElements()
         Dim fm = Open(NewRunner(REPORT))
         Try
@@ -239,6 +305,25 @@ Public Class DesignerCanvasTests
             Assert.Null(Content(c, 1).Desc("elements"))
             c.Undo()
             Assert.Equal("abc", Content(c, 1).Desc("elements")(0)("text"))
+        Finally
+            Close(fm)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CommentOfAContentIsEditedAndUndone()
+        Dim fm = Open(NewRunner(REPORT))
+        Try
+            Dim c = fm.Controller
+            Drive(Sub() c.EditComment(Content(c, 0)), New Dictionary(Of String, Action(Of Form)) From {
+                      {"FrmEditComment", Sub(f)
+                                             f.Controls.Find("TxtComment", True)(0).Text = "一行目" & vbCrLf & "二行目"
+                                             DirectCast(f.Controls.Find("BtnOk", True)(0), Button).PerformClick()
+                                         End Sub}})
+            Assert.Equal("一行目" & vbLf & "二行目", Content(c, 0).Desc("comment"))
+            Assert.Same(Content(c, 0), fm.UDesigner.SelectedContent())
+            c.Undo()
+            Assert.False(Content(c, 0).Desc.ContainsKey("comment"))
         Finally
             Close(fm)
         End Try
@@ -342,7 +427,8 @@ Public Class DesignerCanvasTests
         Try
             Dim c = fm.Controller
             System.Environment.SetEnvironmentVariable("NOTEPAD_STUB_TEXT", "[{type: ""text"", text: ""new"", layout: {x1: 1, y1: 2, x2: 3, y2: 4}}]")
-            Drive(Sub() c.EditElements(Content(c, 0)), New Dictionary(Of String, String))
+            Dim seen = Drive(Sub() c.EditElements(Content(c, 0)), New Dictionary(Of String, String))
+            Assert.Empty(seen)
             Assert.Equal("new", Elem(c, 0)("text"))
             Assert.Equal(1, DirectCast(Content(c, 0).Desc("elements"), ArrayList).Count)
             c.Undo()
@@ -361,7 +447,11 @@ Public Class DesignerCanvasTests
             Dim c = fm.Controller
             Dim d = fm.UDesigner
             Assert.Equal(596, d.PageBuffer.Width)
+            ' Fit to the width: the page fills the canvas but for its margins and scroll bar.
+            d.AutoZoomFitWidth = True
+            Assert.InRange(d.PageBuffer.Width, d.ClientSize.Width - 60, d.ClientSize.Width - 30)
             d.Zoom = 2
+            Assert.False(d.AutoZoomFitWidth)
             Assert.Equal(1191, d.PageBuffer.Width)
             Assert.Same(d, fm.UHMeasure.Designer)
             Assert.Equal(200.0, d.ToDisplayX2(100) - d.ToDisplayX2(0), 1)

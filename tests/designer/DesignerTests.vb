@@ -7,7 +7,7 @@ Public Module TestUtil
 
     ''' <summary>The program's folder (AppPath without the trailing separator).</summary>
     Public Function AppDir() As String
-        Return IO.Path.GetDirectoryName(GetType(teltarix.common.UForm).Assembly.Location)
+        Return teltarix.common.CommonModule.AppPath().TrimEnd("\"c)
     End Function
 
     ''' <summary>
@@ -24,7 +24,8 @@ Public Module TestUtil
                     For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
                         If Not f.Visible Then Continue For
                         If handled.Add(f) Then
-                            seen.Add(f.GetType().Name & ":" & f.Text)
+                            Dim msg = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                            seen.Add(f.GetType().Name & ":" & f.Text & If(msg IsNot Nothing, ":" & CStr(msg.GetValue(f)), ""))
                             If onForm IsNot Nothing Then onForm(f)
                         End If
                         f.Close()

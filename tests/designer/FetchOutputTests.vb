@@ -12,11 +12,19 @@ Imports Xunit
 ''' data table and extensions. The database test reads TEST_PG_ODBC (tests/sampledb/start.sh).
 ''' </summary>
 Public Class FetchOutputTests
+    Implements IDisposable
 
     Private ReadOnly _Dir As String = Path.Combine(Path.GetTempPath(), "fetchtests_" & Guid.NewGuid().ToString("N"))
 
     Public Sub New()
         Directory.CreateDirectory(_Dir)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Try
+            Directory.Delete(_Dir, True)
+        Catch ex As Exception
+        End Try
     End Sub
 
     Private Shared Function NewRunner(Optional options As ExecuteOptions = Nothing) As Runner
@@ -37,7 +45,7 @@ Public Class FetchOutputTests
         Next
         Dim head As New Hashtable From {{"size", New Hashtable From {{"initial", 30}}}, {"every_page", True},
             {"elements", New ArrayList From {New Hashtable From {{"type", "text"}, {"text", title},
-                {"layout", New Hashtable From {{"x1", 0}, {"y1", 0}, {"x2", 500}, {"y2", 20}}}}}}}
+                {"layout", New Hashtable From {{"x1", 10}, {"y1", 0}, {"x2", 500}, {"y2", 20}}}}}}}
         Dim body As New Hashtable From {{"size", New Hashtable From {{"initial", 20}}}, {"elements", els}}
         Dim detail As New Hashtable From {{"group", New Hashtable From {{"detail", True}, {"contents", New ArrayList From {body}}}}}
         Return New Hashtable From {{"caption", "受注"},
@@ -60,12 +68,13 @@ Public Class FetchOutputTests
     End Function
 
     ''' <summary>Saves a .rrrn reading a CSV, and returns its path.</summary>
-    Private Function CsvReport(csvPath As String, title As String) As String
+    Private Function CsvReport(csvPath As String, title As String, Optional excelSheet As Boolean = False) As String
         Dim runner = NewRunner()
         runner.Instance.DataSrcType = rapidreport.designer.Runner.EDataSrcType.FILE
         runner.Instance.DataSrcFile.Path = csvPath
         SetCols(runner)
         runner.Instance.ReportDesc = ReportDesc(title, ".id", ".item", ".qty")
+        runner.Instance.ReportDesc("excel_sheet") = excelSheet
         Dim p As String = Path.Combine(_Dir, "orders.rrrn")
         runner.Save(p)
         Return p
@@ -109,19 +118,23 @@ Public Class FetchOutputTests
         setup.SaveParam(New Hashtable From {{"db_build", conds.GetParam()}})
 
         Dim runner = NewRunner(New ExecuteOptions With {.ReportRunnerFilePath = rrrn})
-        Dim shown As FmPrintPreview = Nothing, ids As New List(Of Object), pages As Integer = -1, condRows As Integer = -1
+        Dim ids As New List(Of Object), pages As Integer = -1, condRows As Integer = -1, found As Boolean = False, multi As Boolean = False
         Using robot As New DataSourceTests.Robot()
             robot.On(Of FmFetchDBBuild)(Sub(f)
                                             condRows = f.TblCond.Content.Records.Count
                                             f.BtnPreview.PerformClick()
                                         End Sub)
             robot.On(Of FmPrintPreview)(Sub(f)
-                                            shown = f
                                             pages = f.PrintPreview.PageCount
                                             For i As Integer = 0 To f.DataCompound.DataSource.Size - 1
                                                 ids.Add(f.DataCompound.DataSource.Get(i, "id"))
                                             Next
                                             Shot("preview_db.png")
+                                            ' A search also fills the search panel; multi-page view replaces the single page.
+                                            f.PrintPreviewSearch.TxtSearch.Text = "みかん"
+                                            found = f.PrintPreviewSearch.SearchNext() AndAlso f.PrintPreviewSearchPanel.LstResult.Items.Count = 1
+                                            f.ChkMultiPage.Checked = True
+                                            multi = f.PrintPreviewMultiPage.Visible AndAlso Not f.PrintPreview.Visible
                                             f.Close()
                                         End Sub)
             robot.On(Of FmFetchDBBuild)(Sub(f) f.BtnClose.PerformClick())
@@ -131,6 +144,8 @@ Public Class FetchOutputTests
         Assert.Equal(3, condRows)
         Assert.Equal(New Object() {102, 104}, ids.Select(Function(v) CObj(CInt(v))).ToArray())
         Assert.Equal(1, pages)
+        Assert.True(found)
+        Assert.True(multi)
         Assert.Contains("を含む", runner.Controller.Env.GetRunnerMethod().Instance.Cond)
         ' The run saved the conditions again beside the .rrrn.
         Assert.Equal(2, DirectCast(runner.LoadParam()("db_build"), ArrayList).Count)
@@ -283,10 +298,12 @@ Public Class FetchOutputTests
         Assert.DoesNotContain("(x)", text)
     End Sub
 
-    ' Jobs 22, 23: console -excel writes the values into cells.
-    <Fact>
-    Public Sub ConsoleExcelWritesCells()
-        Dim rrrn = CsvReport(Csv("a.csv", "7,apple,250", "8,pear,12"), "#{runner.format}")
+    ' Jobs 22, 23: console -excel writes the values into cells, page by page and in Excel-sheet mode.
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub ConsoleExcelWritesCells(excelSheet As Boolean)
+        Dim rrrn = CsvReport(Csv("a.csv", "7,apple,250", "8,pear,12"), "#{runner.format}", excelSheet)
         Dim xlsx As String = Path.Combine(_Dir, "out")
         Assert.Equal(0, Main(rrrn, "-excel", xlsx))
         Dim cells As New List(Of String)
@@ -373,6 +390,11 @@ Public Class FetchOutputTests
         Dim ds = DirectCast(fm.Result.DataCompound.DataSource, FilterDataSource)
         Assert.Equal({2}, ds.Indexes.ToArray())
         Assert.Equal("c", ds.Get(0, "item"))
+        ' The export writes the rows of the data the table was opened with (rows 0 and 2).
+        Dim csvPath As String = Path.Combine(_Dir, "export.csv")
+        fm.GetType().GetMethod("_ExportCsv", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(fm, {csvPath})
+        Assert.Equal("""id"",""item"",""qty""," & vbCrLf & """1"",""a"",""10""," & vbCrLf & """3"",""c"",""30""," & vbCrLf,
+                     File.ReadAllText(csvPath, Encoding.GetEncoding("shift_jis")))
     End Sub
 
     Private Shared Sub Shot(name As String)

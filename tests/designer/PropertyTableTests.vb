@@ -90,9 +90,17 @@ Public Class PropertyTableTests
             c.Redo()
             Assert.Equal("xyz", Field(t, "text").Value)
 
+            ' Entering a row shows its help (the text element's own before the general one);
+            ' pasting commits like typing.
+            t.FocusField = Field(t, "text")
+            Assert.Equal(c.Env.PropertyHelp("text.text"), fm.Controls.Find("TxtPropertyHelp", True)(0).Text)
+            Clipboard.SetText("pasted")
+            t.ClipboardPaste()
+            Assert.Equal("pasted", Elem(c, 0)("text"))
+
             fm.Runner.Save(path)
             Dim saved As Hashtable = Json.MJson.MakeHash(path)
-            Assert.Equal("xyz", saved("report")("group")("contents")(0)("elements")(0)("text"))
+            Assert.Equal("pasted", saved("report")("group")("contents")(0)("elements")(0)("text"))
         Finally
             fm.Runner.Step = Runner.EStep.FETCH
             fm.Close()

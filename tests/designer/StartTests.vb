@@ -41,7 +41,7 @@ Public Class StartTests
             IO.File.WriteAllText(IO.Path.Combine(dir, "save.json"), "{recentfiles: [""x.rrrn""], skip_wizard: true, margin_top: 30}")
             IO.File.WriteAllText(IO.Path.Combine(dir, "setting.json"), "{font: [{key: ""setfont""}]}")
             IO.File.WriteAllText(IO.Path.Combine(ext, "a.json"), "{font: [{key: ""extfont""}], method: [{key: ""extmethod"", help: ""h""}]}")
-            IO.File.WriteAllText(IO.Path.Combine(ext, "b.json"), "{font: [")
+            IO.File.WriteAllText(IO.Path.Combine(ext, "b.json"), "{font ]")
             IO.File.WriteAllText(IO.Path.Combine(dir, "default.rrpt"), "{group: {contents: [{elements: [{type: ""text"", trial: true}]}]}}")
             IO.File.Delete(IO.Path.Combine(dir, "license"))
 

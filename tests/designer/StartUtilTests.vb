@@ -65,6 +65,37 @@ Public Class StartUtilTests
     End Sub
 
     <Fact>
+    Public Sub ScaleUnitTranslationConvertsEveryLengthOfACopy()
+        Dim desc As Hashtable = teltarix.common.Json.MJson.MakeHash(New IO.StringReader(
+            "{paper: {type: 'a4', scale_unit: 'mm', margin: {top: 25.4, left: 10}}, group: {contents: [{size: {initial: 25.4}, elements: [{type: 'text', layout: {x1: 0, y1: 12.7, x2: 25.4, y2: 50.8}}]}]}}"))
+        Dim design As New jp.co.teltarix.report.ReportDesign(desc, New jp.co.teltarix.report.ReportSetting())
+        Dim pt As Hashtable = RD.DesignerUtil.TranslateScaleUnit(design, jp.co.teltarix.report.Report.EScaleUnit.POINT)
+        Assert.Equal("point", pt("paper")("scale_unit"))
+        Assert.Equal(72.0, pt("paper")("margin")("top"))
+        Assert.Equal(28.346, pt("paper")("margin")("left"))
+        Assert.Equal(72.0, pt("group")("contents")(0)("size")("initial"))
+        Assert.Equal(36.0, pt("group")("contents")(0)("elements")(0)("layout")("y1"))
+        Assert.Equal("mm", desc("paper")("scale_unit"))
+        Dim inch As Hashtable = RD.DesignerUtil.TranslateScaleUnit(design, jp.co.teltarix.report.Report.EScaleUnit.INCH)
+        Assert.Equal(2.0, inch("group")("contents")(0)("elements")(0)("layout")("y2"))
+    End Sub
+
+    <Fact>
+    Public Sub EveryFormFindsItsIconsAndTheProgramItsTextResources()
+        Dim asm = GetType(RD.Runner).Assembly
+        Dim names = asm.GetManifestResourceNames().Where(Function(n) n.StartsWith("rapidreport.designer.Fm")).ToList()
+        Assert.True(names.Count >= 18)
+        For Each n In names
+            Dim t = asm.GetType(n.Substring(0, n.Length - ".resources".Length), True)
+            Dim icon = New ComponentModel.ComponentResourceManager(t).GetObject("$this.Icon")
+            Assert.IsType(Of Drawing.Icon)(icon)
+        Next
+        Assert.IsType(Of Drawing.Bitmap)(New ComponentModel.ComponentResourceManager(GetType(RD.FmDesigner)).GetObject("BtnUndo.Image"))
+        Assert.StartsWith("帳票に表示する列", RD.My.Resources.wizard_guide_gen_select)
+        Assert.Equal(9, RD.My.Resources.dropdown_button.Height)
+    End Sub
+
+    <Fact>
     Public Sub FieldNamesAreQuotedOnlyWhenTheExpressionNeedsIt()
         Assert.Equal("金額", RD.DesignerUtil.SanitizeField("金額"))
         Assert.Equal("'unit price'", RD.DesignerUtil.SanitizeField("unit price"))

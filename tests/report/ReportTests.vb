@@ -68,8 +68,8 @@ Public Class ReportTests
                  "group", H("contents", L(bg)))
     End Function
 
-    Private Shared Function Fill(desc As Hashtable, records As Integer) As ReportPages
-        Dim report As New Report(New ReportDesign(desc, New ReportSetting()))
+    Private Shared Function Fill(desc As Hashtable, records As Integer, Optional setting As ReportSetting = Nothing) As ReportPages
+        Dim report As New Report(New ReportDesign(desc, If(setting, New ReportSetting())))
         report.Fill(New Items(records))
         Return report.GetPages()
     End Function
@@ -165,8 +165,27 @@ Public Class ReportTests
         Assert.Throws(Of EvalException)(Function() ev.Eval("(+ 1 2"))
     End Sub
 
+    ''' <summary>Answers what the test sets, like the program's runner method answers the output format.</summary>
+    Private Class FormatMethod
+        Implements jp.co.teltarix.report.method.IMethod
+        Public Value As String
+        Public Function Exec(evaluator As Evaluator, param As String, scope As String, unit As String) As Object Implements jp.co.teltarix.report.method.IMethod.Exec
+            Return Value
+        End Function
+        Public Function GetAvaliableContext() As Report.EEvalContext Implements jp.co.teltarix.report.method.IMethod.GetAvaliableContext
+            Return 0
+        End Function
+    End Class
+
     <Fact> Public Sub PdfIsAValidFileHoldingTheValues()
-        Dim pages = Fill(ListDesc(), 25)
+        Dim setting As New ReportSetting()
+        Dim fmt As New FormatMethod()
+        setting.MethodMap.Add("fmt", fmt)
+        Dim desc = ListDesc()
+        desc("group")("contents")(0)("elements").Add(El("text", 0, 0, 100, 20, "text", "as #{fmt}"))
+        Dim pages = Fill(desc, 25, setting)
+        ' Values are taken again while rendering.
+        fmt.Value = "pdf"
         Dim ms As New MemoryStream()
         pages.Render(New jp.co.teltarix.report.renderer.pdf.PdfRenderer(ms, New jp.co.teltarix.report.renderer.pdf.PdfRendererSetting()))
         Dim bytes = ms.ToArray()
@@ -182,6 +201,7 @@ Public Class ReportTests
         For k As Integer = 1 To n - 1
             Assert.StartsWith(k & " 0 obj", s.Substring(CInt(lines(2 + k).Substring(0, 10))))
         Next
+        Assert.Contains("(as pdf) Tj", s)
         Assert.Contains("(item07) Tj", s)
         Assert.Contains("(32,500) Tj", s)
         ' Japanese text goes in UTF-16 through the CID font: 計 is U+8A08.
@@ -209,10 +229,10 @@ Public Class ReportTests
         Assert.Contains("32,500", all)
         Assert.Equal(3, all.Where(Function(t) t = "Name").Count())
 
-        ' The Excel-sheet form: header once, then every record.
+        ' The Excel-sheet form: header once, then every record (no page breaks, max_count neither).
         Dim desc = H("excel_sheet", True, "paper", H("size", H("width", 4000, "height", 1000)), "group", H("contents", L(
             H("every_page", True, "size", H("initial", 15), "elements", L(El("text", 0, 0, 50, 15, "text", "Name"))),
-            H("group", H("detail", True, "contents", L(H("size", H("initial", 15), "elements", L(El("field", 0, 0, 50, 15, "exp", ".name")))))))))
+            H("group", H("detail", True, "layout", H("max_count", 50), "contents", L(H("size", H("initial", 15), "elements", L(El("field", 0, 0, 50, 15, "exp", ".name")))))))))
         Dim report As New Report(New ReportDesign(desc, New ReportSetting()))
         report.Fill(New Items(120))
         Assert.True(report.GetPages().Count > 1)

@@ -32,10 +32,12 @@ touch "$D/odbc.ini"
 chown -R postgres:postgres "$D/pg"
 chmod 755 "$D"
 if [ ! -f "$D/pg/data/PG_VERSION" ]; then
-  su postgres -c "$PGBIN/initdb -D $D/pg/data -U postgres -A trust -E UTF8 --locale=C.UTF-8" >&2
+  su postgres -c "$PGBIN/initdb -D $D/pg/data -U postgres -A trust -E UTF8 --locale=C.UTF-8" >"$D/initdb.log" 2>&1 ||
+    { cat "$D/initdb.log" >&2; exit 1; }
 fi
 if ! su postgres -c "$PGBIN/pg_ctl -D $D/pg/data status" >/dev/null 2>&1; then
-  su postgres -c "$PGBIN/pg_ctl -D $D/pg/data -l $D/pg/log -w -o '-p 5433 -k $D/pg -c listen_addresses=127.0.0.1' start" >&2
+  su postgres -c "$PGBIN/pg_ctl -D $D/pg/data -l $D/pg/log -w -o '-p 5433 -k $D/pg -c listen_addresses=127.0.0.1' start" >/dev/null ||
+    { cat "$D/pg/log" >&2; exit 1; }
 fi
 PSQL="$PGBIN/psql -X -q -v ON_ERROR_STOP=1 -h 127.0.0.1 -p 5433 -U postgres"
 if [ -z "$($PSQL -d postgres -tAc "select 1 from pg_database where datname = 'sample'")" ]; then

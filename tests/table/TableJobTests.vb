@@ -106,6 +106,7 @@ Public Class TableJobTests
             t.Mouse("move", New Point(border.X + 30, 10))
             t.Mouse("up", New Point(border.X + 30, 10))
             Assert.Equal(150, t.Cols(1).Size)
+            Assert.Equal("Sato,Suzuki,Takahashi,Tanaka", t.Values("name"))
             t.Mouse("double", New Point(t.RenderCache.Cols(3).To, 10), System.Windows.Forms.MouseButtons.Left)
             Assert.InRange(t.Cols(3).Size, 20, 50)
             t.Cols(2).Visible = False

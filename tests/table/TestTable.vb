@@ -86,7 +86,7 @@ Public Class TestTable
         Select Case kind
             Case "down" : OnMouseDown(e)
             Case "move" : OnMouseMove(e)
-            Case "up" : OnMouseUp(e)
+            Case "up" : OnMouseUp(e) : OnMouseClick(e)
             Case "click" : OnMouseDown(e) : OnMouseUp(e) : OnMouseClick(e)
             Case "wheel" : OnMouseWheel(New MouseEventArgs(button, 0, p.X, p.Y, -120))
             Case "double" : OnMouseMove(e) : OnMouseDown(e) : OnMouseDoubleClick(e) : OnMouseUp(e)
