@@ -41,6 +41,8 @@ Public Class FmBackground
 
     Private Sub _UpdateState()
         Dim has = Controller.Env.BackgroundImage IsNot Nothing
+        ' The preview lays the same image under its pages.
+        Controller.Env.BackgroundSetting.Image = Controller.Env.BackgroundImage
         Me.BtnClear.Enabled = has
         Me.LblImage.Text = If(has, Controller.Env.BackgroundImage.Width & " x " & Controller.Env.BackgroundImage.Height, "画像なし")
         If Controller.FmDesigner IsNot Nothing Then

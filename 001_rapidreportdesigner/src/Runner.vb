@@ -341,6 +341,7 @@ Public Class Runner
 			Using fout As New FileStream(filePath, FileMode.Create)
 				Dim workbook As New XSSFWorkbook
 				Dim renderer As New XlsxRenderer(workbook)
+				renderer.Setting.ElementRendererMap = Me.Controller.Env.XlsxElementRendererMap
 				renderer.NewSheet("report")
 				' A missing "excel_sheet" converts to False, so the report is rendered page by
 				' page.

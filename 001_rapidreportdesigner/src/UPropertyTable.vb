@@ -579,8 +579,10 @@ Public Class UPropertyTable
             Exit Sub
         End If
         If record Is Nothing OrElse Not _RowDefs.ContainsKey(record) Then
-            Me.Controller.FmDesigner.LblPropertyHelpKey.Text = ""
-            Me.Controller.FmDesigner.TxtPropertyHelp.Text = ""
+            ' No row entered: the help of the component shown (report, group, content, element type).
+            Dim type As String = If(_Properties Is Nothing, Nothing, _Properties.HelpType)
+            Me.Controller.FmDesigner.LblPropertyHelpKey.Text = If(type, "")
+            Me.Controller.FmDesigner.TxtPropertyHelp.Text = If(type Is Nothing OrElse Me.Controller.Env.ComponentHelp Is Nothing, "", CStr(Me.Controller.Env.ComponentHelp(type)))
         Else
             Me.Controller.FmDesigner.LblPropertyHelpKey.Text = GetKey(record) & "  " & GetKeyJa(record)
             Me.Controller.FmDesigner.TxtPropertyHelp.Text = GetHelp(record)

@@ -49,6 +49,14 @@ Public Class CComboInputProvider
     End Sub
 
     ''' <summary>
+    ''' A value of the select table as the field holds it (converted to the schema's type, as
+    ''' CInputFieldProviderBase.ValueRegularize does), so the two compare equal.
+    ''' </summary>
+    Private Function regularizeValue(v As Object) As Object
+        Return Me.Schema.Regularize(CValue.Regularize(Cast.MCast.NullToNothing(v), Me.Schema.ValueType))
+    End Function
+
+    ''' <summary>
     ''' The text of the select table row whose value field equals the value; without such a row the
     ''' value itself.
     ''' </summary>
@@ -56,7 +64,7 @@ Public Class CComboInputProvider
         If value Is Nothing Then Return Nothing
         If selectTable IsNot Nothing Then
             For Each r As DataRow In selectTable.Rows
-                If value.Equals(Me.Schema.Regularize(Cast.MCast.NullToNothing(r(Me.Schema.Relation.FieldName)))) Then
+                If value.Equals(Me.regularizeValue(r(Me.Schema.Relation.FieldName))) Then
                     Return URichComboBox.DisplayString(r, Me.DisplayFields, Me.DisplayProviders, Me.Schema.Relation.ComboSplitString)
                 End If
             Next
@@ -74,7 +82,7 @@ Public Class CComboInputProvider
         t.Columns.Add("_DISP", GetType(String))
         If Me.Schema.Relation.ComboAllowNull AndAlso Me.Schema.Relation.ComboNullItem Then t.Rows.Add(DBNull.Value, "")
         For Each r As DataRow In selectTable.Rows
-            t.Rows.Add(r(Me.Schema.Relation.FieldName), URichComboBox.DisplayString(r, Me.DisplayFields, Me.DisplayProviders, Me.Schema.Relation.ComboSplitString))
+            t.Rows.Add(If(Me.regularizeValue(r(Me.Schema.Relation.FieldName)), DBNull.Value), URichComboBox.DisplayString(r, Me.DisplayFields, Me.DisplayProviders, Me.Schema.Relation.ComboSplitString))
         Next
         Return t
     End Function
