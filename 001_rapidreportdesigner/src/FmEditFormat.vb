@@ -78,6 +78,9 @@ Public Class FmEditFormat
         Catch ex As FormatException
             Return "書式が正しくありません"
         End Try
+        ' A format that does not fit a kind gives back its own text (a date format on the number);
+        ' that sample is left out when the other kind shows one.
+        If samples.Count > 1 Then samples.Remove(format)
         Return String.Join(" / ", samples)
     End Function
 

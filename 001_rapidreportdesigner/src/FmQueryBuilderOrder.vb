@@ -21,7 +21,7 @@ Public Class FmQueryBuilderOrder
 
     Public Setup As QueryBuilder.SetupOrder
 
-    Private Sub FmSqlBuilderOrder_Resize(sender As Object, e As EventArgs) Handles Me.Resize
+    Private Sub FmSqlBuilderOrder_Resize(sender As Object, e As EventArgs) Handles Me.Resize, Me.Shown
         ' The two tables share the width left after a 90-pixel margin. For example, Width 800
         ' gives 355, so the left table is 325 wide at x=10 and the right one is 385 wide at x=387.
         Dim table_horizontal_width As Integer = (Me.Width - 90) / 2

@@ -174,6 +174,15 @@ Public Class UConditionTable
     End Sub
 
     ''' <summary>
+    ''' The form loads its tables after SafeInit, and loading clears a pick-list that has no
+    ''' builder, so the column list set in Setup is given again here.
+    ''' </summary>
+    Public Overrides Sub Load()
+        MyBase.Load()
+        CType(MyBase.Content.RecordProvider.FieldDescs(FLD_COND_COLNAME).Provider, CInputFieldProviderBase).SelectTable = _CreateConditionFieldSelectTable()
+    End Sub
+
+    ''' <summary>
     ''' Each condition is replayed through validation so its fields are built the same way as
     ''' with user input.
     ''' </summary>

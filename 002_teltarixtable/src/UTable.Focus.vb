@@ -288,7 +288,7 @@ Partial Public Class UTable
         Next
         For i As Integer = 0 To l.Cols - 1
             Dim k As Integer = If(last, l.Col + l.Cols - 1 - i, l.Col + i)
-            If k < Cols.Count Then c = cols.IndexOf(Cols(k))
+            If k < Me.Cols.Count Then c = cols.IndexOf(Me.Cols(k))
             If c >= 0 Then Exit For
         Next
         Return New Point(c, r)

@@ -216,6 +216,8 @@ Public Class CDropDown
     Private Sub DropDownForm_Decide(r As UTable.CRecord) Handles DropDownForm.Decide
         _decide(r, True)
         DropDownClose()
+        ' The click activated the pop-up; the keys go back to the target, as after DropDown.
+        targetControl.Focus()
     End Sub
 
     Private Sub _decide(r As UTable.CRecord, decide As Boolean)

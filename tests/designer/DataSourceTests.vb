@@ -170,7 +170,7 @@ Public Class DataSourceTests
         saved.ColNames.Add("gone")
         runner.Instance.DataSrcDB.Query = saved
         Dim invalid As String = Nothing
-        Dim designerCols As String = Nothing
+        Dim designerCols As String = Nothing, orderFits As Boolean = False
         Using robot As New Robot()
             robot.StartAt("BtnDataBase")
             robot.On(Of FmSetupDBSelect)(Sub(f)
@@ -203,6 +203,8 @@ Public Class DataSourceTests
                                                 End Sub)
             robot.On(Of FmQueryBuilder)(Sub(f) Click(f, "BtnOrder"))
             robot.On(Of FmQueryBuilderOrder)(Sub(f)
+                                                 ' Once shown, the tables end above the buttons (the form is scaled after its Resize set them).
+                                                 orderFits = C(Of Control)(f, "TblOrderCols").Bottom < C(Of Control)(f, "BtnOk").Top
                                                  ClickField(f, "TblBaseCols", "col_name", "qty", "btn_select")
                                                  C(Of UTable)(f, "TblOrderCols").Content.Records(0).Fields("cmb_direction").Value = "desc"
                                                  Click(f, "BtnOk")
@@ -216,6 +218,7 @@ Public Class DataSourceTests
             robot.AssertDone()
         End Using
         Assert.Equal("列 orders.gone が見つかりません。", invalid.Trim())
+        Assert.True(orderFits)
         Assert.Equal("id,customer_id,item,qty,price,order_date,c_name,c_city", designerCols)
         Dim src = runner.Instance.DataSrcDB
         Dim sql = src.Query.CreateQuery(runner, src.GetDataProvider(), Nothing)

@@ -119,9 +119,12 @@ Public Class FetchOutputTests
 
         Dim runner = NewRunner(New ExecuteOptions With {.ReportRunnerFilePath = rrrn})
         Dim ids As New List(Of Object), pages As Integer = -1, condRows As Integer = -1, found As Boolean = False, multi As Boolean = False
+        Dim colChoices As DataTable = Nothing
         Using robot As New DataSourceTests.Robot()
             robot.On(Of FmFetchDBBuild)(Sub(f)
                                             condRows = f.TblCond.Content.Records.Count
+                                            ' The column combo keeps its list after the form has loaded its tables.
+                                            colChoices = CType(f.TblCond.Content.RecordProvider.FieldDescs("_cond_colname").Provider, teltarix.common.CInputFieldProviderBase).SelectTable
                                             f.BtnPreview.PerformClick()
                                         End Sub)
             robot.On(Of FmPrintPreview)(Sub(f)
@@ -142,6 +145,7 @@ Public Class FetchOutputTests
             Assert.False(robot.TimedOut, String.Join("/", robot.Messages))
         End Using
         Assert.Equal(3, condRows)
+        Assert.Equal(3, colChoices.Rows.Count)
         Assert.Equal(New Object() {102, 104}, ids.Select(Function(v) CObj(CInt(v))).ToArray())
         Assert.Equal(1, pages)
         Assert.True(found)

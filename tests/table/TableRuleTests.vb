@@ -164,4 +164,13 @@ Public Class TableRuleTests
             Assert.Equal("fixed", f.Value)
         End Using
     End Sub
+    <Fact> Public Sub PasteLandsInTheFocusedColumnWhenFirstColumnsAreNotSelectable()
+        Using t = TestTable.Create(People)
+            t.NotSelectableCols = 1
+            t.F(0, "name").Focus()
+            t.ClipboardPaste("x" & vbTab & "y" & vbCrLf, False)
+            Assert.Equal("x", t.F(0, "name").Value)
+            Assert.Equal("y", t.F(0, "city").Value)
+        End Using
+    End Sub
 End Class
