@@ -102,30 +102,24 @@ Public Class FmFetch
     End Sub
 
     Private Sub BtnPdf_Click(sender As Object, e As EventArgs) Handles BtnPdf.Click
-        Dim dc As DataCompound = _CreateDataCompound()
-        If dc IsNot Nothing Then
-            Dim path As String = _AskOutputPath("PDFファイル(*.pdf)|*.pdf")
-            If path IsNot Nothing Then
-                Try
-                    Using Me.WaitCursorBlock()
-                        Me.Runner.ExecuteOutputPdf(Me.Runner.GetPages(dc), path)
-                    End Using
-                    MessageBox.Show(path & "を保存しました", "確認")
-                Catch ex As Exception
-                    MessageBox.Show(path & "の保存に失敗しました" & vbCrLf & ex.Message, "確認")
-                End Try
-            End If
-        End If
+        _Output("PDFファイル(*.pdf)|*.pdf", AddressOf Me.Runner.ExecuteOutputPdf)
     End Sub
 
     Private Sub BtnExcel_Click(sender As Object, e As EventArgs) Handles BtnExcel.Click
+        _Output("Excelファイル(*.xlsx)|*.xlsx", AddressOf Me.Runner.ExecuteOutputExcel)
+    End Sub
+
+    ''' <summary>
+    ''' データを取得し、尋ねた出力先へ write で書き出す。
+    ''' </summary>
+    Private Sub _Output(ByVal filter As String, ByVal write As Action(Of ReportPages, String))
         Dim dc As DataCompound = _CreateDataCompound()
         If dc IsNot Nothing Then
-            Dim path As String = _AskOutputPath("Excelファイル(*.xlsx)|*.xlsx")
+            Dim path As String = _AskOutputPath(filter)
             If path IsNot Nothing Then
                 Try
                     Using Me.WaitCursorBlock()
-                        Me.Runner.ExecuteOutputExcel(Me.Runner.GetPages(dc), path)
+                        write(Me.Runner.GetPages(dc), path)
                     End Using
                     MessageBox.Show(path & "を保存しました", "確認")
                 Catch ex As Exception
