@@ -119,12 +119,16 @@ Public Class FetchOutputTests
 
         Dim runner = NewRunner(New ExecuteOptions With {.ReportRunnerFilePath = rrrn})
         Dim ids As New List(Of Object), pages As Integer = -1, condRows As Integer = -1, found As Boolean = False, multi As Boolean = False
-        Dim colChoices As DataTable = Nothing
+        Dim colChoices As DataTable = Nothing, methodText As String = Nothing
         Using robot As New DataSourceTests.Robot()
             robot.On(Of FmFetchDBBuild)(Sub(f)
                                             condRows = f.TblCond.Content.Records.Count
                                             ' The column combo keeps its list after the form has loaded its tables.
                                             colChoices = CType(f.TblCond.Content.RecordProvider.FieldDescs("_cond_colname").Provider, teltarix.common.CInputFieldProviderBase).SelectTable
+                                            ' The method column shows its caption, not the enum's number.
+                                            Dim fld = f.TblCond.Content.Records(0).Fields("_cond_method")
+                                            Dim mp = CType(fld.Desc.Provider, teltarix.common.CInputFieldProviderBase)
+                                            methodText = mp.Provider().FormatValue(fld.Value, mp.SelectTable)
                                             f.BtnPreview.PerformClick()
                                         End Sub)
             robot.On(Of FmPrintPreview)(Sub(f)
@@ -132,7 +136,6 @@ Public Class FetchOutputTests
                                             For i As Integer = 0 To f.DataCompound.DataSource.Size - 1
                                                 ids.Add(f.DataCompound.DataSource.Get(i, "id"))
                                             Next
-                                            Shot("preview_db.png")
                                             ' A search also fills the search panel; multi-page view replaces the single page.
                                             f.PrintPreviewSearch.TxtSearch.Text = "みかん"
                                             found = f.PrintPreviewSearch.SearchNext() AndAlso f.PrintPreviewSearchPanel.LstResult.Items.Count = 1
@@ -146,6 +149,7 @@ Public Class FetchOutputTests
         End Using
         Assert.Equal(3, condRows)
         Assert.Equal(3, colChoices.Rows.Count)
+        Assert.Equal("以上", methodText)
         Assert.Equal(New Object() {102, 104}, ids.Select(Function(v) CObj(CInt(v))).ToArray())
         Assert.Equal(1, pages)
         Assert.True(found)
@@ -399,15 +403,6 @@ Public Class FetchOutputTests
         fm.GetType().GetMethod("_ExportCsv", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(fm, {csvPath})
         Assert.Equal("""id"",""item"",""qty""," & vbCrLf & """1"",""a"",""10""," & vbCrLf & """3"",""c"",""30""," & vbCrLf,
                      File.ReadAllText(csvPath, Encoding.GetEncoding("shift_jis")))
-    End Sub
-
-    Private Shared Sub Shot(name As String)
-        Try
-            Application.DoEvents()
-            Dim p = Process.Start(New ProcessStartInfo("import", "-window root " & Path.Combine(Path.GetTempPath(), name)) With {.UseShellExecute = False})
-            p.WaitForExit(10000)
-        Catch ex As Exception
-        End Try
     End Sub
 
 End Class
