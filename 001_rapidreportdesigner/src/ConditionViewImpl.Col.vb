@@ -66,6 +66,7 @@ Partial Public Class Conditions
                 Case EMethod.NOTEQ
                     Dim orList As List(Of Object) = _FilledParams()
                     For Each param As Object In orList
+                        If sb.Length > 0 Then sb.Append(" and ")
                         _SetNotEq(fc, sg, param, sb)
                     Next
 
@@ -91,6 +92,7 @@ Partial Public Class Conditions
                 Case EMethod.NOTLIKE
                     Dim orList As List(Of Object) = _FilledParams()
                     For Each param As Object In orList
+                        If sb.Length > 0 Then sb.Append(" and ")
                         _SetNotLike(sg, param, sb)
                     Next
 

@@ -80,7 +80,7 @@ Public Module Fetch
             ci = r.Read()
         End While
 
-        rec.Add(sb.ToString)
+        rec.Add(ParseValue(sb.ToString))
 
         Return rec
 

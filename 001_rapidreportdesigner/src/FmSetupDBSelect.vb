@@ -116,6 +116,7 @@ Public Class FmSetupDBSelect
 
     Private Sub BtnQueryEdit_Click(sender As Object, e As EventArgs) Handles BtnQueryEdit.Click
         If _Store() Then
+            Me.Setup.DataSrc().ConName = DesignerUtil.EmptyToNull(Me.TxtConName.Text)
             Me.Setup.DataSrc().Mode = DataSrcDB.EMode.EDIT
             Me.Setup.Step = SetupDB.EStep.QUERYEDIT
             Me.Close()

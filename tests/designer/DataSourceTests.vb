@@ -236,7 +236,7 @@ Public Class DataSourceTests
         Const sql As String = "select o.item 品名, c.name, o.order_date from orders o join customers c on c.id = o.customer_id order by o.id"
         Dim sqlPath = IO.Path.Combine(IO.Path.GetTempPath(), "datasource-test.sql")
         IO.File.Delete(sqlPath)
-        Dim designerCols As String = Nothing
+        Dim designerCols As String = Nothing, shownName As String = Nothing
         Using robot As New Robot()
             robot.StartAt("BtnDataBase")
             ' The string goes through the builder, which puts the right database in.
@@ -248,9 +248,13 @@ Public Class DataSourceTests
                                               C(Of TextBox)(f, "TxtDatabase").Text = "sample"
                                               Click(f, "BtnOk")
                                           End Sub)
-            robot.On(Of FmSetupDBSelect)(Sub(f) Click(f, "BtnQueryEdit"))
+            robot.On(Of FmSetupDBSelect)(Sub(f)
+                                              C(Of TextBox)(f, "TxtConName").Text = "MY"
+                                              Click(f, "BtnQueryEdit")
+                                          End Sub)
             ' Saved to a .sql file and loaded back from it.
             robot.On(Of FmSetupDBQueryEdit)(Sub(f)
+                                                 shownName = C(Of Label)(f, "LblProviderInfo").Text
                                                  C(Of TextBox)(f, "TxtQuery").Text = sql
                                                  Click(f, "BtnSave")
                                              End Sub)
@@ -274,6 +278,8 @@ Public Class DataSourceTests
         End Using
         Assert.Equal(sql, IO.File.ReadAllText(sqlPath, Text.Encoding.GetEncoding("shift_jis")))
         Assert.Equal("品名,name,order_date", designerCols)
+        Assert.Equal("MY", shownName)
+        Assert.Equal("MY", runner.Instance.DataSrcDB.ConName)
         Assert.Equal("得意先", runner.Instance.Cols.GetByName("name").Caption)
         Assert.Equal(Fetch.EType.DATE, runner.Instance.Cols.GetByName("order_date").Type)
         Assert.Contains(sql, runner.Controller.Env.RecentQueries.Cast(Of String))

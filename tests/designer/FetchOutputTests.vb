@@ -177,6 +177,33 @@ Public Class FetchOutputTests
         Assert.Equal("where 1 = 1 and ""PRIMARY__"".""qty"" between 10 and 100 and ( ""PRIMARY__"".""item"" = 'a' or ""PRIMARY__"".""id"" is null ) ", sql)
     End Sub
 
+    ' Job 17: "以外" and "含まない" with several values, on a joined column, run on PostgreSQL.
+    <Fact>
+    Public Sub NotEqualAndNotLikeWithSeveralValuesFetch()
+        Dim runner = NewRunner()
+        With runner.Instance.DataSrcDB
+            .ConString = System.Environment.GetEnvironmentVariable("TEST_PG_ODBC")
+            .Mode = DataSrcDB.EMode.BUILD
+            .Query = New Query(Query.EDBType.POSTGRES) With {.TableName = "orders"}
+            .Query.ColNames.AddRange({"id", "item"})
+            Dim join As New Query.JoinTable() With {.TableName = "customers", .Alias = "c", .JoinType = Query.EJoinType.INNER}
+            join.JoinCols.Add(New Query.JoinCol("id", Nothing, "customer_id"))
+            join.ColNames.Add("city")
+            .Query.JoinTables.Add(join)
+        End With
+        SetCols(runner)
+        runner.Instance.Cols.AddCol("c_city", Fetch.EType.STRING)
+        Dim ids = Function(tbl As String, col As String, method As Conditions.EMethod, values As Object())
+                      Dim conds As New Conditions
+                      conds.Add(New Conditions.Col(True, tbl, col, runner.Instance.Cols.GetByName(Query.GetAliasColName(tbl, col)), method, Conditions.EJoinType.AND))
+                      conds(0).Params.AddRange(values)
+                      Dim ds = runner.Instance.DataSrcDB.GetDataSource(runner, New Hashtable From {{"db_build", conds.GetParam()}}, runner.Controller.Env.GetRunnerMethod())
+                      Return Enumerable.Range(0, ds.Size).Select(Function(i) CInt(ds.Get(i, "id"))).OrderBy(Function(i) i).ToArray()
+                  End Function
+        Assert.Equal({103}, ids("c", "city", Conditions.EMethod.NOTEQ, {"大阪", "東京", Nothing, Nothing}))
+        Assert.Equal({103, 105}, ids(Nothing, "item", Conditions.EMethod.NOTLIKE, {"ボ", "ん", Nothing, Nothing}))
+    End Sub
+
     ' Job 17: the query edited before the fetch (FmFetchDBEdit) replaces the saved one.
     <Fact>
     Public Sub DbEditedQueryFetch()
@@ -240,6 +267,26 @@ Public Class FetchOutputTests
         End Using
         Assert.Equal({"apple", "pear"}, items.ToArray())
         Assert.Equal(other, CStr(runner.LoadParam()("file")("path")))
+    End Sub
+
+    ' Job 18: the last field of a CSV row is parsed like the others: a date there takes its format.
+    <Fact>
+    Public Sub CsvDateInTheLastColumnIsFormatted()
+        Dim csvPath As String = Path.Combine(_Dir, "d.csv")
+        File.WriteAllText(csvPath, "id,day" & vbCrLf & "1,2024/05/10" & vbCrLf, Encoding.GetEncoding("shift_jis"))
+        Dim runner = NewRunner()
+        runner.Instance.DataSrcType = rapidreport.designer.Runner.EDataSrcType.FILE
+        runner.Instance.DataSrcFile.Path = csvPath
+        runner.Instance.Cols = New Fetch.Cols()
+        runner.Instance.Cols.AddCol("id", Fetch.EType.NUMBER)
+        runner.Instance.Cols.AddCol("day", Fetch.EType.DATE)
+        runner.Instance.ReportDesc = ReportDesc("t", ".id", ".day")
+        runner.Instance.ReportDesc("group")("contents")(1)("group")("contents")(0)("elements")(1)("formatter") =
+            New Hashtable From {{"type", "default"}, {"format", "M/d"}}
+        Dim rrrn As String = Path.Combine(_Dir, "d.rrrn"), pdf As String = Path.Combine(_Dir, "d.pdf")
+        runner.Save(rrrn)
+        Assert.Equal(0, Main(rrrn, "-pdf", pdf))
+        Assert.Contains("(5/10)", PdfText(pdf))
     End Sub
 
     ' Job 18: typed rows: several added at once through FmRecordCount, one copied, one removed.
