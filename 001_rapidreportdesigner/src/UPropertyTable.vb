@@ -171,14 +171,14 @@ Public Class UPropertyTable
         If type = "bool" Then
             schema = MSCM.Bool()
         ElseIf selectTable IsNot Nothing Then
-            schema = MSCM.String(100, ImeMode.Disable).FieldNameIs("value").ControlTypeIs(MEnum.EControlType.COMBOBOX) _
+            schema = MSCM.String(100, ImeMode.Disable).FieldNameIs("value") _
                 .DropDownFieldsAre(MSCM.String(100, ImeMode.Disable).FieldNameIs("caption")).DropDownWithValueIs(False).ComboDisplayWithValueIs(False)
         Else
             Dim ime As ImeMode = ImeMode.Disable
             If def("ime") AndAlso Me.Controller.Env.DesignerSetting.ImeControl Then
                 ime = ImeMode.On
             End If
-            schema = MSCM.String(100000, ime)
+            schema = MSCM.String(100000, ime, type = "text" OrElse type = "comment")
         End If
         schema.KeyIs(key).CaptionIs(caption)
 

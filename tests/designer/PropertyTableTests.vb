@@ -43,10 +43,11 @@ Public Class PropertyTableTests
     End Function
 
     ''' <summary>Types a value into a property's field and leaves it, as the user does.</summary>
-    Private Shared Sub Enter(t As UPropertyTable, key As String, value As Object)
-        Dim f As CInputField = Field(t, key)
-        f.Value = value
-        f.RaiseValidate()
+    Private Shared Sub Enter(t As UPropertyTable, key As String, value As String)
+        t.Focus()
+        t.FocusField = Field(t, key)
+        CType(t.StartEdit(), Control).Text = value
+        t.LeaveEdit("ENTER")
         Application.DoEvents()
     End Sub
 
@@ -118,11 +119,11 @@ Public Class PropertyTableTests
             Using robot As New DataSourceTests.Robot()
                 c.SelectElement(cd, Elem(c, 0))
                 robot.On(Of FrmEditText)(Sub(f)
-                                             SetText(f, "TxtText", "a#{.name}")
+                                             SetText(f, "TxtText", "TOTAL" & vbCrLf & "#{.name}")
                                              Ok(f, "BtnOK")
                                          End Sub)
                 PushButton(t, "text")
-                Assert.Equal("a#{.name}", Elem(c, 0)("text"))
+                Assert.Equal("TOTAL" & vbCrLf & "#{.name}", Elem(c, 0)("text"))
 
                 c.SelectElement(cd, Elem(c, 1))
                 robot.On(Of FrmEditExpWithMock)(Sub(f)
@@ -147,6 +148,12 @@ Public Class PropertyTableTests
                 Assert.Equal("default", Elem(c, 1)("formatter")("type"))
 
                 c.SelectGroup(c.Env.ReportDesign.GroupDesign)
+                robot.On(Of FrmEditComment)(Sub(f)
+                                                SetText(f, "TxtComment", "A" & vbCrLf & "B")
+                                                Ok(f, "BtnOk")
+                                            End Sub)
+                PushButton(t, "comment")
+                Assert.Equal("A" & vbLf & "B", c.Env.ReportDesign.GroupDesign.Desc("comment"))
                 robot.On(Of FrmEditSortKeys)(Sub(f)
                                                  SetText(f, "TxtKeys", "name,^price")
                                                  Ok(f, "BtnOK")
@@ -179,6 +186,14 @@ Public Class PropertyTableTests
             Assert.Equal("20", Field(t, "paper.margin.top").Value)
             Assert.Equal(20, CInt(c.Env.ReportDesign.Desc("paper")("margin")("top")))
             Assert.Equal(steps, c.UndoBuffer.Buff.Count)
+            ' A value typed into a drop-down property that is not in its list.
+            c.SelectElement(c.Env.ReportDesign.GroupDesign.ContentDesigns(0), Elem(c, 0))
+            Enter(t, "halign", "center")
+            Using robot As New DataSourceTests.Robot()
+                Enter(t, "halign", "middle")
+                Assert.Equal({"「横位置」には一覧の値を指定してください"}, robot.Messages)
+            End Using
+            Assert.Equal("center", Elem(c, 0)("halign"))
         Finally
             fm.Runner.Step = Runner.EStep.FETCH
             fm.Close()
