@@ -27,6 +27,8 @@ Namespace jp.co.teltarix.report.renderer.xlsx
         Public Sheet As ISheet
         Public Setting As New XlsxRendererSetting()
         Private _Row As Integer = 0
+        ''' <summary>The elements of all pages, whose left edges make one column grid for the whole output.</summary>
+        Private _AllItems As List(Of PageItem) = Nothing
 
         Public Sub New(ByVal workbook As IWorkbook)
             Me.Workbook = workbook
@@ -40,6 +42,7 @@ Namespace jp.co.teltarix.report.renderer.xlsx
 
         Public Sub BeginReport(ByVal report As Report) Implements IRenderer.BeginReport
             If Me.Sheet Is Nothing Then Me.NewSheet("report")
+            Me._AllItems = report.Pages.SelectMany(Function(p) p.Items).ToList()
         End Sub
 
         ''' <summary>Each page goes below the previous one.</summary>
@@ -63,15 +66,18 @@ Namespace jp.co.teltarix.report.renderer.xlsx
         End Sub
 
         Private Sub _RenderItems(ByVal report As Report, ByVal items As List(Of PageItem))
-            Dim shown = items.Where(Function(i) i.Data IsNot Nothing AndAlso i.Design.Get("type") IsNot Nothing AndAlso
-                                        Me.Setting.ElementRendererMap.ContainsKey(i.Design.Get("type"))).ToList()
+            Dim isShown = Function(i As PageItem) i.Data IsNot Nothing AndAlso i.Design.Get("type") IsNot Nothing AndAlso
+                                        Me.Setting.ElementRendererMap.ContainsKey(i.Design.Get("type"))
+            Dim shown = items.Where(isShown).ToList()
             Dim key = Function(v As Single) Math.Round(v, 1)
             Dim tops = shown.Select(Function(i) key(Math.Min(i.Region.Top, i.Region.Bottom))).Distinct().OrderBy(Function(v) v).ToList()
-            Dim lefts = shown.Select(Function(i) key(Math.Min(i.Region.Left, i.Region.Right))).Distinct().OrderBy(Function(v) v).ToList()
+            Dim lefts = If(Me._AllItems, items).Where(isShown).Select(Function(i) key(Math.Min(i.Region.Left, i.Region.Right))).Distinct().OrderBy(Function(v) v).ToList()
             For Each item As PageItem In shown
                 Dim r As Integer = Me._Row + tops.IndexOf(key(Math.Min(item.Region.Top, item.Region.Bottom)))
                 Dim c As Integer = lefts.IndexOf(key(Math.Min(item.Region.Left, item.Region.Right)))
                 Dim row As IRow = If(Me.Sheet.GetRow(r), Me.Sheet.CreateRow(r))
+                ' A cell already written keeps its value; the later element goes past the grid's columns.
+                If row.GetCell(c) IsNot Nothing Then c = Math.Max(lefts.Count, row.LastCellNum)
                 Dim env As New RenderingEnv With {.Workbook = Me.Workbook, .Sheet = Me.Sheet, .Cell = row.CreateCell(c), .Value = item.Value}
                 Me.Setting.ElementRendererMap(item.Design.Get("type")).Render(env, report.Design, item.Region, item.Design, item.Data)
             Next

@@ -68,13 +68,14 @@ Public Class FetchOutputTests
     End Function
 
     ''' <summary>Saves a .rrrn reading a CSV, and returns its path.</summary>
-    Private Function CsvReport(csvPath As String, title As String, Optional excelSheet As Boolean = False) As String
+    Private Function CsvReport(csvPath As String, title As String, Optional excelSheet As Boolean = False, Optional edit As Action(Of Hashtable) = Nothing) As String
         Dim runner = NewRunner()
         runner.Instance.DataSrcType = rapidreport.designer.Runner.EDataSrcType.FILE
         runner.Instance.DataSrcFile.Path = csvPath
         SetCols(runner)
         runner.Instance.ReportDesc = ReportDesc(title, ".id", ".item", ".qty")
         runner.Instance.ReportDesc("excel_sheet") = excelSheet
+        If edit IsNot Nothing Then edit(runner.Instance.ReportDesc)
         Dim p As String = Path.Combine(_Dir, "orders.rrrn")
         runner.Save(p)
         Return p
@@ -358,22 +359,52 @@ Public Class FetchOutputTests
     <InlineData(False)>
     <InlineData(True)>
     Public Sub ConsoleExcelWritesCells(excelSheet As Boolean)
-        Dim rrrn = CsvReport(Csv("a.csv", "7,apple,250", "8,pear,12"), "#{runner.format}", excelSheet)
+        Dim cells = ExcelCells(CsvReport(Csv("a.csv", "7,apple,250", "8,pear,12"), "#{runner.format}", excelSheet)).Values
+        Assert.Contains("excel", cells)
+        Assert.Contains("pear", cells)
+        Assert.Contains("250", cells)
+    End Sub
+
+    ''' <summary>Runs console -excel on the report and returns the cells of its sheet by address (A1).</summary>
+    Private Function ExcelCells(rrrn As String) As Dictionary(Of String, String)
         Dim xlsx As String = Path.Combine(_Dir, "out")
         Assert.Equal(0, Main(rrrn, "-excel", xlsx))
-        Dim cells As New List(Of String)
+        Dim cells As New Dictionary(Of String, String)
         Using fs As New FileStream(xlsx & ".xlsx", FileMode.Open, FileAccess.Read)
             Dim sheet = New NPOI.XSSF.UserModel.XSSFWorkbook(fs).GetSheetAt(0)
             For r As Integer = 0 To sheet.LastRowNum
                 If sheet.GetRow(r) Is Nothing Then Continue For
                 For Each c In sheet.GetRow(r).Cells
-                    cells.Add(c.ToString())
+                    cells(c.Address.ToString()) = c.ToString()
                 Next
             Next
         End Using
-        Assert.Contains("excel", cells)
-        Assert.Contains("pear", cells)
-        Assert.Contains("250", cells)
+        Return cells
+    End Function
+
+    ' Issue 15: one record a page, and a sum footer on the last page whose left edge (15) lies
+    ' before the item column; each field keeps one column on every page.
+    <Fact>
+    Public Sub ExcelKeepsAFieldInOneColumnOnEveryPage()
+        Dim cells = ExcelCells(CsvReport(Csv("a.csv", "7,apple,250", "8,pear,12"), "t", False,
+            Sub(d)
+                d("group")("contents")(1)("group")("layout") = New Hashtable From {{"max_count", 1}}
+                d("group")("contents").Add(New Hashtable From {{"size", New Hashtable From {{"initial", 20}}}, {"elements", New ArrayList From {
+                    New Hashtable From {{"type", "field"}, {"exp", "sum.qty"}, {"layout", New Hashtable From {{"x1", 15}, {"y1", 0}, {"x2", 100}, {"y2", 20}}}}}}})
+            End Sub))
+        Dim col = Function(v As String) cells.First(Function(kv) kv.Value = v).Key.TrimEnd("0123456789".ToCharArray())
+        Assert.Equal(col("apple"), col("pear"))
+        Assert.Equal(col("250"), col("12"))
+        Assert.Contains("262", cells.Values)
+    End Sub
+
+    ' Issue 15: in Excel-sheet mode the trial mark (x 0, y 0) falls in the first heading's cell; the
+    ' heading keeps it and the mark is still written.
+    <Fact>
+    Public Sub ExcelSheetKeepsTheFirstHeadingInItsCell()
+        Dim cells = ExcelCells(CsvReport(Csv("a.csv", "7,apple,250"), "Product", True, Sub(d) d("group")("contents")(0)("elements")(0)("layout")("x1") = 0))
+        Assert.Equal("Product", cells("A1"))
+        Assert.Contains("評価版", cells.Values)
     End Sub
 
     ' Job 23: -preview returns 0 when the preview is closed, -print returns 2 when the print dialog
