@@ -382,7 +382,7 @@ Public Class FetchOutputTests
         Return cells
     End Function
 
-    ' Issue 15: one record a page, and a sum footer on the last page whose left edge (15) lies
+    ' Job 22: one record a page, and a sum footer on the last page whose left edge (15) lies
     ' before the item column; each field keeps one column on every page.
     <Fact>
     Public Sub ExcelKeepsAFieldInOneColumnOnEveryPage()
@@ -398,7 +398,7 @@ Public Class FetchOutputTests
         Assert.Contains("262", cells.Values)
     End Sub
 
-    ' Issue 15: in Excel-sheet mode the trial mark (x 0, y 0) falls in the first heading's cell; the
+    ' Job 22: in Excel-sheet mode the trial mark (x 0, y 0) falls in the first heading's cell; the
     ' heading keeps it and the mark is still written.
     <Fact>
     Public Sub ExcelSheetKeepsTheFirstHeadingInItsCell()
