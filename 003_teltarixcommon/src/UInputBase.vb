@@ -633,7 +633,6 @@ Public MustInherit Class UInputBase
     Private Sub UInputBase_Enter(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Enter
         If InnerControl() IsNot Nothing Then
             ' Focus received by the container is passed straight on to the inner editor.
-            Me.InnerControl.Control.Select()
             Me.InnerControl.Control.Focus()
         End If
     End Sub

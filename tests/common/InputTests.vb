@@ -144,6 +144,28 @@ Public Class InputTests
         End Using
     End Sub
 
+    ''' <summary>Counts Enter on the input; a second, nested one is not passed on.</summary>
+    Private Class EnterCountingInput
+        Inherits TestInput
+        Public Entered As Integer
+        Protected Overrides Sub OnEnter(e As EventArgs)
+            Entered += 1
+            If Entered = 1 Then MyBase.OnEnter(e)
+        End Sub
+    End Class
+
+    <Fact> Public Sub ClickIntoAnotherInputEntersItOnce()
+        Dim code = Inp(MSCM.String(6).KeyIs("code"))
+        Dim price As New EnterCountingInput With {.Schema = MSCM.Number(8).KeyIs("price")}
+        Using f = TestForm.Open(code, price)
+            code.Select()
+            ' A mouse click focuses the inner box as Focus does.
+            price.InnerControl.Control.Focus()
+            Assert.Equal(1, price.Entered)
+            Assert.True(price.InnerControl.Control.Focused)
+        End Using
+    End Sub
+
     <Fact> Public Sub PostalCodeFillsTheAddressFromThePostalFile()
         Dim dir = Path.Combine(Path.GetTempPath, "common-postal-" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(dir)
