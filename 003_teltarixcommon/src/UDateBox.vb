@@ -406,6 +406,7 @@ Public Class UDateBox
             ' Runs inside a block so the text changes caused by remasking are not taken as user
             ' edits.
             Using Me.ignoreChangeBlock()
+                Dim text As String = If(Me.MaskedTextProvider Is Nothing, "", Me.MaskedTextProvider.ToString(False, False))
                 Me.Mask = Nothing
                 Me.TokenPositions = New Dictionary(Of CToken, Integer)
                 Dim mask As String = ""
@@ -417,6 +418,7 @@ Public Class UDateBox
                     mask = mask & item.GetMask(CInt(Me.Era), value)
                 Next
                 Me.Mask = mask
+                If Me.MaskedTextProvider.ToString(False, False) <> text Then Me.Text = text ' Mono's new mask drops the text
             End Using
         End If
     End Sub
@@ -1780,6 +1782,8 @@ Public Class UDateBox
             Me.ShowInTaskbar = False
 
             Me.cal.Font = target.Font
+            ' Mono's calendar draws no day numbers at a grid's small font; it takes the inputs' font.
+            If Type.GetType("Mono.Runtime") IsNot Nothing Then Me.cal.Font = Style.MStyle.CONTROL_FONT
             Me.ControlBox = False
             Me.FormBorderStyle = Windows.Forms.FormBorderStyle.FixedSingle
             Me.StartPosition = FormStartPosition.Manual

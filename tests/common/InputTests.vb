@@ -16,6 +16,15 @@ Public Class InputTests
         Application.DoEvents()
     End Sub
 
+    ''' <summary>Types the characters as the message loop hands a key on: the key down first, then its character.</summary>
+    Friend Shared Sub Type(c As Control, text As String)
+        For Each ch In text
+            If Not c.PreProcessMessage(Message.Create(c.Handle, &H100, New IntPtr(AscW(ch)), IntPtr.Zero)) Then
+                c.GetType().GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {Message.Create(c.Handle, &H102, New IntPtr(AscW(ch)), IntPtr.Zero)})
+            End If
+        Next
+    End Sub
+
     ''' <summary>The select table of the combos: code, name.</summary>
     Friend Class Fruits
         Implements ISelectTableBuilder
@@ -141,6 +150,25 @@ Public Class InputTests
             box.Text = "2024/13/01"
             dt.RaiseValidate()
             Assert.Null(dt.Value)
+        End Using
+    End Sub
+
+    <Fact> Public Sub TypedDigitsMakeTheDateAndTheCalendarShowsItsDays()
+        Dim dt = Inp(MSCM.Date().KeyIs("day"))
+        Using f = TestForm.Open(dt)
+            Dim box = Assert.IsType(Of _innerDate)(dt.InnerControl)
+            box.Font = New Font(box.Font.FontFamily, 8.25F)
+            box.Focus()
+            Type(box, "20240315")
+            Assert.Equal(#2024/03/15#, CDate(dt.Value))
+            ' At a grid's small font the calendar still draws its day numbers (dark pixels in its lower half).
+            box.DropDown()
+            Dim cal = box.CalendarForm.Controls.OfType(Of MonthCalendar).Single
+            Using bmp As New Bitmap(cal.Width, cal.Height)
+                cal.DrawToBitmap(bmp, New Rectangle(Point.Empty, cal.Size))
+                Dim dark = Enumerable.Range(0, cal.Width * (cal.Height \ 2)).Count(Function(i) bmp.GetPixel(i Mod cal.Width, cal.Height \ 2 + i \ cal.Width).GetBrightness < 0.3)
+                Assert.True(dark > 100, dark & " dark pixels")
+            End Using
         End Using
     End Sub
 

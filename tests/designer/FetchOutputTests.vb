@@ -160,6 +160,59 @@ Public Class FetchOutputTests
         Assert.Equal(2, DirectCast(runner.LoadParam()("db_build"), ArrayList).Count)
     End Sub
 
+    ' Job 17 (issue 13): a date range typed key by key into the condition table's date editors.
+    <Fact>
+    Public Sub TypedDateRangeFetchesTheOrdersInIt()
+        Dim con As String = System.Environment.GetEnvironmentVariable("TEST_PG_ODBC")
+        Assert.False(String.IsNullOrEmpty(con), "TEST_PG_ODBC is not set (tests/sampledb/start.sh prints it)")
+        Dim rrrn As String = Path.Combine(_Dir, "date.rrrn")
+        Dim setup = NewRunner()
+        With setup.Instance
+            .DataSrcType = rapidreport.designer.Runner.EDataSrcType.DB
+            .DataSrcDB.ConString = con
+            .DataSrcDB.Mode = DataSrcDB.EMode.BUILD
+            .DataSrcDB.Query = New Query(Query.EDBType.POSTGRES) With {.TableName = "orders"}
+            .DataSrcDB.Query.ColNames.AddRange({"id", "order_date"})
+            .DataSrcDB.Query.OrderCols.Add(New Query.OrderCol(Nothing, "id", False))
+            .Cols = New Fetch.Cols()
+            .Cols.AddCol("id", Fetch.EType.NUMBER)
+            .Cols.AddCol("order_date", Fetch.EType.DATE)
+            .ReportDesc = ReportDesc("", ".id")
+        End With
+        setup.Save(rrrn)
+        Dim conds As New Conditions From {New Conditions.Col(True, Nothing, "order_date", setup.Instance.Cols.GetByName("order_date"), Conditions.EMethod.BETWEEN, Conditions.EJoinType.AND)}
+        setup.SaveParam(New Hashtable From {{"db_build", conds.GetParam()}})
+
+        Dim runner = NewRunner(New ExecuteOptions With {.ReportRunnerFilePath = rrrn})
+        Dim ids As New List(Of Integer)
+        Using robot As New DataSourceTests.Robot()
+            robot.On(Of FmFetchDBBuild)(Sub(f)
+                                            For i As Integer = 0 To 1
+                                                f.TblCond.FocusField = f.TblCond.Content.Records(0).Fields("_cond_param_" & i)
+                                                Dim box = CType(f.TblCond.StartEdit(), Control)
+                                                For Each ch In {"20240402", "20240405"}(i)
+                                                    ' A key as the message loop hands it on: the key down first, then its character.
+                                                    If Not box.PreProcessMessage(Message.Create(box.Handle, &H100, New IntPtr(AscW(ch)), IntPtr.Zero)) Then
+                                                        box.GetType().GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {Message.Create(box.Handle, &H102, New IntPtr(AscW(ch)), IntPtr.Zero)})
+                                                    End If
+                                                Next
+                                                f.TblCond.LeaveEdit("ENTER")
+                                            Next
+                                            f.BtnPreview.PerformClick()
+                                        End Sub)
+            robot.On(Of FmPrintPreview)(Sub(f)
+                                            For i As Integer = 0 To f.DataCompound.DataSource.Size - 1
+                                                ids.Add(CInt(f.DataCompound.DataSource.Get(i, "id")))
+                                            Next
+                                            f.Close()
+                                        End Sub)
+            robot.On(Of FmFetchDBBuild)(Sub(f) f.BtnClose.PerformClick())
+            Assert.Equal(0, runner.Run())
+            robot.AssertDone()
+        End Using
+        Assert.Equal({102, 103, 104}, ids)
+    End Sub
+
     ' Job 17: the WHERE clause from conditions joined by AND and OR.
     <Fact>
     Public Sub ConditionsJoinAndOrInWhereClause()
