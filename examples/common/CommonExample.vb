@@ -69,6 +69,9 @@ Public Module CommonExample
         Public Overrides Sub ShowMessage(messageId As Object, Optional messageParams As List(Of String) = Nothing)
             Text = "Input example: " & CStr(messageId) & If(messageParams Is Nothing, "", " " & String.Join(",", messageParams))
         End Sub
+        Public Overrides Sub ClearMessage()
+            Text = "Input example"
+        End Sub
     End Class
 
     Public Sub Main(ByVal args() As String)

@@ -35,7 +35,7 @@ Public Module TableExample
                 r.Fields("no").Value = i + 1
                 r.Fields("name").Value = people(i, 0)
                 r.Fields("city").Value = people(i, 1)
-                r.Fields("age").Value = CInt(people(i, 2))
+                r.Fields("age").Value = people(i, 2)
                 r.Fields("member").Value = (i Mod 2 = 0)
             Next
             table.ClearUndoBuffer()
