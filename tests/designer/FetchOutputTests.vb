@@ -160,7 +160,7 @@ Public Class FetchOutputTests
         Assert.Equal(2, DirectCast(runner.LoadParam()("db_build"), ArrayList).Count)
     End Sub
 
-    ' Job 17 (issue 13): a date range typed key by key into the condition table's date editors.
+    ' Job 17: a date range typed key by key into the condition table's date editors.
     <Fact>
     Public Sub TypedDateRangeFetchesTheOrdersInIt()
         Dim con As String = System.Environment.GetEnvironmentVariable("TEST_PG_ODBC")
