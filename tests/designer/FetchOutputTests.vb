@@ -60,6 +60,23 @@ Public Class FetchOutputTests
         runner.Instance.Cols.AddCol("qty", Fetch.EType.NUMBER)
     End Sub
 
+    ''' <summary>A runner on the orders of the PostgreSQL sample (TEST_PG_ODBC) through the query builder, by id.</summary>
+    Private Shared Function PgOrders(ParamArray colNames() As String) As Runner
+        Dim con As String = System.Environment.GetEnvironmentVariable("TEST_PG_ODBC")
+        Assert.False(String.IsNullOrEmpty(con), "TEST_PG_ODBC is not set (tests/sampledb/start.sh prints it)")
+        Dim runner = NewRunner()
+        With runner.Instance
+            .DataSrcType = rapidreport.designer.Runner.EDataSrcType.DB
+            .DataSrcDB.ConString = con
+            .DataSrcDB.Mode = DataSrcDB.EMode.BUILD
+            .DataSrcDB.Query = New Query(Query.EDBType.POSTGRES) With {.TableName = "orders"}
+            .DataSrcDB.Query.ColNames.AddRange(colNames)
+            .DataSrcDB.Query.OrderCols.Add(New Query.OrderCol(Nothing, "id", False))
+        End With
+        SetCols(runner)
+        Return runner
+    End Function
+
     ''' <summary>Writes a Shift_JIS CSV of orders (header only when rows is empty).</summary>
     Private Function Csv(name As String, ParamArray rows() As String) As String
         Dim p As String = Path.Combine(_Dir, name)
@@ -95,19 +112,8 @@ Public Class FetchOutputTests
     ' Jobs 17, 19: PostgreSQL fetch with two conditions joined by AND, shown in the preview.
     <Fact>
     Public Sub DbConditionsFetchIntoPreview()
-        Dim con As String = System.Environment.GetEnvironmentVariable("TEST_PG_ODBC")
-        Assert.False(String.IsNullOrEmpty(con), "TEST_PG_ODBC is not set (tests/sampledb/start.sh prints it)")
         Dim rrrn As String = Path.Combine(_Dir, "db.rrrn")
-        Dim setup = NewRunner()
-        With setup.Instance
-            .DataSrcType = rapidreport.designer.Runner.EDataSrcType.DB
-            .DataSrcDB.ConString = con
-            .DataSrcDB.Mode = DataSrcDB.EMode.BUILD
-            .DataSrcDB.Query = New Query(Query.EDBType.POSTGRES) With {.TableName = "orders"}
-            .DataSrcDB.Query.ColNames.AddRange({"id", "item", "qty"})
-            .DataSrcDB.Query.OrderCols.Add(New Query.OrderCol(Nothing, "id", False))
-        End With
-        SetCols(setup)
+        Dim setup = PgOrders("id", "item", "qty")
         setup.Instance.ReportDesc = ReportDesc("#{runner.cond}", ".id", ".item", ".qty")
         setup.Save(rrrn)
         ' qty >= 20 and item like '%ん%': りんご (102) and みかん (104).
@@ -163,17 +169,9 @@ Public Class FetchOutputTests
     ' Job 17: a date range typed key by key into the condition table's date editors.
     <Fact>
     Public Sub TypedDateRangeFetchesTheOrdersInIt()
-        Dim con As String = System.Environment.GetEnvironmentVariable("TEST_PG_ODBC")
-        Assert.False(String.IsNullOrEmpty(con), "TEST_PG_ODBC is not set (tests/sampledb/start.sh prints it)")
         Dim rrrn As String = Path.Combine(_Dir, "date.rrrn")
-        Dim setup = NewRunner()
+        Dim setup = PgOrders("id", "order_date")
         With setup.Instance
-            .DataSrcType = rapidreport.designer.Runner.EDataSrcType.DB
-            .DataSrcDB.ConString = con
-            .DataSrcDB.Mode = DataSrcDB.EMode.BUILD
-            .DataSrcDB.Query = New Query(Query.EDBType.POSTGRES) With {.TableName = "orders"}
-            .DataSrcDB.Query.ColNames.AddRange({"id", "order_date"})
-            .DataSrcDB.Query.OrderCols.Add(New Query.OrderCol(Nothing, "id", False))
             .Cols = New Fetch.Cols()
             .Cols.AddCol("id", Fetch.EType.NUMBER)
             .Cols.AddCol("order_date", Fetch.EType.DATE)
@@ -234,18 +232,11 @@ Public Class FetchOutputTests
     ' Job 17: "以外" and "含まない" with several values, on a joined column, run on PostgreSQL.
     <Fact>
     Public Sub NotEqualAndNotLikeWithSeveralValuesFetch()
-        Dim runner = NewRunner()
-        With runner.Instance.DataSrcDB
-            .ConString = System.Environment.GetEnvironmentVariable("TEST_PG_ODBC")
-            .Mode = DataSrcDB.EMode.BUILD
-            .Query = New Query(Query.EDBType.POSTGRES) With {.TableName = "orders"}
-            .Query.ColNames.AddRange({"id", "item"})
-            Dim join As New Query.JoinTable() With {.TableName = "customers", .Alias = "c", .JoinType = Query.EJoinType.INNER}
-            join.JoinCols.Add(New Query.JoinCol("id", Nothing, "customer_id"))
-            join.ColNames.Add("city")
-            .Query.JoinTables.Add(join)
-        End With
-        SetCols(runner)
+        Dim runner = PgOrders("id", "item")
+        Dim join As New Query.JoinTable() With {.TableName = "customers", .Alias = "c", .JoinType = Query.EJoinType.INNER}
+        join.JoinCols.Add(New Query.JoinCol("id", Nothing, "customer_id"))
+        join.ColNames.Add("city")
+        runner.Instance.DataSrcDB.Query.JoinTables.Add(join)
         runner.Instance.Cols.AddCol("c_city", Fetch.EType.STRING)
         Dim ids = Function(tbl As String, col As String, method As Conditions.EMethod, values As Object())
                       Dim conds As New Conditions
@@ -261,16 +252,9 @@ Public Class FetchOutputTests
     ' Job 17: the query edited before the fetch (FmFetchDBEdit) replaces the saved one.
     <Fact>
     Public Sub DbEditedQueryFetch()
-        Dim con As String = System.Environment.GetEnvironmentVariable("TEST_PG_ODBC")
-        Assert.False(String.IsNullOrEmpty(con), "TEST_PG_ODBC is not set (tests/sampledb/start.sh prints it)")
-        Dim setup = NewRunner()
-        With setup.Instance
-            .DataSrcType = rapidreport.designer.Runner.EDataSrcType.DB
-            .DataSrcDB.ConString = con
-            .DataSrcDB.Mode = DataSrcDB.EMode.EDIT
-            .DataSrcDB.QueryString = "select id, item, qty from orders order by id"
-        End With
-        SetCols(setup)
+        Dim setup = PgOrders()
+        setup.Instance.DataSrcDB.Mode = DataSrcDB.EMode.EDIT
+        setup.Instance.DataSrcDB.QueryString = "select id, item, qty from orders order by id"
         setup.Instance.ReportDesc = ReportDesc("q", ".id", ".item", ".qty")
         Dim rrrn As String = Path.Combine(_Dir, "dbedit.rrrn")
         setup.Save(rrrn)
