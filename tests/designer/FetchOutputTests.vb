@@ -77,6 +77,16 @@ Public Class FetchOutputTests
         Return runner
     End Function
 
+    ''' <summary>The preview step: the ids it shows are taken, then it is closed.</summary>
+    Private Shared Sub OnPreviewIds(robot As DataSourceTests.Robot, ids As List(Of Integer))
+        robot.On(Of FmPrintPreview)(Sub(f)
+                                        For i As Integer = 0 To f.DataCompound.DataSource.Size - 1
+                                            ids.Add(CInt(f.DataCompound.DataSource.Get(i, "id")))
+                                        Next
+                                        f.Close()
+                                    End Sub)
+    End Sub
+
     ''' <summary>Writes a Shift_JIS CSV of orders (header only when rows is empty).</summary>
     Private Function Csv(name As String, ParamArray rows() As String) As String
         Dim p As String = Path.Combine(_Dir, name)
@@ -198,12 +208,7 @@ Public Class FetchOutputTests
                                             Next
                                             f.BtnPreview.PerformClick()
                                         End Sub)
-            robot.On(Of FmPrintPreview)(Sub(f)
-                                            For i As Integer = 0 To f.DataCompound.DataSource.Size - 1
-                                                ids.Add(CInt(f.DataCompound.DataSource.Get(i, "id")))
-                                            Next
-                                            f.Close()
-                                        End Sub)
+            OnPreviewIds(robot, ids)
             robot.On(Of FmFetchDBBuild)(Sub(f) f.BtnClose.PerformClick())
             Assert.Equal(0, runner.Run())
             robot.AssertDone()
@@ -266,12 +271,7 @@ Public Class FetchOutputTests
                                            reset = f.BtnReset.Enabled
                                            f.BtnPreview.PerformClick()
                                        End Sub)
-            robot.On(Of FmPrintPreview)(Sub(f)
-                                            For i As Integer = 0 To f.DataCompound.DataSource.Size - 1
-                                                ids.Add(CInt(f.DataCompound.DataSource.Get(i, "id")))
-                                            Next
-                                            f.Close()
-                                        End Sub)
+            OnPreviewIds(robot, ids)
             robot.On(Of FmFetchDBEdit)(Sub(f) f.BtnClose.PerformClick())
             Assert.Equal(0, runner.Run())
             Assert.False(robot.TimedOut, String.Join("/", robot.Messages))
