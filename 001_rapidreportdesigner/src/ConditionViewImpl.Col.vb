@@ -150,6 +150,7 @@ Partial Public Class Conditions
                 Case EMethod.NOTEQ_TIME
                     Dim orList As List(Of Object) = _FilledParams()
                     For Each param As Object In orList
+                        If sb.Length > 0 Then sb.Append(" and ")
                         _SetNotEqTime(sg, param, sb)
                     Next
 

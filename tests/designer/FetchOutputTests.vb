@@ -234,15 +234,16 @@ Public Class FetchOutputTests
         Assert.Equal("where 1 = 1 and ""PRIMARY__"".""qty"" between 10 and 100 and ( ""PRIMARY__"".""item"" = 'a' or ""PRIMARY__"".""id"" is null ) ", sql)
     End Sub
 
-    ' Job 17: "以外" and "含まない" with several values, on a joined column, run on PostgreSQL.
+    ' Job 17: "以外" and "含まない" with several values, on a joined column, run on PostgreSQL; "以外(時刻)" on MariaDB.
     <Fact>
     Public Sub NotEqualAndNotLikeWithSeveralValuesFetch()
-        Dim runner = PgOrders("id", "item")
+        Dim runner = PgOrders("id", "item", "order_date")
         Dim join As New Query.JoinTable() With {.TableName = "customers", .Alias = "c", .JoinType = Query.EJoinType.INNER}
         join.JoinCols.Add(New Query.JoinCol("id", Nothing, "customer_id"))
         join.ColNames.Add("city")
         runner.Instance.DataSrcDB.Query.JoinTables.Add(join)
         runner.Instance.Cols.AddCol("c_city", Fetch.EType.STRING)
+        runner.Instance.Cols.AddCol("order_date", Fetch.EType.DATE)
         Dim ids = Function(tbl As String, col As String, method As Conditions.EMethod, values As Object())
                       Dim conds As New Conditions
                       conds.Add(New Conditions.Col(True, tbl, col, runner.Instance.Cols.GetByName(Query.GetAliasColName(tbl, col)), method, Conditions.EJoinType.AND))
@@ -252,6 +253,10 @@ Public Class FetchOutputTests
                   End Function
         Assert.Equal({103}, ids("c", "city", Conditions.EMethod.NOTEQ, {"大阪", "東京", Nothing, Nothing}))
         Assert.Equal({103, 105}, ids(Nothing, "item", Conditions.EMethod.NOTLIKE, {"ボ", "ん", Nothing, Nothing}))
+        ' MariaDB compares the date column with the time literal as a date-time (PostgreSQL reads the literal as a date).
+        runner.Instance.DataSrcDB.ConString = System.Environment.GetEnvironmentVariable("TEST_MY_ODBC")
+        runner.Instance.DataSrcDB.Query.DbType = Query.EDBType.MYSQL
+        Assert.Equal({101, 103, 105}, ids(Nothing, "order_date", Conditions.EMethod.NOTEQ_TIME, {#2024/04/02#, #2024/04/05#, Nothing, Nothing}))
     End Sub
 
     ' Job 17: the query edited before the fetch (FmFetchDBEdit) replaces the saved one.
