@@ -295,10 +295,10 @@ Partial Public Class Conditions
                 ' Saved names that no longer match a fetch column are skipped.
                 If fetchCol IsNot Nothing Then
 
-                    ' A column missing from the condition map ends the whole load. Entries
-                    ' after it are not read.
+                    ' A column missing from the condition map is skipped. Entries after it
+                    ' are still read.
                     If Not condCols.Map.ContainsKey(fetchCol.Name) Then
-                        Return
+                        Continue For
                     End If
 
 
