@@ -541,25 +541,28 @@ Public Class Controller
     End Using
   End Sub
   Public Sub EditComment(reportDesign As ReportDesign)
-    Dim dialog As New FrmEditComment(reportDesign.Desc("comment"), True)
-    dialog.ShowDialog()
-    If dialog.Result IsNot Nothing Then
-      Commit(New ModifyReport(New Modify("comment", dialog.Result.Comment)))
-    End If
+    Using dialog As New FrmEditComment(reportDesign.Desc("comment"), True)
+      dialog.ShowDialog()
+      If dialog.Result IsNot Nothing Then
+        Commit(New ModifyReport(New Modify("comment", dialog.Result.Comment)))
+      End If
+    End Using
   End Sub
   Public Sub EditComment(groupDesign As GroupDesign)
-    Dim dialog As New FrmEditComment(groupDesign.Desc("comment"), True)
-    dialog.ShowDialog()
-    If dialog.Result IsNot Nothing Then
-      Commit(New ModifyGroup(groupDesign, New Modify("comment", dialog.Result.Comment)))
-    End If
+    Using dialog As New FrmEditComment(groupDesign.Desc("comment"), True)
+      dialog.ShowDialog()
+      If dialog.Result IsNot Nothing Then
+        Commit(New ModifyGroup(groupDesign, New Modify("comment", dialog.Result.Comment)))
+      End If
+    End Using
   End Sub
   Public Sub EditComment(contentDesign As ContentDesign)
-    Dim dialog As New FrmEditComment(contentDesign.Desc("comment"), True)
-    dialog.ShowDialog()
-    If dialog.Result IsNot Nothing Then
-      Commit(New ModifyContent(contentDesign, New Modify("comment", dialog.Result.Comment)))
-    End If
+    Using dialog As New FrmEditComment(contentDesign.Desc("comment"), True)
+      dialog.ShowDialog()
+      If dialog.Result IsNot Nothing Then
+        Commit(New ModifyContent(contentDesign, New Modify("comment", dialog.Result.Comment)))
+      End If
+    End Using
   End Sub
   Public Function GetMergedDesc(elementDescs As List(Of Hashtable)) As Hashtable
     ' Reuses the property table's merged descriptor when it already shows exactly these elements.

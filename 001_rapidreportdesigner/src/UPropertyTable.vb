@@ -462,6 +462,7 @@ Public Class UPropertyTable
                         v.Value = dlg.Result.Comment
                         v.RaiseValidate()
                     End If
+                    dlg.Dispose()
             End Select
         End Using
     End Sub
