@@ -137,7 +137,9 @@ Public Class ExecuteOptions
         ' next bare one is the parameter file; after that, bare arguments are rejected. For
         ' example, "rep data -pdf out" gives rep.rrrn, data.json, OUTPUT_PDF and out.pdf.
         Dim o As EOption = EOption.REPORTRUNNER_FILE
+        Dim b As EOption = o
         For Each a In args
+            If o <> EOption.SETTING AndAlso o <> EOption.EXTENSION Then b = o
             Select Case o
                 Case EOption.DEFAULT
                     If _IsOption(a) Then
@@ -169,7 +171,7 @@ Public Class ExecuteOptions
                         Throw New ArgumentException("-settingオプションの後には、設定ファイルのパスを指定する必要があります。")
                     Else
                         SettingFilePath = _AddExt(a, ".json")
-                        o = EOption.DEFAULT
+                        o = b
                     End If
                 Case EOption.EXTENSION
                     If _IsOption(a) Then
@@ -178,7 +180,7 @@ Public Class ExecuteOptions
                         ' The folder is used as given apart from trimming; no extension or
                         ' separator is added.
                         ExtensionPath = a.Trim
-                        o = EOption.DEFAULT
+                        o = b
                     End If
                 Case EOption.PDF
                     If _IsOption(a) Then
