@@ -22,10 +22,10 @@ Public Class FetchFile
     End Sub
     Public Sub [Set](ByVal path As String, ByVal sheetName As String _
      , ByVal posCol As Integer, ByVal posRow As Integer)
-        ' Setting the values already held clears the override instead, so the settings fall back
+        ' Setting the values of DataSrc clears the override instead, so the settings fall back
         ' to DataSrc.
-        If _Eq(_Path, path) And _Eq(_SheetName, sheetName) And _
-            _PosCol.Equals(posCol) And _PosRow.Equals(posRow) Then
+        If _Eq(Me.DataSrc.Path, path) And _Eq(Me.DataSrc.SheetName, sheetName) And _
+            Me.DataSrc.PosCol.Equals(posCol) And Me.DataSrc.PosRow.Equals(posRow) Then
             Me.Reset()
             Return
         End If
