@@ -192,7 +192,7 @@ Public Class FmDataTable
     ''' <param name="e">イベント引数</param>
     Private Sub BtnExportData_Click(sender As Object, e As EventArgs) Handles BtnExportData.Click
         ' Here the result only stops the export when no row is ticked. The file contents come from
-        ' DataCompound.
+        ' the rows now ticked.
         Dim ds = _GetDatatSource()
         If ds Is Nothing Then Exit Sub
 
@@ -267,7 +267,7 @@ Public Class FmDataTable
             If dt.Hour = 0 And dt.Minute = 0 And dt.Second = 0 Then
                 Return CDate(v).ToString("yyyy/M/d")
             Else
-                Return CDate(v).ToString("yyyy/M/d h:m:s")
+                Return CDate(v).ToString("yyyy/M/d H:m:s")
             End If
         ElseIf TypeOf v Is Boolean Then
             ' The result becomes "1" or "0" once returned as String.
@@ -303,7 +303,7 @@ Public Class FmDataTable
             Return Nothing
         ElseIf TypeOf v Is Date Then
             ' Unlike _ValueToText, dates always include the time here.
-            Return CDate(v).ToString("yyyy/M/d h:m:s")
+            Return CDate(v).ToString("yyyy/M/d H:m:s")
         ElseIf TypeOf v Is Boolean Then
             Return IIf(CBool(v), "1", "0")
         ElseIf TypeOf v Is String Then
@@ -368,11 +368,12 @@ Public Class FmDataTable
             sw.Write(vbCrLf)
 
 
-            For rowIdx = 0 To DataCompound.DataSource.Size - 1
+            Dim ds = _GetDatatSource()
+            For rowIdx = 0 To ds.Size - 1
                 For Each col In Runner.Instance.Cols
 
                     'セルの値を書き込む
-                    sw.Write(_ToCsvValue(DataCompound.DataSource.Get(rowIdx, col.Name)) & ",")
+                    sw.Write(_ToCsvValue(ds.Get(rowIdx, col.Name)) & ",")
                 Next
                 sw.Write(vbCrLf)
             Next
@@ -404,10 +405,11 @@ Public Class FmDataTable
         Next
 
         'データ項目設定
-        For rowIndex = 0 To DataCompound.DataSource.Size - 1
+        Dim ds = _GetDatatSource()
+        For rowIndex = 0 To ds.Size - 1
             Dim line As New ArrayList()
             For Each col In Runner.Instance.Cols
-                line.Add(_ToJsonValue(DataCompound.DataSource.Get(rowIndex, col.Name)))
+                line.Add(_ToJsonValue(ds.Get(rowIndex, col.Name)))
             Next
             data2.Add(line)
         Next

@@ -518,10 +518,10 @@ Public Class FetchOutputTests
         Dim ds = DirectCast(fm.Result.DataCompound.DataSource, FilterDataSource)
         Assert.Equal({2}, ds.Indexes.ToArray())
         Assert.Equal("c", ds.Get(0, "item"))
-        ' The export writes the rows of the data the table was opened with (rows 0 and 2).
+        ' The export writes the rows now ticked (row 2).
         Dim csvPath As String = Path.Combine(_Dir, "export.csv")
         fm.GetType().GetMethod("_ExportCsv", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(fm, {csvPath})
-        Assert.Equal("""id"",""item"",""qty""," & vbCrLf & """1"",""a"",""10""," & vbCrLf & """3"",""c"",""30""," & vbCrLf,
+        Assert.Equal("""id"",""item"",""qty""," & vbCrLf & """3"",""c"",""30""," & vbCrLf,
                      File.ReadAllText(csvPath, Encoding.GetEncoding("shift_jis")))
     End Sub
 
