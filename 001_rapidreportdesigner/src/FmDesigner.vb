@@ -507,7 +507,7 @@ Public Class FmDesigner
         Catch e As Exception
             Using Controller.DialogBlock()
                 ' The save failure is reported and the method falls through to return False.
-                MessageBox.Show(Controller.Env.ReportRunnerFilePath & "の保存に失敗しました", "確認")
+                MessageBox.Show(path & "の保存に失敗しました", "確認")
             End Using
         Finally
             UpdateStatus()
