@@ -92,6 +92,7 @@ Partial Public Class FmFetchEdit
             If frm.Result IsNot Nothing AndAlso frm.Result.Count > 0 Then
                 TblData.AddRecord(frm.Result.Count)
             End If
+            frm.Dispose()
             _addRecordSpecCount = False
         Else
             TblData.AddRecord()
