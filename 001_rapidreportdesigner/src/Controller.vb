@@ -628,6 +628,7 @@ Public Class Controller
               Dim xWorkBook = New NPOI.XSSF.UserModel.XSSFWorkbook(stream)
               Dim setupFileSheet As New FmSetupFileSheet(xWorkBook)
               setupFileSheet.ShowDialog()
+              setupFileSheet.Dispose()
               If setupFileSheet.SelectedSheet IsNot Nothing Then
                 Dim desc = (New rapidreport.importxlsx.ImportXlsx()).Import(xWorkBook, setupFileSheet.SelectedSheet)
                 If desc IsNot Nothing Then

@@ -59,6 +59,7 @@ Public Class FmFetchFile
             Dim frm As FmSetupFileSheet = New FmSetupFileSheet(excel, _FetchFile.SheetName)
             frm.ShowDialog()
             Dim sheet As NPOI.XSSF.UserModel.XSSFSheet = frm.SelectedSheet
+            frm.Dispose()
             If sheet Is Nothing Then
                 ' Cancelling the sheet dialog leaves the current choice unchanged and shows no
                 ' message.
@@ -74,6 +75,7 @@ Public Class FmFetchFile
         If data.Count > 0 AndAlso data(0).Count > 0 Then
             Dim frmPos As FmSetupFilePos = New FmSetupFilePos(data, _FetchFile.PosCol, _FetchFile.PosRow)
             frmPos.ShowDialog()
+            frmPos.Dispose()
             If frmPos.Result Is Nothing Then
                 Return
             End If

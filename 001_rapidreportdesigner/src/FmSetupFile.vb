@@ -72,6 +72,7 @@ Public Class FmSetupFile
             form.ShowDialog()
 
             Dim sheet = form.SelectedSheet
+            form.Dispose()
 
             ' If the sheet dialog is cancelled, return quietly. The Using block still closes the
             ' file.
@@ -96,6 +97,7 @@ Public Class FmSetupFile
             form.ShowDialog()
 
             Dim result As FmSetupFilePos.ResultClass = form.Result
+            form.Dispose()
 
             ' A Nothing result means the user left the position dialog with Back or the X button.
             ' Nothing is changed and no message is shown.
