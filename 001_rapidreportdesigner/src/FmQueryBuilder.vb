@@ -234,6 +234,9 @@ Public Class FmQueryBuilder
     Private Sub SqlBuilder_PrimaryTableUpdated() Handles QueryBuilder.PrimaryTableUpdated
         Using Me.TblSqlBuilder.RenderBlock()
             Me._LoadPrimaryTable()
+            For Each table As Query.JoinTable In Me.QueryBuilder.Query.JoinTables
+                Me._LoadTable(table)
+            Next
         End Using
     End Sub
 
@@ -453,13 +456,16 @@ Public Class FmQueryBuilder
             Me._SqlBuilder = sqlBuilder
         End Sub
         Public Sub CreateMenu(location As Point) Implements _ITableEdit.CreateMenu
-            ' The menu items are fields, so each new menu reuses the same items and their click
+            ' The menu and its items are fields, so each click reuses them and their click
             ' handlers.
-            Dim smenu As New ContextMenuStrip
-            smenu.Items.Add(Me._ItmUpdateTable)
-            smenu.Items.Add(Me._ItmUpdateCols)
-            smenu.Show(location)
+            If Me._Menu Is Nothing Then
+                Me._Menu = New ContextMenuStrip
+                Me._Menu.Items.Add(Me._ItmUpdateTable)
+                Me._Menu.Items.Add(Me._ItmUpdateCols)
+            End If
+            Me._Menu.Show(location)
         End Sub
+        Private _Menu As ContextMenuStrip
 
         Private WithEvents _ItmUpdateTable As ToolStripMenuItem = New ToolStripMenuItem("テーブル変更")
         Private Sub _ItmUpdateTable_Click(sender As Object, e As EventArgs) Handles _ItmUpdateTable.Click
@@ -490,12 +496,15 @@ Public Class FmQueryBuilder
             Me._Table = joinTable
         End Sub
         Public Sub CreateMenu(location As Point) Implements _ITableEdit.CreateMenu
-            Dim smenu As New ContextMenuStrip
-            smenu.Items.Add(Me._ItmUpdateTable)
-            smenu.Items.Add(Me._ItmUpdateCols)
-            smenu.Items.Add(Me._ItmRemoveTable)
-            smenu.Show(location)
+            If Me._Menu Is Nothing Then
+                Me._Menu = New ContextMenuStrip
+                Me._Menu.Items.Add(Me._ItmUpdateTable)
+                Me._Menu.Items.Add(Me._ItmUpdateCols)
+                Me._Menu.Items.Add(Me._ItmRemoveTable)
+            End If
+            Me._Menu.Show(location)
         End Sub
+        Private _Menu As ContextMenuStrip
 
         Public Function Table() As Query.JoinTable Implements _ITableEdit.Table
             Return Me._Table
