@@ -140,7 +140,11 @@ Public Class SetupEdit
             Select Case Me.Step
             Case EStep.COLS
                 f = New FmSetupEditCols(Runner, Me)
-                f.ShowDialog()
+                Try
+                    f.ShowDialog()
+                Finally
+                    f.Dispose()
+                End Try
             Case EStep.DONE
                 Runner.Step = rapidreport.designer.Runner.EStep.DESIGN
                 Exit Do

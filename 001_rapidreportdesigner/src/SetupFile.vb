@@ -30,9 +30,11 @@ Public Class SetupFile
                 Case EStep.PATH
                     Dim fm As New FmSetupFile(Me.Runner, Me)
                     fm.ShowDialog()
+                    fm.Dispose()
                 Case EStep.COLS
                     Dim fm As New FmSetupFileCols(Me.Runner, Me)
                     fm.ShowDialog()
+                    fm.Dispose()
             End Select
         Loop
 
