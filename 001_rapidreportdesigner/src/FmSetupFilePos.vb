@@ -132,6 +132,10 @@ Public Class FmSetupFilePos
         '***************************************************
         Dim colsMap = New Hashtable()
         Dim cols = New Fetch.Cols()
+        If (Me.TblData.FocusField Is Nothing) Then
+            MessageBox.Show("有効なデータが含まれていません")
+            Exit Sub
+        End If
         ' Records are added in Data order, so the record index is also the row index into Data.
         Dim row_index = Me.TblData.FocusField.Record.Index()
         Dim col_index = CInt(Me.TblData.FocusField.Key)
