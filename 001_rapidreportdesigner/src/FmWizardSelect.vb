@@ -190,12 +190,13 @@ Public Class FmWizardSelect
             Dim record As teltarix.table.UTable.CRecord = field.Record
             Dim col As Fetch.Col = Me.Wizard.Runner.Instance.Cols.GetByName(record.Fields.Item("col_name").Value)
             Dim format As String = CType(record.Fields.Item("format").Value, FmEditFormat.ResultClass).Format
-            Dim dlg As New FmEditFormat(format, col.Type)
-            dlg.ShowDialog()
-            ' A Nothing result means the dialog was cancelled, so the previous format is kept.
-            If dlg.Result IsNot Nothing Then
-                record.Fields.Item("format").Value = dlg.Result
-            End If
+            Using dlg As New FmEditFormat(format, col.Type)
+                dlg.ShowDialog()
+                ' A Nothing result means the dialog was cancelled, so the previous format is kept.
+                If dlg.Result IsNot Nothing Then
+                    record.Fields.Item("format").Value = dlg.Result
+                End If
+            End Using
         End If
     End Sub
 

@@ -516,6 +516,7 @@ Public Class FormatButtonFieldProvider
                 ' Validates as if the value had been typed, so change handlers run.
                 v.RaiseValidate()
             End If
+            dlg.Dispose()
         End Using
 
     End Sub
