@@ -50,7 +50,7 @@ Public Class FmWizardSetUp
         Me.CmbPaperType.SelectedValue = Me.Wizard.PaperType
         Me.ChkLandscape.Checked = Me.Wizard.Landscape
         Select Case Me.Wizard.TemplateType
-            Case Wizard.ETemplateType.MULTI
+            Case Wizard.ETemplateType.BLANK, Wizard.ETemplateType.MULTI
                 Me.ChkSimpleMode.Checked = Me.Wizard.ExcelSheetMode
         End Select
         Me.TxtTitle.SelectAll()
