@@ -91,7 +91,8 @@ Public Class FrmEditText
         Dim lText2 As String = text.Substring(index, text.Length - index)
 
         Using Context.Controller.DialogBlock()
-            With New FrmEditExpWithMock(Nothing, Nothing, Context)
+            Using lForm As New FrmEditExpWithMock(Nothing, Nothing, Context)
+            With lForm
                 .ShowDialog()
                 If .Result IsNot Nothing Then
                     Me.TxtText.Text = lText1 & "#{" & resultToText(.Result) & "}" & lText2
@@ -100,6 +101,7 @@ Public Class FrmEditText
                     Me.TxtText.SelectionStart = (lText1.Length + resultLength(.Result) + 3)
                 End If
             End With
+            End Using
         End Using
         TxtText.Focus()
 
@@ -120,13 +122,15 @@ Public Class FrmEditText
         End If
 
         Using Context.Controller.DialogBlock()
-            With New FrmEditExpWithMock(extExp(lText2), extMock(lText2), Context)
+            Using lForm As New FrmEditExpWithMock(extExp(lText2), extMock(lText2), Context)
+            With lForm
                 .ShowDialog()
                 If .Result IsNot Nothing Then
                     Me.TxtText.Text = lText1 & "#{" & resultToText(.Result) & "}" & lText3
                     Me.TxtText.SelectionStart = (lText1.Length + resultLength(.Result) + 3)
                 End If
             End With
+            End Using
         End Using
         TxtText.Focus()
 
@@ -161,6 +165,9 @@ Public Class FrmEditText
 
         If Not String.IsNullOrEmpty(result.Mock) Then
             lLength = lLength + result.Mock.Length + 1
+            If result.Mock.Contains("}") Or result.Mock.Contains(",") Or result.Mock.Contains("'") Then
+                lLength = lLength + 2
+            End If
         End If
 
         Return lLength
