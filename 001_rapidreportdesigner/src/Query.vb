@@ -327,9 +327,13 @@ Public Class Query
     '-----------------------------------------------------------------------------
     Public Sub RemoveTable(ByVal table As JoinTable)
         Me.JoinTables.RemoveAt(Me.JoinTables.IndexOf(table))
-        Me.JoinTables.RemoveAll(Function(t As JoinTable)
-                                    Return t.IsJoinIn(table.Alias)
-                                End Function)
+        For Each child As JoinTable In Me.JoinTables.FindAll(Function(t As JoinTable)
+                                                                  Return t.IsJoinIn(table.Alias)
+                                                              End Function)
+            If Me.JoinTables.Contains(child) Then
+                Me.RemoveTable(child)
+            End If
+        Next
     End Sub
 
     '-----------------------------------------------------------------------------
@@ -576,6 +580,7 @@ Public Class Query
 
                 '-- 列存在チェック
                 If Not refTable.ColMap.ContainsKey(joinCol.RefColName) Then
+                    errors.Add("列 " + refTable.Name + "." + joinCol.RefColName + " が見つかりません。")
                     Continue For
                 End If
                 If Not table.ColMap.ContainsKey(joinCol.ColName) Then
