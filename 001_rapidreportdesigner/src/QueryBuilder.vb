@@ -241,7 +241,7 @@ Public Class QueryBuilder
             Me.QueryBuilder.Query.JoinTables.RemoveAll(Function(t) list.Contains(t))
         End Sub
         Private Sub _RemoveJoinTables_Aux(l As List(Of Query.JoinTable), i As Integer, table As Query.JoinTable)
-            While i < Me.QueryBuilder.Query.JoinTables.Count - 1
+            While i < Me.QueryBuilder.Query.JoinTables.Count
                 Dim t = Me.QueryBuilder.Query.JoinTables.Item(i)
                 For Each joinCol In t.JoinCols
                     ' The Contains check stops a table from being added or followed twice.
