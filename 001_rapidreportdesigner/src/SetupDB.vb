@@ -112,9 +112,10 @@ Public Class SetupDB
         For Each col As String In cols
             Dim newCol As String = col.Trim()
             If newCol.Length = 0 Then newCol = "_"
+            Dim baseCol As String = newCol
             Dim i As Integer = 2
             While newCols.Contains(newCol)
-                newCol = col + "_" + CStr(i)
+                newCol = baseCol + "_" + CStr(i)
                 i += 1
             End While
             newCols.Add(newCol)
