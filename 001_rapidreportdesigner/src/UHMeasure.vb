@@ -76,6 +76,8 @@ Public Class UHMeasure
 
             g.DrawString(n, f, Brushes.Black, New RectangleF(x2 - 50, 0, 100, Me.Height), sf)
         Next
+        f.Dispose()
+        sf.Dispose()
 
         ' Ticks are 8 pixels long on every fifth step and 5 pixels otherwise. Each position is
         ' counter times step, not a running sum, so no rounding error builds up.
@@ -111,6 +113,8 @@ Public Class UHMeasure
 
             g.DrawString(n, f, Brushes.Black, New RectangleF(x2 - 50, 0, 100, Me.Height), sf)
         Next
+        f.Dispose()
+        sf.Dispose()
 
         Dim x As Integer = 0
         Do
@@ -143,6 +147,8 @@ Public Class UHMeasure
 
             g.DrawString(n, f, Brushes.Black, New RectangleF(x2 - 50, 0, 100, Me.Height), sf)
         Next
+        f.Dispose()
+        sf.Dispose()
 
         Dim x As Integer = 0
         Do
