@@ -78,6 +78,8 @@ Public Class UVMeasure
             ' numbers on one line.
             g.DrawString(n, f, Brushes.Black, New RectangleF(0, y2 - 50, Me.Width - 8, 100), sf)
         Next
+        f.Dispose()
+        sf.Dispose()
 
         ' Each position is counter times step, so no rounding error builds up. Every fifth tick is
         ' 8 pixels long, the rest 5.
@@ -113,6 +115,8 @@ Public Class UVMeasure
 
             g.DrawString(n, f, Brushes.Black, New RectangleF(0, y2 - 50, Me.Width - 8, 100), sf)
         Next
+        f.Dispose()
+        sf.Dispose()
 
         Dim x As Integer = 0
         Do
@@ -146,6 +150,8 @@ Public Class UVMeasure
 
             g.DrawString(n, f, Brushes.Black, New RectangleF(0, y2 - 50, Me.Width - 8, 100), sf)
         Next
+        f.Dispose()
+        sf.Dispose()
 
         Dim x As Integer = 0
         Do
