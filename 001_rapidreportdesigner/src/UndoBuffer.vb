@@ -74,7 +74,7 @@ Public Class UndoBuffer
     Return BaseDesc IsNot Nothing AndAlso Index >= 0
   End Function
   Public Function ReturnToTourEnabled() As Boolean
-    Return TourBuff IsNot Nothing AndAlso TourHeadIndex < TourBuff.Count - 1
+    Return TourBuff IsNot Nothing AndAlso TourHeadIndex < TourBuff.Count
   End Function
   Public Function OnTour() As Boolean
     ' True while tour steps remain ahead of the cursor.
