@@ -31,7 +31,15 @@ Partial Public Class UTable
             Dim r1 As CRecord = records(x)
             Dim r2 As CRecord = records(y)
             If Not r1.Fields.ContainsKey(key) Or Not r2.Fields.ContainsKey(key) Then
-                Return -1
+                If r1.Fields.ContainsKey(key) Then
+                    Return 1
+                ElseIf r2.Fields.ContainsKey(key) Then
+                    Return -1
+                ElseIf x < y Then
+                    Return -1
+                Else
+                    Return 1
+                End If
             End If
             Dim v1 As Object = records(x).Fields(key).Value
             Dim v2 As Object = records(y).Fields(key).Value
