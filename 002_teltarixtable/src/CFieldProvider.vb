@@ -309,7 +309,7 @@ Public Class CFieldProvider
         If drag AndAlso Not setting.DraggingForeColor.Equals(Color.Transparent) Then Return setting.DraggingForeColor
 
         'XerIF
-        If field.Table.FocusField IsNot Nothing AndAlso (field.Table.Focused Or field.Table.Editor IsNot Nothing Or field.Table.Setting.FocusColorAlways) AndAlso _
+        If field.Table.FocusField IsNot Nothing AndAlso field.Table.FocusField.Desc.Layout IsNot Nothing AndAlso (field.Table.Focused Or field.Table.Editor IsNot Nothing Or field.Table.Setting.FocusColorAlways) AndAlso _
            field.Content.TopLevelContent Is field.Table.HeaderContent AndAlso Not setting.FocusCaptionForeColor.Equals(Color.Transparent) Then
             If field.Content.Level.Equals(field.Table.FocusField.Content.Level) AndAlso field Is field.Record.FindField(field.Table.FocusField.Desc.Layout.Point) Then
                 Return setting.FocusCaptionForeColor
@@ -440,10 +440,14 @@ Public Class CFieldProvider
         If _checkedImage Is Nothing Then
             _checkedImage = New Bitmap(13, 13)
             _uncheckedImage = New Bitmap(13, 13)
-            System.Windows.Forms.CheckBoxRenderer.DrawCheckBox( _
-                Graphics.FromImage(_checkedImage), New Point(0, 0), System.Windows.Forms.VisualStyles.CheckBoxState.CheckedNormal)
-            System.Windows.Forms.CheckBoxRenderer.DrawCheckBox( _
-                Graphics.FromImage(_uncheckedImage), New Point(0, 0), System.Windows.Forms.VisualStyles.CheckBoxState.UncheckedNormal)
+            Using cg As Graphics = Graphics.FromImage(_checkedImage)
+                System.Windows.Forms.CheckBoxRenderer.DrawCheckBox( _
+                    cg, New Point(0, 0), System.Windows.Forms.VisualStyles.CheckBoxState.CheckedNormal)
+            End Using
+            Using ug As Graphics = Graphics.FromImage(_uncheckedImage)
+                System.Windows.Forms.CheckBoxRenderer.DrawCheckBox( _
+                    ug, New Point(0, 0), System.Windows.Forms.VisualStyles.CheckBoxState.UncheckedNormal)
+            End Using
         End If
         If value Then
             g.DrawImage(_checkedImage, p)
@@ -583,7 +587,7 @@ Public Class CFieldProvider
             If disabledImage IsNot Nothing AndAlso iw > 0 And ih > 0 Then
                 g.DrawImage(disabledImage, _
                     New Drawing.Rectangle(y, ty, iw, ih), _
-                    New Drawing.Rectangle(0, 0, image.Width, image.Height), GraphicsUnit.Pixel)
+                    New Drawing.Rectangle(0, 0, disabledImage.Width, disabledImage.Height), GraphicsUnit.Pixel)
             End If
 
             ' eLXg\
