@@ -44,8 +44,9 @@ Public Class CLayoutBuilder
                 ' the parent at column 3.
                 top.Col = pop.Col + 1
             Case EOrientation.ROW
-                ' This uses the parent's own row, not how far the child reached.
-                top.Row = top.Row + 1
+                ' This is one past the child's row cursor, so rows the child broke onto are
+                ' not reused.
+                top.Row = pop.Row + 1
         End Select
         Return Me
     End Function
