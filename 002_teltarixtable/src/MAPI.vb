@@ -17,8 +17,7 @@ Friend Module MAPI
 	''' <summary>
 	''' dwBufLen is in bytes; zero returns the required size without copying text.
 	''' </summary>
-	<System.Runtime.InteropServices.DllImport("Imm32.dll")> Public Function ImmGetCompositionString(ByVal hIMC As Integer, ByVal dwIndex As Integer, ByVal lpBuf As String, ByVal dwBufLen As Integer) As Integer
-	End Function
+	Public Declare Ansi Function ImmGetCompositionString Lib "Imm32.dll" Alias "ImmGetCompositionStringA" (ByVal hIMC As Integer, ByVal dwIndex As Integer, ByVal lpBuf As String, ByVal dwBufLen As Integer) As Integer
 
 #End Region
 
