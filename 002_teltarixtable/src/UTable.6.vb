@@ -394,8 +394,8 @@ Public Class CBorder
     'ひとつ前のレコードのborderを引き継ぐ
     For i As Integer = 0 To VisibleCols.Count - 1
       If previousBorder IsNot Nothing AndAlso _
-          previousBorder.Horizontal.Item(previousBorder.RowCount).Item(i) > EBorderType.RECORD Then
-        Me.Horizontal.Item(0).Item(i) = previousBorder.Horizontal.Item(previousBorder.RowCount).Item(i)
+          previousBorder.Horizontal.Item(previousBorder.VisibleRows.Count).Item(i) > EBorderType.RECORD Then
+        Me.Horizontal.Item(0).Item(i) = previousBorder.Horizontal.Item(previousBorder.VisibleRows.Count).Item(i)
       Else
         Me.Horizontal.Item(0).Item(i) = EBorderType.RECORD
       End If
