@@ -671,7 +671,12 @@ Partial Public Class UTable
                     Me.FinishEdit()
                 End If
                 ' The back buffer is recreated at the new client size.
-                Me.BackBuffer = bgc.Allocate(Me.CreateGraphics(), Me.ClientRectangle)
+                Dim old_buffer As BufferedGraphics = Me.BackBuffer
+                Dim old_target As Graphics = backBufferTarget
+                backBufferTarget = Me.CreateGraphics()
+                Me.BackBuffer = bgc.Allocate(backBufferTarget, Me.ClientRectangle)
+                If old_buffer IsNot Nothing Then old_buffer.Dispose()
+                If old_target IsNot Nothing Then old_target.Dispose()
                 LayoutCacheInvalid = True
             End Using
         Catch ex As System.Exception
@@ -800,6 +805,7 @@ Partial Public Class UTable
     Public LayoutCache As CLayoutCache
     Public RenderCache As CRenderCache
     Public BackBuffer As BufferedGraphics
+    Private backBufferTarget As Graphics
 
     Public KeyboardOperation As CKeyboardOperation
 #End Region
