@@ -321,6 +321,7 @@ Public Class CAutoSuggest
             form.RemoveOwnedForm(Me)
             form = Nothing
             target = Nothing
+            targetControl = Nothing
             MyBase.Dispose()
         End Sub
 
