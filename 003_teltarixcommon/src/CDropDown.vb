@@ -548,8 +548,10 @@ Public Class CDropDown
         If Not disposedValue Then
             ' Setting the WithEvents fields to Nothing detaches their handlers from the
             ' target.
-            DropDownClose()
+            DropDownClose(True)
             targetControl.Controls.Remove(DropDownButton)
+            DropDownButton.Dispose()
+            timer.Dispose()
             Target = Nothing
             targetControl = Nothing
         End If
@@ -778,6 +780,7 @@ Public Class CDropDown
             form.RemoveOwnedForm(Me)
             form = Nothing
             target = Nothing
+            targetControl = Nothing
             MyBase.Dispose()
         End Sub
     End Class
