@@ -281,12 +281,12 @@ Public Class CInput
     End Sub
 
     Public Sub Clear(Optional ByVal trans As CTransaction = Nothing) Implements IValue.Clear
+        ' A nested Clear, for example through a trigger chain that comes back to this
+        ' input, returns without clearing again.
+        If Clearing Then
+            Exit Sub
+        End If
         Try
-            ' A nested Clear, for example through a trigger chain that comes back to this
-            ' input, returns without clearing again.
-            If Clearing Then
-                Exit Sub
-            End If
             Clearing = True
             safeClear(trans)
         Finally
