@@ -109,12 +109,12 @@ Public Class CInputField
     End Sub
 
     Public Overloads Sub Clear(Optional ByVal trans As CTransaction = Nothing) Implements IValue.Clear
+        ' A call made while Clearing is set returns without clearing.
+        If Clearing Then
+            Return
+        End If
+        Clearing = True
         Try
-            ' A call made while Clearing is set returns without clearing.
-            If Clearing Then
-                Return
-            End If
-            Clearing = True
             safeClear(trans)
         Finally
             Clearing = False
