@@ -206,7 +206,7 @@ Public MustInherit Class CInputFieldProviderBase
     Protected Overrides Sub renderBackground(ByVal g As System.Drawing.Graphics, ByVal field As CField, ByVal s As CDynamicSetting, ByVal rect As System.Drawing.Rectangle, ByVal alter As Boolean)
         If Me.Renderer IsNot Nothing Then
             Dim handled As Boolean = False
-            Me.Renderer.RenderForeground(g, CType(field, CInputField), s, rect, alter, handled)
+            Me.Renderer.RenderBackground(g, CType(field, CInputField), s, rect, alter, handled)
             If handled Then Return
         End If
 
