@@ -71,10 +71,11 @@ Public Class CInputRadio
         End Get
 
         Set(ByVal value As Object)
-            ' Only CValue.Regularize is applied here, and keys match by Object.Equals, so a boxed
+            ' The same normalisations as in Add are applied here, and keys match by Object.Equals, so a boxed
             ' Integer 1 misses a Decimal 1 key.
             Dim v As Object = CValue.Regularize(value, Me.Schema.ValueType)
             If v Is Nothing Then Exit Property
+            If Me.Schema.Relation.IsValid(v) Then v = Me.Schema.Relation.Regularize(v)
             If RadioButtons.ContainsKey(v) Then
                 RadioButtons.Item(v).Checked = True
             End If
