@@ -834,12 +834,13 @@ Public Class CInputSchema
                     Case EValueType.NUMBER, EValueType.ID
                         ' The integer digits allowed are Length minus FracLength, never below 0.
                         ' Example: Length 7 and FracLength 2 give 5, so the bound is 100000 and
-                        ' |v| must stay below it. Length 0, or FracLength at or above Length,
-                        ' gives a bound of 1, so only values with |v| < 1 pass.
+                        ' |v| must stay below it. Length 0 means no limit and skips the check.
+                        ' FracLength at or above Length gives a bound of 1, so only values with
+                        ' |v| < 1 pass.
                         Dim len As Integer = Math.Max(Relation.Length - Relation.FracLength, 0)
                         ' 10^29 does not fit in Decimal, so above 28 digits the digit check is
                         ' skipped instead of letting CDec overflow while building the bound.
-                        If len > 28 Then
+                        If len > 28 OrElse Relation.Length = 0 Then
                         ElseIf Math.Abs(v) >= CDec("1" + "".PadRight(len, "0"c)) Then
                             Return False
                         End If
@@ -892,12 +893,12 @@ Public Class CInputSchema
                             s = s.Replace(vbCr, "").Replace(vbLf, "")
                         End If
                         If Me.Relation.TextTrim Then s = s.Trim()
-                        ' With WideChar, the limit counts characters, so Length 0 cuts every
-                        ' string to empty. Otherwise the cut is left to LimitStr.
+                        ' With WideChar, the limit counts characters. Length 0 means no limit
+                        ' and leaves the string uncut. Otherwise the cut is left to LimitStr.
                         If Me.Relation.WideChar Then
-                            If s.Length > Me.Relation.Length Then s = s.Substring(0, Me.Relation.Length)
+                            If Me.Relation.Length > 0 AndAlso s.Length > Me.Relation.Length Then s = s.Substring(0, Me.Relation.Length)
                         Else
-                            If Len(s) > Me.Relation.Length Then s = LimitStr(s, Me.Relation.Length)
+                            If Me.Relation.Length > 0 AndAlso Len(s) > Me.Relation.Length Then s = LimitStr(s, Me.Relation.Length)
                         End If
                         Return s
                     Case EValueType.NUMBER, EValueType.ID

@@ -157,7 +157,7 @@ Public Class _innerText
     ''' matching substring, so the pattern needs ^ and $ to constrain the whole text.
     ''' </summary>
     Public Function IsValidText(text As String) As Boolean
-        If Not WideChar AndAlso Len(text) > MaxLength2 Then
+        If Not WideChar AndAlso MaxLength2 > 0 AndAlso Len(text) > MaxLength2 Then
             Return False
         ElseIf Not String.IsNullOrEmpty(Regex) AndAlso Not System.Text.RegularExpressions.Regex.Match(text, Regex).Success Then
             Return False
