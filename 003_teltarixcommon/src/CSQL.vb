@@ -79,6 +79,9 @@ Public Class CSQL
         If trans IsNot Nothing Then
             cmd.Connection = trans.con
         Else
+            If con IsNot Nothing Then
+                con.Close()
+            End If
             con = conFactory.GetConnection()
             cmd.Connection = con
         End If
