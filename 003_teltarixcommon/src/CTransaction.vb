@@ -28,6 +28,10 @@ Public Class CTransaction
                 validTransaction = True
                 Exit While
             Catch ex As System.Exception
+                If con IsNot Nothing Then
+                    con.Close()
+                    con = Nothing
+                End If
                 '接続プールをクリアし再接続
                 conFactory.ClearPool()
                 If retry Then
@@ -48,6 +52,10 @@ Public Class CTransaction
                 validTransaction = True
                 Exit While
             Catch ex As Exception
+                If con IsNot Nothing Then
+                    con.Close()
+                    con = Nothing
+                End If
                 '接続プールをクリアし再接続
                 conFactory.ClearPool()
                 If retry Then
@@ -90,8 +98,12 @@ Public Class CTransaction
         ' Uncommitted work is rolled back before the connection closes. Only the first call
         ' acts.
         If Not Me.disposedValue Then
-            RollBack()
-            con.Close()
+            Try
+                RollBack()
+            Finally
+                con.Close()
+                Me.disposedValue = True
+            End Try
         End If
         Me.disposedValue = True
     End Sub
