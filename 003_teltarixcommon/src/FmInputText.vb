@@ -12,6 +12,7 @@ Public Class FmInputText
         ' With ControlBox off, an empty title would hide the title bar entirely. A space keeps it.
         If String.IsNullOrEmpty(form.Text) Then form.Text = " "
         form.ShowDialog()
+        form.Dispose()
     End Sub
 
     Private Sub FmInputText_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
