@@ -110,7 +110,7 @@ Public MustInherit Class UFunctionKey
     Public Sub Initialize() Implements IInitializable.Initialize
         ' The first function bar placed on a UForm registers itself, and later ones don't replace
         ' it.
-        Form = Me.TopLevelControl
+        Form = TryCast(Me.TopLevelControl, UForm)
 
         If TypeOf Form Is UForm Then
             Dim ownerForm As UForm = Form
