@@ -192,8 +192,8 @@ Namespace Style
         ''' <returns>テーブル定義情報</returns>
         Public Function GetTableSetting(ByVal key As String) As CSetting
             'style にキー情報がなければ Nothing を返す 
-            If Not Style Is Nothing AndAlso Not Style.ContainsKey(key) Then
-                ' Nothing is returned only when a style is loaded and it lacks the key.
+            If Style Is Nothing OrElse Not Style.ContainsKey(key) Then
+                ' Nothing is returned when no style is loaded or when it lacks the key.
                 Return Nothing
             End If
 
@@ -208,7 +208,7 @@ Namespace Style
         ''' <param name="key">スタイル区分</param>
         Public Sub Fill(ByVal s As CSetting, ByVal key As String)
             'style にキー情報がなければ処理終了
-            If Not Style Is Nothing AndAlso Not Style.ContainsKey(key) Then
+            If Style Is Nothing OrElse Not Style.ContainsKey(key) Then
                 Exit Sub
             End If
 
@@ -489,7 +489,7 @@ Namespace Style
         ''' <returns>スタイル情報</returns>
         Public Function GetTableBorderSetting(ByVal key As String) As CBorderSetting
             'style にキー情報がなければ Nothing を返す 
-            If Not Style Is Nothing AndAlso Not Style.ContainsKey(key) Then
+            If Style Is Nothing OrElse Not Style.ContainsKey(key) Then
                 Return Nothing
             End If
 
