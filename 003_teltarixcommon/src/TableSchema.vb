@@ -195,14 +195,14 @@ Public Class CDBTableDML
 	End Function
 
 	''' <summary>
-	''' The whole-table cache is used only when a dbName is given and no keys, Where or Order narrow
+	''' The whole-table cache is used only when no dbName is given and no keys, Where or Order narrow
 	''' the select. Any filter goes to the database.
 	''' </summary>
 	Public Function GetDataTable(ByVal trans As CTransaction, ByVal dbName As String) As DataTable
 		'
 		' Handle caching
 		'
-		If dbName IsNot Nothing AndAlso _
+		If dbName Is Nothing AndAlso _
 		Me.TableSchema.SqlFactory.TableCaches.ContainsKey(Me.TableSchema.TableName) AndAlso _
 		_Keys.Count = 0 AndAlso _
 		String.IsNullOrEmpty(Me.Where) AndAlso _
