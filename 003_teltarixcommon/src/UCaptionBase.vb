@@ -21,6 +21,11 @@ Public Class UCaptionBase
     ''' the text.
     ''' </summary>
     Private _BaseFont As Font
+    ''' <summary>
+    ''' Last font made by the shrink step, and last gradient bitmap made by themeGrad.
+    ''' </summary>
+    Private _ShrunkFont As Font = Nothing
+    Private _GradBitmap As Bitmap = Nothing
     Public Property Image As Image = Nothing
     Public Property ShrinkToFit As EShrinkToFit = EShrinkToFit.NONE
 
@@ -155,6 +160,10 @@ Public Class UCaptionBase
             End Select
         End If
         Me.Font = _BaseFont
+        If _ShrunkFont IsNot Nothing Then
+            _ShrunkFont.Dispose()
+            _ShrunkFont = Nothing
+        End If
         ' With AutoSize on, the text is never shrunk.
         If ShrinkToFit <> EShrinkToFit.NONE And Not AutoSize Then
             ' The 1x1 bitmap only provides a Graphics for MeasureString.
@@ -169,8 +178,7 @@ Public Class UCaptionBase
                                 Dim s As SizeF = g.MeasureString(Me.Text, Me.Font)
                                 ' Text exactly as wide as the control still counts as too wide.
                                 If s.Width >= Me.Width Then
-                                    Me.Font = New Font(Me.Font.FontFamily, _
-                                        Me.Font.Size - 0.25F, Me.Font.Style)
+                                    shrinkStep()
                                 Else
                                     Exit While
                                 End If
@@ -181,8 +189,7 @@ Public Class UCaptionBase
                             While Me.Font.Size > SHRINKFONTSIZE_MIN
                                 Dim s As SizeF = g.MeasureString(Me.Text, Me.Font)
                                 If s.Height >= Me.Height Then
-                                    Me.Font = New Font(Me.Font.FontFamily, _
-                                        Me.Font.Size - 0.25F, Me.Font.Style)
+                                    shrinkStep()
                                 Else
                                     Exit While
                                 End If
@@ -191,6 +198,14 @@ Public Class UCaptionBase
                 End Using
             End Using
         End If
+    End Sub
+    Private Sub shrinkStep()
+        Dim f As New Font(Me.Font.FontFamily, Me.Font.Size - 0.25F, Me.Font.Style)
+        Me.Font = f
+        If _ShrunkFont IsNot Nothing Then
+            _ShrunkFont.Dispose()
+        End If
+        _ShrunkFont = f
     End Sub
     Private Sub themeGrad()
         ' Bitmap rejects zero sizes, so a collapsed control keeps its previous image.
@@ -216,6 +231,10 @@ Public Class UCaptionBase
                 End Using
             End Using
             MyBase.Image = bmp
+            If _GradBitmap IsNot Nothing Then
+                _GradBitmap.Dispose()
+            End If
+            _GradBitmap = bmp
         End If
     End Sub
 #Region "design time font"
