@@ -202,12 +202,12 @@ Public Class UForm
 
 #Region "clearMessage"
 	Sub Clear()
+		' A call made while a clear is running returns at once without clearing.
+		If IsClearing Then
+			Return
+		End If
+		IsClearing = True
 		Try
-			' A call made while a clear is running returns at once without clearing.
-			If IsClearing Then
-				Return
-			End If
-			IsClearing = True
             ' Messages are cleared first, then every control, then Clearing is raised.
             ClearMessage()
             MMap.Apply(RecursiveControls(), MClosure.FormClear)
