@@ -150,14 +150,16 @@ Public MustInherit Class UInputBase
             If Me.InnerControl IsNot Nothing Then
                 ' The old inner control is removed before the new one is added, so the container
                 ' holds at most one.
+                Dim oldInnerControl As Control = Me.InnerControl.Control
                 Me.Controls.Clear()
+                If oldInnerControl IsNot Nothing Then oldInnerControl.Dispose()
             End If
 
 
             ' Assigning the WithEvents fields unhooks all handlers from the previous inner control
             ' and hooks them to the new one.
             Me._InnerControl = Provider.GetInnerControl
-            Me._InnerControl_Control = _InnerControl.Control
+            Me._InnerControl_Control = If(_InnerControl IsNot Nothing, _InnerControl.Control, Nothing)
 
             If Me.InnerControl IsNot Nothing Then
                 Me.Controls.Add(CType(Me.InnerControl, Control))
@@ -288,7 +290,9 @@ Public MustInherit Class UInputBase
                 Me.IsEdited = False
             End If
 
-            Me.Form.ShowMessage(ex.MessageId, ex.MessageParam)
+            If Me.Form IsNot Nothing Then
+                Me.Form.ShowMessage(ex.MessageId, ex.MessageParam)
+            End If
         End Try
 
         Return result
@@ -314,7 +318,9 @@ Public MustInherit Class UInputBase
                     If throwException Then
                         Throw ex
                     Else
-                        Me.Form.ShowMessage(ex.MessageId, ex.MessageParam)
+                        If Me.Form IsNot Nothing Then
+                            Me.Form.ShowMessage(ex.MessageId, ex.MessageParam)
+                        End If
                         Return False
                     End If
                 End Try
@@ -373,7 +379,9 @@ Public MustInherit Class UInputBase
                     If throwException Then
                         Throw ex
                     Else
-                        Me.Form.ShowMessage(ex.MessageId, ex.MessageParam)
+                        If Me.Form IsNot Nothing Then
+                            Me.Form.ShowMessage(ex.MessageId, ex.MessageParam)
+                        End If
                     End If
                 End Try
 
@@ -605,15 +613,14 @@ Public MustInherit Class UInputBase
     End Sub
 
     Public Sub Clear(Optional ByVal trans As CTransaction = Nothing) Implements IValue.Clear
+        ' A call made while Clearing is True returns at once. This stops the validation below
+        ' from re-entering Clear on the same input.
+        If Me.Clearing Then
+            Return
+        End If
+
+        Me.Clearing = True
         Try
-            ' A call made while Clearing is True returns at once. This stops the validation below
-            ' from re-entering Clear on the same input.
-            If Me.Clearing Then
-                Return
-            End If
-
-            Me.Clearing = True
-
             ' Assigning the default value resets both edit flags; validation then runs as for a
             ' normal value change.
             Me.Value = Me.DefaultValue
