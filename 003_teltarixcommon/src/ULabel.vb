@@ -16,6 +16,7 @@ Public Class ULabel
 
     Sub New()
 		DoubleBuffered = True
+		ResizeRedraw = True
         BackColor = Color.White
 	End Sub
 
@@ -127,6 +128,7 @@ Public Class ULabel
 					format.LineAlignment = StringAlignment.Far
 			End Select
 			e.Graphics.DrawString(Text, Font, b, rectF, format)
+			format.Dispose()
 		End Using
     End Sub
 End Class
