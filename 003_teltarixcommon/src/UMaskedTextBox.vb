@@ -59,7 +59,7 @@ Public Class UMaskedTextBox
         ' selects the whole field.
         If Not _dropDownSetFocus Then
             SelectionStart = 0
-            SelectionLength = Mask.Length
+            SelectionLength = If(String.IsNullOrEmpty(Mask), TextLength, Mask.Length)
         End If
     End Sub
 
