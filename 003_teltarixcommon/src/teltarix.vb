@@ -52,7 +52,12 @@ Public Class URichComboBox : Inherits UTextBox
                 End If
             End If
             _setValue(Nothing)
-            MyBase.Value = Nothing
+            Try
+                _ignoreCommitted = True
+                MyBase.Value = Nothing
+            Finally
+                _ignoreCommitted = False
+            End Try
         End Set
     End Property
 
