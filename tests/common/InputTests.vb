@@ -49,9 +49,10 @@ Public Class InputTests
         Dim lbl = Inp(MSCM.Date().KeyIs("shown").ControlTypeIs(MEnum.EControlType.LABEL))
         Dim chk = Inp(MSCM.Bool("Done").KeyIs("done"))
         Dim memo = Inp(MSCM.String(40, ImeMode.NoControl, True).KeyIs("memo").CaptionIs("Memo"))
+        Dim free = Inp(MSCM.String(0).KeyIs("free"))
         Dim fkeys As New TestFunctionKey
         Dim r1 As New URadioButtonBase With {.Text = "one"}, r2 As New URadioButtonBase With {.Text = "two"}
-        Using f = TestForm.Open(txt, num, masked, lbl, chk, memo, r1, r2, fkeys)
+        Using f = TestForm.Open(txt, num, masked, lbl, chk, memo, free, r1, r2, fkeys)
             Assert.True(f.IsLoaded)
             Dim box = Assert.IsType(Of _innerText)(txt.InnerControl)
             box.Text = "12"
@@ -59,6 +60,9 @@ Public Class InputTests
             Assert.Equal("12", txt.Value)
             box.Text = "123456"
             Assert.Equal("12", box.Text)
+            ' Length 0 is no limit.
+            free.InnerControl.Control.Text = "abc"
+            Assert.Equal("abc", free.Value)
             num.Value = 1234.5D
             Assert.Equal(1234.5D, CDec(num.Value))
             Assert.Equal("1,234.50", num.GetText)

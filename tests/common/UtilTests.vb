@@ -70,6 +70,8 @@ Public Class UtilTests
         Finally
             MStyle.Load(CType(Nothing, Hashtable))
         End Try
+        ' With no style loaded there is no table setting.
+        Assert.Null(MStyle.GetTableSetting("_table_header"))
     End Sub
 
     <Fact> Public Sub CastRoundAndDateFormatters()

@@ -296,9 +296,10 @@ Public Class DataSourceTests
         q.ColNames.Add("item")
         Dim join As New Query.JoinTable() With {.TableName = "customers", .Alias = "c"}
         join.JoinCols.Add(New Query.JoinCol("name", Nothing, "customer_id"))
+        join.JoinCols.Add(New Query.JoinCol("id", Nothing, "nothere"))
         q.JoinTables.Add(join)
         q.ColNames.Add("gone")
-        Assert.Equal({"列 orders.gone が見つかりません。", "列 customers.name と、列 orders.customer_id の型が一致していません。"}, q.Validate(schema).ToArray())
+        Assert.Equal({"列 orders.gone が見つかりません。", "列 customers.name と、列 orders.customer_id の型が一致していません。", "列 orders.nothere が見つかりません。"}, q.Validate(schema).ToArray())
     End Sub
 
     ' Job 6 without a server: the SQL that Query builds for Oracle and SQL Server, and their literals.
@@ -321,6 +322,14 @@ Public Class DataSourceTests
         Assert.Equal("to_date('2024/04/01 13:05:00','yyyy/mm/dd hh24:mi:ss')", New SQLGapOracle().ToDateTimeLiteral(d))
         Assert.Equal("'2024/04/01'", SQLGap.GetInstance(Query.EDBType.SQLSERVER).ToLiteral(Fetch.EType.DATE, d))
         Assert.Equal("'O''Brien'", SQLGap.GetInstance(Query.EDBType.SQLSERVER).ToLiteral(Fetch.EType.STRING, "O'Brien"))
+        ' Removing a joined table removes the tables joined to it, and the ones joined to those.
+        Dim o2 As New Query.JoinTable() With {.TableName = "orders", .Alias = "o2"}
+        o2.JoinCols.Add(New Query.JoinCol("customer_id", "c", "id"))
+        Dim c2 As New Query.JoinTable() With {.TableName = "customers", .Alias = "c2"}
+        c2.JoinCols.Add(New Query.JoinCol("id", "o2", "customer_id"))
+        q.JoinTables.AddRange({o2, c2})
+        q.RemoveTable(q.JoinTables(0))
+        Assert.Empty(q.JoinTables)
     End Sub
 
     ' Job 5: a wrong connection string is refused with the program's message and setup stays open.

@@ -244,10 +244,12 @@ Public Class FetchOutputTests
         runner.Instance.DataSrcDB.Query.JoinTables.Add(join)
         runner.Instance.Cols.AddCol("c_city", Fetch.EType.STRING)
         runner.Instance.Cols.AddCol("order_date", Fetch.EType.DATE)
+        ' Each list starts with a saved condition on qty, which the query does not select: it is
+        ' skipped and the one after it still applies.
         Dim ids = Function(tbl As String, col As String, method As Conditions.EMethod, values As Object())
-                      Dim conds As New Conditions
+                      Dim conds As New Conditions From {New Conditions.Col(True, Nothing, "qty", runner.Instance.Cols.GetByName("qty"), Conditions.EMethod.LARGER_EQ, Conditions.EJoinType.AND)}
                       conds.Add(New Conditions.Col(True, tbl, col, runner.Instance.Cols.GetByName(Query.GetAliasColName(tbl, col)), method, Conditions.EJoinType.AND))
-                      conds(0).Params.AddRange(values)
+                      conds(1).Params.AddRange(values)
                       Dim ds = runner.Instance.DataSrcDB.GetDataSource(runner, New Hashtable From {{"db_build", conds.GetParam()}}, runner.Controller.Env.GetRunnerMethod())
                       Return Enumerable.Range(0, ds.Size).Select(Function(i) CInt(ds.Get(i, "id"))).OrderBy(Function(i) i).ToArray()
                   End Function
@@ -295,6 +297,8 @@ Public Class FetchOutputTests
         Dim items As New List(Of String)
         Using robot As New DataSourceTests.Robot()
             robot.On(Of FmFetchFile)(Sub(f)
+                                         ' Picked twice: the second pick keeps the file.
+                                         f.GetType().GetMethod("_LoadCsv", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {other})
                                          f.GetType().GetMethod("_LoadCsv", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {other})
                                          f.BtnPreview.PerformClick()
                                      End Sub)
@@ -480,6 +484,10 @@ Public Class FetchOutputTests
         Dim pdf As String = Path.Combine(_Dir, "ext.pdf")
         Assert.Equal(0, Main(rrrn, "-ext", ext, "-pdf", pdf))
         Assert.Contains("Hello, World appleapple", PdfText(pdf))
+        ' The option may also come before the report.
+        File.Delete(pdf)
+        Assert.Equal(0, Main("-ext", ext, rrrn, "-pdf", pdf))
+        Assert.Contains("Hello, World appleapple", PdfText(pdf))
     End Sub
 
     ' Job 20: printing without the dialog goes to the default printer (CUPS-PDF on the test machine).
@@ -503,9 +511,10 @@ Public Class FetchOutputTests
     Public Sub DataTableFiltersTickedRows()
         Dim runner = NewRunner()
         SetCols(runner)
+        runner.Instance.Cols.AddCol("at", Fetch.EType.DATE)
         Dim dt As New DataTable
-        dt.Columns.Add("id", GetType(Integer)) : dt.Columns.Add("item") : dt.Columns.Add("qty", GetType(Integer))
-        dt.Rows.Add(1, "a", 10) : dt.Rows.Add(2, "b", 20) : dt.Rows.Add(3, "c", 30)
+        dt.Columns.Add("id", GetType(Integer)) : dt.Columns.Add("item") : dt.Columns.Add("qty", GetType(Integer)) : dt.Columns.Add("at", GetType(Date))
+        dt.Rows.Add(1, "a", 10, #2024/05/10#) : dt.Rows.Add(2, "b", 20, #2024/05/10#) : dt.Rows.Add(3, "c", 30, #2024/05/10 15:04:05#)
         Dim baseDc As New DataCompound(New jp.co.teltarix.report.data.ReportDataSource(dt), New ArrayList)
         Dim fm As New FmDataTable(runner, baseDc, New DataCompound(New FilterDataSource(baseDc.DataSource, New List(Of Integer) From {0, 2}), baseDc.GlobalScope))
         Using robot As New DataSourceTests.Robot()
@@ -518,10 +527,10 @@ Public Class FetchOutputTests
         Dim ds = DirectCast(fm.Result.DataCompound.DataSource, FilterDataSource)
         Assert.Equal({2}, ds.Indexes.ToArray())
         Assert.Equal("c", ds.Get(0, "item"))
-        ' The export writes the rows now ticked (row 2).
+        ' The export writes the rows now ticked (row 2), an afternoon time in 24-hour form.
         Dim csvPath As String = Path.Combine(_Dir, "export.csv")
         fm.GetType().GetMethod("_ExportCsv", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(fm, {csvPath})
-        Assert.Equal("""id"",""item"",""qty""," & vbCrLf & """3"",""c"",""30""," & vbCrLf,
+        Assert.Equal("""id"",""item"",""qty"",""at""," & vbCrLf & """3"",""c"",""30"",""2024/5/10 15:4:5""," & vbCrLf,
                      File.ReadAllText(csvPath, Encoding.GetEncoding("shift_jis")))
     End Sub
 

@@ -112,6 +112,11 @@ Public Class TableJobTests
             t.Cols(2).Visible = False
             t.Render()
             Assert.Null(t.RenderCache.FindField(t.F(0, "city")))
+            ' A hidden row of one record: the records after it are still drawn.
+            t.Content.Records(1).Rows(0).Visible = False
+            t.Render()
+            Assert.NotNull(t.RenderCache.FindField(t.F(2, "name")))
+            t.Content.Records(1).Rows(0).Visible = True
             Assert.False(t.F(0, "city").Focusable)
             t.FixedCols = 2
             t.Form.Width = 250
