@@ -5,7 +5,7 @@ Imports teltarix.table
 Imports Xunit
 
 ''' <summary>
-''' Jobs 5-10: each data source is set up through the program's own dialogs, driven by Robot, from the
+''' Each data source is set up through the program's own dialogs, driven by Robot, from the
 ''' runner's first screen (FmSetupSelect) until FmDesigner opens with the columns of a real source.
 ''' The database jobs read TEST_PG_ODBC / TEST_MY_ODBC (tests/sampledb/start.sh prints them).
 ''' </summary>
@@ -161,7 +161,7 @@ Public Class DataSourceTests
         Return s
     End Function
 
-    ' Jobs 5, 6, 8: PostgreSQL through ODBC, query builder with a join and an order.
+    ' PostgreSQL through ODBC, query builder with a join and an order.
     <Fact>
     Public Sub PostgresQueryBuilderJoinAndOrderReachesDesign()
         Dim runner = NewRunner()
@@ -228,7 +228,7 @@ Public Class DataSourceTests
         Assert.Equal(250, CInt(dt.Rows(0)("qty")))
     End Sub
 
-    ' Jobs 5, 7, 8: MariaDB through ODBC with the string builder, a typed query saved to and loaded from
+    ' MariaDB through ODBC with the string builder, a typed query saved to and loaded from
     ' a Shift_JIS .sql file; a column gets a caption.
     <Fact>
     Public Sub MariaDbTypedQueryReachesDesign()
@@ -302,7 +302,7 @@ Public Class DataSourceTests
         Assert.Equal({"列 orders.gone が見つかりません。", "列 customers.name と、列 orders.customer_id の型が一致していません。", "列 orders.nothere が見つかりません。"}, q.Validate(schema).ToArray())
     End Sub
 
-    ' Job 6 without a server: the SQL that Query builds for Oracle and SQL Server, and their literals.
+    ' Without a server: the SQL that Query builds for Oracle and SQL Server, and their literals.
     <Fact>
     Public Sub OracleAndSqlServerQueryText()
         Dim q As New Query(Query.EDBType.SQLSERVER) With {.TableName = "orders"}
@@ -332,7 +332,7 @@ Public Class DataSourceTests
         Assert.Empty(q.JoinTables)
     End Sub
 
-    ' Job 5: a wrong connection string is refused with the program's message and setup stays open.
+    ' A wrong connection string is refused with the program's message and setup stays open.
     <Fact>
     Public Sub WrongConnectionStringIsRefused()
         Dim runner = NewRunner()
@@ -349,7 +349,7 @@ Public Class DataSourceTests
         Assert.Equal(Runner.EStep.SETUP_SELECT, runner.Step)
     End Sub
 
-    ' Job 5: a protected connection keeps only a digest of the password, and the password is asked
+    ' A protected connection keeps only a digest of the password, and the password is asked
     ' for again before the connection string can be seen.
     <Fact>
     Public Sub ProtectedConnectionAsksForPassword()
@@ -397,7 +397,7 @@ Public Class DataSourceTests
         Assert.Null(runner.Instance.DataSrcDB.Password)
     End Sub
 
-    ' Job 9: a Shift_JIS CSV gives its heading row as columns.
+    ' A Shift_JIS CSV gives its heading row as columns.
     <Fact>
     Public Sub ShiftJisCsvReachesDesign()
         Dim path = IO.Path.Combine(IO.Path.GetTempPath(), "datasource-test.csv")
@@ -420,7 +420,7 @@ Public Class DataSourceTests
         Assert.Equal(path, runner.Instance.DataSrcFile.Path)
     End Sub
 
-    ' Job 9: an XLSX sheet is chosen, then the heading cell; the columns start there.
+    ' An XLSX sheet is chosen, then the heading cell; the columns start there.
     <Fact>
     Public Sub XlsxSheetAndHeadingCellReachDesign()
         Dim path = IO.Path.Combine(IO.Path.GetTempPath(), "datasource-test.xlsx")
@@ -466,7 +466,7 @@ Public Class DataSourceTests
         End With
     End Sub
 
-    ' Job 10 from the runner's start: typed-in columns (a blank name is skipped, none at all is
+    ' From the runner's start: typed-in columns (a blank name is skipped, none at all is
     ' refused) take the program on to the designer.
     <Fact>
     Public Sub TypedInColumnsReachDesignerFromStart()

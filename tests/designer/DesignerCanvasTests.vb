@@ -5,7 +5,7 @@ Imports teltarix.common
 Imports Xunit
 
 ''' <summary>
-''' Jobs 11, 12, 13, 15 and 16: the wizard, the design canvas, the component tree, the edit commands
+''' The wizard, the design canvas, the component tree, the edit commands
 ''' with undo, and the report files.
 ''' </summary>
 Public Class DesignerCanvasTests

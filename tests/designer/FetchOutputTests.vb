@@ -8,7 +8,7 @@ Imports teltarix.table
 Imports Xunit
 
 ''' <summary>
-''' Jobs 17-25: fetch with conditions, typed rows, preview, print, PDF, Excel, console modes,
+''' Fetch with conditions, typed rows, preview, print, PDF, Excel, console modes,
 ''' data table and extensions. The database test reads TEST_PG_ODBC (tests/sampledb/start.sh).
 ''' </summary>
 Public Class FetchOutputTests
@@ -119,7 +119,7 @@ Public Class FetchOutputTests
         Return Encoding.ASCII.GetString(File.ReadAllBytes(p))
     End Function
 
-    ' Jobs 17, 19: PostgreSQL fetch with two conditions joined by AND, shown in the preview.
+    ' PostgreSQL fetch with two conditions joined by AND, shown in the preview.
     <Fact>
     Public Sub DbConditionsFetchIntoPreview()
         Dim rrrn As String = Path.Combine(_Dir, "db.rrrn")
@@ -176,7 +176,7 @@ Public Class FetchOutputTests
         Assert.Equal(2, DirectCast(runner.LoadParam()("db_build"), ArrayList).Count)
     End Sub
 
-    ' Job 17: a date range typed key by key into the condition table's date editors.
+    ' A date range typed key by key into the condition table's date editors.
     <Fact>
     Public Sub TypedDateRangeFetchesTheOrdersInIt()
         Dim rrrn As String = Path.Combine(_Dir, "date.rrrn")
@@ -216,7 +216,7 @@ Public Class FetchOutputTests
         Assert.Equal({102, 103, 104}, ids)
     End Sub
 
-    ' Job 17: the WHERE clause from conditions joined by AND and OR.
+    ' The WHERE clause from conditions joined by AND and OR.
     <Fact>
     Public Sub ConditionsJoinAndOrInWhereClause()
         Dim runner = NewRunner()
@@ -234,7 +234,7 @@ Public Class FetchOutputTests
         Assert.Equal("where 1 = 1 and ""PRIMARY__"".""qty"" between 10 and 100 and ( ""PRIMARY__"".""item"" = 'a' or ""PRIMARY__"".""id"" is null ) ", sql)
     End Sub
 
-    ' Job 17: "以外" and "含まない" with several values, on a joined column, run on PostgreSQL; "以外(時刻)" on MariaDB.
+    ' "以外" and "含まない" with several values, on a joined column, run on PostgreSQL; "以外(時刻)" on MariaDB.
     <Fact>
     Public Sub NotEqualAndNotLikeWithSeveralValuesFetch()
         Dim runner = PgOrders("id", "item", "order_date")
@@ -261,7 +261,7 @@ Public Class FetchOutputTests
         Assert.Equal({101, 103, 105}, ids(Nothing, "order_date", Conditions.EMethod.NOTEQ_TIME, {#2024/04/02#, #2024/04/05#, Nothing, Nothing}))
     End Sub
 
-    ' Job 17: the query edited before the fetch (FmFetchDBEdit) replaces the saved one.
+    ' The query edited before the fetch (FmFetchDBEdit) replaces the saved one.
     <Fact>
     Public Sub DbEditedQueryFetch()
         Dim setup = PgOrders()
@@ -288,7 +288,7 @@ Public Class FetchOutputTests
         Assert.Contains("qty > 100", CStr(runner.LoadParam()("db_edit")("query_string")))
     End Sub
 
-    ' Job 18: another CSV picked again in FmFetchFile is the one fetched.
+    ' Another CSV picked again in FmFetchFile is the one fetched.
     <Fact>
     Public Sub FileFetchPicksAnotherCsv()
         Dim rrrn = CsvReport(Csv("a.csv", "1,x,5"), "f")
@@ -316,7 +316,7 @@ Public Class FetchOutputTests
         Assert.Equal(other, CStr(runner.LoadParam()("file")("path")))
     End Sub
 
-    ' Job 18: the last field of a CSV row is parsed like the others: a date there takes its format.
+    ' The last field of a CSV row is parsed like the others: a date there takes its format.
     <Fact>
     Public Sub CsvDateInTheLastColumnIsFormatted()
         Dim csvPath As String = Path.Combine(_Dir, "d.csv")
@@ -336,7 +336,7 @@ Public Class FetchOutputTests
         Assert.Contains("(5/10)", PdfText(pdf))
     End Sub
 
-    ' Job 18: typed rows: several added at once through FmRecordCount, one copied, one removed.
+    ' Typed rows: several added at once through FmRecordCount, one copied, one removed.
     <Fact>
     Public Sub EditRowsAddCopyRemoveAndPreview()
         Dim setup = NewRunner()
@@ -383,7 +383,7 @@ Public Class FetchOutputTests
         Assert.Equal({"2", "2", "3"}, data.Cast(Of ArrayList)().Select(Function(r) CStr(r(0))).ToArray())
     End Sub
 
-    ' Jobs 21, 23, 25: console -pdf with a saved .rrrn and a params file; the runner method in a text.
+    ' Console -pdf with a saved .rrrn and a params file; the runner method in a text.
     <Fact>
     Public Sub ConsolePdfWithParamsFile()
         Dim rrrn = CsvReport(Csv("a.csv", "1,x,5"), "#{runner.format} #{runner.file_name}")
@@ -400,7 +400,7 @@ Public Class FetchOutputTests
         Assert.DoesNotContain("(x)", text)
     End Sub
 
-    ' Jobs 22, 23: console -excel writes the values into cells, page by page and in Excel-sheet mode.
+    ' Console -excel writes the values into cells, page by page and in Excel-sheet mode.
     <Theory>
     <InlineData(False)>
     <InlineData(True)>
@@ -428,7 +428,7 @@ Public Class FetchOutputTests
         Return cells
     End Function
 
-    ' Job 22: one record a page, and a sum footer on the last page whose left edge (15) lies
+    ' One record a page, and a sum footer on the last page whose left edge (15) lies
     ' before the item column; each field keeps one column on every page.
     <Fact>
     Public Sub ExcelKeepsAFieldInOneColumnOnEveryPage()
@@ -444,7 +444,7 @@ Public Class FetchOutputTests
         Assert.Contains("262", cells.Values)
     End Sub
 
-    ' Job 22: in Excel-sheet mode the trial mark (x 0, y 0) falls in the first heading's cell; the
+    ' In Excel-sheet mode the trial mark (x 0, y 0) falls in the first heading's cell; the
     ' heading keeps it and the mark is still written.
     <Fact>
     Public Sub ExcelSheetKeepsTheFirstHeadingInItsCell()
@@ -453,7 +453,7 @@ Public Class FetchOutputTests
         Assert.Contains("評価版", cells.Values)
     End Sub
 
-    ' Job 23: -preview returns 0 when the preview is closed, -print returns 2 when the print dialog
+    ' -preview returns 0 when the preview is closed, -print returns 2 when the print dialog
     ' is cancelled, a report with no data returns 1, a broken .rrrn returns 4.
     <Fact>
     Public Sub ConsoleReturnCodes()
@@ -471,7 +471,7 @@ Public Class FetchOutputTests
         Assert.Equal(4, Main(broken, "-excel", Path.Combine(_Dir, "x.xlsx")))
     End Sub
 
-    ' Job 25: an extension assembly in the ext folder adds a method and an operator used in expressions.
+    ' An extension assembly in the ext folder adds a method and an operator used in expressions.
     <Fact>
     Public Sub ExtensionMethodAndOperatorInExpressions()
         Dim ext As String = Path.Combine(_Dir, "ext")
@@ -490,7 +490,7 @@ Public Class FetchOutputTests
         Assert.Contains("Hello, World appleapple", PdfText(pdf))
     End Sub
 
-    ' Job 20: printing without the dialog goes to the default printer (CUPS-PDF on the test machine).
+    ' Printing without the dialog goes to the default printer (CUPS-PDF on the test machine).
     <Fact>
     Public Sub PrintNoDialogGoesToPrinter()
         Dim printer = New System.Drawing.Printing.PrinterSettings()
@@ -506,7 +506,7 @@ Public Class FetchOutputTests
         Assert.True(Directory.GetFiles(outDir).Length > before, "the printer wrote no file into " & outDir)
     End Sub
 
-    ' Job 24: the data table ticks rows into a FilterDataSource and exports them.
+    ' The data table ticks rows into a FilterDataSource and exports them.
     <Fact>
     Public Sub DataTableFiltersTickedRows()
         Dim runner = NewRunner()

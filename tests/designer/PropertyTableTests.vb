@@ -6,7 +6,7 @@ Imports teltarix.table
 Imports Xunit
 
 ''' <summary>
-''' Job 14: the property table of the designer shows what is selected, commits edits through the
+''' The property table of the designer shows what is selected, commits edits through the
 ''' controller (undo, redo, save) and opens the editors of text, expressions, formats and sort keys.
 ''' </summary>
 Public Class PropertyTableTests

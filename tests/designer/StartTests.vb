@@ -3,7 +3,7 @@ Imports RD = rapidreport.designer
 Imports Xunit
 
 ''' <summary>
-''' Jobs 1-4: command line, start-up loading, licence (trial), data source choice.
+''' Command line, start-up loading, licence (trial), data source choice.
 ''' </summary>
 Public Class StartTests
 

@@ -1,7 +1,7 @@
 Imports System.ComponentModel
 
 ''' <summary>
-''' One test per job of the grid (JOBS.md 26), driven through the table's own input paths.
+''' One test per job of the grid, driven through the table's own input paths.
 ''' </summary>
 Public Class TableJobTests
 
