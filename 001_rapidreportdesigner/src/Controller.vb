@@ -104,20 +104,20 @@ Public Class Controller
   Public Class DialogBlockClass
     Implements IDisposable
 
-    Public Contoller As Controller
+    Public Controller As Controller
     Public Sub New(controller As Controller)
-      Me.Contoller = controller
-      If Contoller.FmBackground IsNot Nothing Then
-        Contoller.FmBackground.TopMost = False
+      Me.Controller = controller
+      If Controller.FmBackground IsNot Nothing Then
+        Controller.FmBackground.TopMost = False
       End If
     End Sub
 
     Protected Overridable Sub Dispose(disposing As Boolean)
       If Not Me.disposedValue Then
-        If Contoller.FmBackground IsNot Nothing Then
-          Contoller.FmBackground.TopMost = True
+        If Controller.FmBackground IsNot Nothing Then
+          Controller.FmBackground.TopMost = True
         End If
-        Contoller._DialogBlock = Nothing
+        Controller._DialogBlock = Nothing
       End If
       Me.disposedValue = True
     End Sub

@@ -129,7 +129,7 @@ Module DesignerUtil
         Return fdesc
     End Function
 
-    Function GetInitalFontNames() As List(Of String)
+    Function GetInitialFontNames() As List(Of String)
         Return New List(Of String) From {
             "gothic", "mincho"
         }
@@ -208,11 +208,11 @@ Module DesignerUtil
     ''' <summary>
     ''' A top-level group has no parent content, so it is never inside a sub-content.
     ''' </summary>
-    Public Function IsSubContentDecendant(ByVal groupDesign As GroupDesign) As Boolean
+    Public Function IsSubContentDescendant(ByVal groupDesign As GroupDesign) As Boolean
         If groupDesign.ParentContentDesign Is Nothing Then
             Return False
         Else
-            Return IsSubContentDecendant(groupDesign.ParentContentDesign)
+            Return IsSubContentDescendant(groupDesign.ParentContentDesign)
         End If
     End Function
 
@@ -221,7 +221,7 @@ Module DesignerUtil
     ''' BaseContentDesign, or reaches a group with no parent content. Each content visited must
     ''' have a ParentGroupDesign.
     ''' </summary>
-    Public Function IsSubContentDecendant(ByVal contentDesign As ContentDesign) As Boolean
+    Public Function IsSubContentDescendant(ByVal contentDesign As ContentDesign) As Boolean
         Dim c = contentDesign
         Do While c.BaseContentDesign Is Nothing AndAlso Not c.ParentGroupDesign.ParentContentDesign Is Nothing
             c = c.ParentGroupDesign.ParentContentDesign

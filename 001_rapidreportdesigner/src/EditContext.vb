@@ -30,7 +30,7 @@ Public Class EditContext
     ''' The columns of the data source, followed by the names the report's expressions read
     ''' through "." or a field accessor method and that the data source does not have.
     ''' </summary>
-    Public Function CollectFieds() As FieldHelpSet
+    Public Function CollectFields() As FieldHelpSet
         Dim ret As New FieldHelpSet
         If Me.Controller.FmDesigner IsNot Nothing AndAlso Me.Controller.FmDesigner.Runner IsNot Nothing _
             AndAlso Me.Controller.FmDesigner.Runner.Instance IsNot Nothing _

@@ -978,7 +978,7 @@ Public Class Environment
     Private Sub _LoadExtension_Font(ByVal descs As List(Of Hashtable))
         ' Extension fonts are appended to the initial font list. Duplicate keys across files
         ' are logged, and the first definition wins.
-        Me.FontNames = DesignerUtil.GetInitalFontNames
+        Me.FontNames = DesignerUtil.GetInitialFontNames
         Dim defined As New Dictionary(Of String, Boolean)
         For Each desc As Hashtable In descs
             If desc.ContainsKey("font") Then

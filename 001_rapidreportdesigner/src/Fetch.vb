@@ -30,47 +30,47 @@ Public Module Fetch
 
         Dim sb As StringBuilder = New StringBuilder()
 
-        ' quart means inside a quoted section. quartt means a quote was just seen inside it, which
-        ' either closes the section or, if another quote follows at once, stands for one literal
-        ' quote.
-        Dim quart As Boolean = False
-        Dim quartt As Boolean = False
+        ' inQuotes means inside a quoted section. quoteSeen means a quote was just seen inside it,
+        ' which either closes the section or, if another quote follows at once, stands for one
+        ' literal quote.
+        Dim inQuotes As Boolean = False
+        Dim quoteSeen As Boolean = False
         ' cr records that the previous character was CR. CR is never kept in a value, and a record
         ' ends only at CR followed by LF outside quotes.
         Dim cr As Boolean = False
 
         While ci <> -1
             If ci = &H22 Then
-                If Not quart Then
-                    quart = True
-                ElseIf Not quartt Then
-                    quartt = True
+                If Not inQuotes Then
+                    inQuotes = True
+                ElseIf Not quoteSeen Then
+                    quoteSeen = True
                 Else
                     sb.Append(ControlChars.Quote)
-                    quartt = False
+                    quoteSeen = False
                 End If
             ElseIf ci = AscW(ControlChars.Cr) Then
                 cr = True
             Else
                 ' Any other character after a closing quote ends the quoted section, so a quoted
                 ' part may sit in the middle of a field.
-                If quartt Then
-                    quart = False
-                    quartt = False
+                If quoteSeen Then
+                    inQuotes = False
+                    quoteSeen = False
                 End If
-                If (Not quart And cr And ci = AscW(ControlChars.Lf)) Then
+                If (Not inQuotes And cr And ci = AscW(ControlChars.Lf)) Then
                     Exit While
                 End If
                 cr = False
                 ' Only unquoted commas split fields, and each finished field goes through
                 ' ParseValue.
-                If Not quart And ci = &H2C Then
+                If Not inQuotes And ci = &H2C Then
                     rec.Add(ParseValue(sb.ToString()))
                     sb = New StringBuilder()
                 ElseIf ci = AscW(ControlChars.Lf) Then
                     ' A line feed inside quotes is kept as CR LF whatever break the file used. A
                     ' lone LF outside quotes is dropped and does not end the record.
-                    If quart Then
+                    If inQuotes Then
                         sb.Append(ControlChars.CrLf)
                     End If
                 Else

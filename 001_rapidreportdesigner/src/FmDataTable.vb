@@ -165,7 +165,7 @@ Public Class FmDataTable
     ''' <param name="sender">送信元オブジェクト</param>
     ''' <param name="e">イベント引数</param>
     Private Sub BtnOK_Click(sender As Object, e As EventArgs) Handles BtnOK.Click
-        Dim ds = _GetDatatSource()
+        Dim ds = _GetDataSource()
 
         If ds IsNot Nothing Then
             Result = New ResultClass()
@@ -193,7 +193,7 @@ Public Class FmDataTable
     Private Sub BtnExportData_Click(sender As Object, e As EventArgs) Handles BtnExportData.Click
         ' Here the result only stops the export when no row is ticked. The file contents come from
         ' the rows now ticked.
-        Dim ds = _GetDatatSource()
+        Dim ds = _GetDataSource()
         If ds Is Nothing Then Exit Sub
 
         Dim dialog = New SaveFileDialog()
@@ -323,7 +323,7 @@ Public Class FmDataTable
     ''' データ範囲選択
     ''' </summary>
     ''' <returns>データソース</returns>
-    Private Function _GetDatatSource() As jp.co.teltarix.report.data.IReportDataSource
+    Private Function _GetDataSource() As jp.co.teltarix.report.data.IReportDataSource
         Dim ds = BaseDataCompound.DataSource
         ' When ChkAll is ticked, the base source is returned with no filter. Otherwise record
         ' positions map to base rows, because records were added in base row order.
@@ -368,7 +368,7 @@ Public Class FmDataTable
             sw.Write(vbCrLf)
 
 
-            Dim ds = _GetDatatSource()
+            Dim ds = _GetDataSource()
             For rowIdx = 0 To ds.Size - 1
                 For Each col In Runner.Instance.Cols
 
@@ -405,7 +405,7 @@ Public Class FmDataTable
         Next
 
         'データ項目設定
-        Dim ds = _GetDatatSource()
+        Dim ds = _GetDataSource()
         For rowIndex = 0 To ds.Size - 1
             Dim line As New ArrayList()
             For Each col In Runner.Instance.Cols

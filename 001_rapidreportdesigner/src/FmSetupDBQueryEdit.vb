@@ -64,9 +64,9 @@ Public Class FmSetupDBQueryEdit
         TblRecentQueries.Setting.Editable = UTable.EAllow.DENY
 
         Using TblRecentQueries.RenderBlock()
-            For Each recentQury As String In Setup.Runner.Controller.Env.RecentQueries
+            For Each recentQuery As String In Setup.Runner.Controller.Env.RecentQueries
                 Dim rc = TblRecentQueries.Content.AddRecord()
-                rc.Fields("query").Value = recentQury
+                rc.Fields("query").Value = recentQuery
             Next
             TblRecentQueries.Cols.SetSize(New Integer() {240})
         End Using

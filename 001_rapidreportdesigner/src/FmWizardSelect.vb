@@ -26,7 +26,7 @@ Public Class FmWizardSelect
                 Me.LblGuide.Text = My.Resources.wizard_guide_gen_select
             Case rapidreport.designer.Wizard.ETemplateType.MULTI
                 Me.Text = "新しい帳票 一覧表形式(" & Me.Wizard.PaperType.ToUpper() & IIf(Me.Wizard.Landscape, "横", "") & ")" & "：" & Me.Wizard.Title
-                Me.Lblguide.Text = My.Resources.wizard_guide_gen_select
+                Me.LblGuide.Text = My.Resources.wizard_guide_gen_select
         End Select
 
     End Sub
@@ -49,16 +49,16 @@ Public Class FmWizardSelect
         Me.TblCols.Content.SetRecordProvider(record)
         Me.TblCols.CreateCaption()
         cb = New teltarix.table.CLayoutBuilder()
-        Dim caprc As teltarix.table.UTable.CRecord = Me.TblCols.CaptionRecord
+        Dim captionRecord As teltarix.table.UTable.CRecord = Me.TblCols.CaptionRecord
         ' Caption fields start at column 4, to the right of the No, name, show and heading
         ' columns. The format caption spans the format column and its button column.
         cb.Set(0, 4)
-        caprc.AddField(teltarix.table.UTable.CaptionKey("format"), New teltarix.table.CCaptionFieldProvider("書式"), cb.Next(1, 2))
-        caprc.AddField(teltarix.table.UTable.CaptionKey("align"), New teltarix.table.CCaptionFieldProvider("水平揃え"), cb.Next())
+        captionRecord.AddField(teltarix.table.UTable.CaptionKey("format"), New teltarix.table.CCaptionFieldProvider("書式"), cb.Next(1, 2))
+        captionRecord.AddField(teltarix.table.UTable.CaptionKey("align"), New teltarix.table.CCaptionFieldProvider("水平揃え"), cb.Next())
         Select Case Me.Wizard.TemplateType
             Case Wizard.ETemplateType.MULTI
                 If Me.Wizard.ExcelSheetMode = False Then
-                    caprc.AddField(teltarix.table.UTable.CaptionKey("sum"), New teltarix.table.CCaptionFieldProvider("集計"), cb.Next())
+                    captionRecord.AddField(teltarix.table.UTable.CaptionKey("sum"), New teltarix.table.CCaptionFieldProvider("集計"), cb.Next())
                 End If
         End Select
         cb = Nothing

@@ -32,7 +32,7 @@ Public Class FrmEditExpWithMock
         If Me.Context Is Nothing Then
             Exit Sub
         End If
-        For Each f As EditContext.FieldHelp In Me.Context.CollectFieds.List
+        For Each f As EditContext.FieldHelp In Me.Context.CollectFields.List
             Me.LstField.Items.Add(New ListItem("." & f.Key, f.Caption))
         Next
         If Me.Context.Controller.Env.MethodHelpSet IsNot Nothing Then

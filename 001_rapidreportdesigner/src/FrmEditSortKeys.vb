@@ -94,7 +94,7 @@ Partial Public Class FrmEditSortKeys
         Dim c As EditContext.FieldHelp
         ' Only FIELD and DERIVED_VAL entries become selectable rows; every other field type is
         ' left out of the list.
-        For Each c In Me.Context.CollectFieds.List
+        For Each c In Me.Context.CollectFields.List
             Select Case c.Type
                 Case EditContext.EFieldType.FIELD, EditContext.EFieldType.DERIVED_VAL
                     TblCols.Content.AddRecord().Fields("col").Value = c.Key
