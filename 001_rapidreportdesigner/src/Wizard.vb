@@ -278,7 +278,7 @@ Public Class Wizard
 
     Dim titleDesc As New Hashtable
     Dim titleLayoutDesc As New Hashtable
-    Dim titleRectDesc As New Hashtable
+    Dim titleFontDesc As New Hashtable
 
     titleDesc.Add ( "type" , "text" )
     titleDesc.Add ( "caption" , "タイトル" )
@@ -288,8 +288,8 @@ Public Class Wizard
     titleLayoutDesc.Add ( "rev_x2" , True )
     titleLayoutDesc.Add ( "y2" , 40 )
     titleDesc.Add ( "layout" , titleLayoutDesc )
-    titleRectDesc.Add ( "size" , 20 )
-    titleDesc.Add ( "font" , titleRectDesc )
+    titleFontDesc.Add ( "size" , 20 )
+    titleDesc.Add ( "font" , titleFontDesc )
     titleDesc.Add ( "halign" , "center" )
     titleDesc.Add ( "valign" , "center" )
     titleDesc.Add ( "text" , Title )
@@ -479,47 +479,47 @@ Public Class Wizard
   Public Sub ExecMulti()
     Dim reportDesc = _GetInitialReportDesc ( )
     Dim unitWidth As ArrayList = _GetUnitWidth ( )
-    Dim groupDesc As Hashtable = CType ( reportDesc ( "group" ) , Hashtable ) ( "contents" ) ( 0 )
+    Dim backgroundDesc As Hashtable = CType ( reportDesc ( "group" ) , Hashtable ) ( "contents" ) ( 0 )
+    Dim innerGroupDesc = New Hashtable
     Dim detailGroupDesc = New Hashtable
-    Dim groupDesc_ = New Hashtable
     Dim childrenDesc = New ArrayList
     Dim detailChildrenDesc = New ArrayList
-    Dim groupDesc__ = New Hashtable
-    Dim groupDesc___ = New HashTable
-    Dim detailGroupDesc_ = New Hashtable
+    Dim headerDesc = New Hashtable
+    Dim bodyContentDesc = New HashTable
+    Dim footerDesc = New Hashtable
     Dim bodyDesc = New Hashtable
     Dim backgrounds = New ArrayList
-    Dim detailDesc = New ArrayList
-    Dim detailsDesc = New ArrayList
+    Dim headerElements = New ArrayList
+    Dim detailElements = New ArrayList
     Dim footerElementsDesc = New ArrayList
 
-    groupDesc.Add ( "group" , detailGroupDesc )
-    groupDesc.Add ( "elements" , backgrounds )
-    detailGroupDesc.Add ( "contents" , childrenDesc )
-    childrenDesc.Add ( groupDesc__ )
-    childrenDesc.Add ( groupDesc___ )
-    childrenDesc.Add ( detailGroupDesc_ )
-    groupDesc__.Add ( "elements" , detailDesc )
-    groupDesc___.Add ( "group" , groupDesc_ )
-    groupDesc_.Add ( "contents" , detailChildrenDesc )
+    backgroundDesc.Add ( "group" , innerGroupDesc )
+    backgroundDesc.Add ( "elements" , backgrounds )
+    innerGroupDesc.Add ( "contents" , childrenDesc )
+    childrenDesc.Add ( headerDesc )
+    childrenDesc.Add ( bodyContentDesc )
+    childrenDesc.Add ( footerDesc )
+    headerDesc.Add ( "elements" , headerElements )
+    bodyContentDesc.Add ( "group" , detailGroupDesc )
+    detailGroupDesc.Add ( "contents" , detailChildrenDesc )
     detailChildrenDesc.Add ( bodyDesc )
-    bodyDesc.Add ( "elements" , detailsDesc )
-    detailGroupDesc_.Add ( "elements" , footerElementsDesc )
-    groupDesc.Add ( "caption" , "背景" )
-    Dim groupSizeDesc As New Hashtable
-    groupSizeDesc.Add ( "initial" , 0 )
-    groupSizeDesc.Add ( "rev_initial" , True )
-    groupDesc.Add ( "size" , groupSizeDesc )
+    bodyDesc.Add ( "elements" , detailElements )
+    footerDesc.Add ( "elements" , footerElementsDesc )
+    backgroundDesc.Add ( "caption" , "背景" )
+    Dim backgroundSizeDesc As New Hashtable
+    backgroundSizeDesc.Add ( "initial" , 0 )
+    backgroundSizeDesc.Add ( "rev_initial" , True )
+    backgroundDesc.Add ( "size" , backgroundSizeDesc )
     Dim headerSizeDesc As New Hashtable
     headerSizeDesc.Add ( "initial" , 100 )
     ' A header height of 100 covers the title at 10–40 and the column captions at 70–100.
-    groupDesc__.Add ( "size" , headerSizeDesc )
-    groupDesc__.Add ( "caption" , "ヘッダ" )
-    groupDesc__.Add ( "every_page" , True )
+    headerDesc.Add ( "size" , headerSizeDesc )
+    headerDesc.Add ( "caption" , "ヘッダ" )
+    headerDesc.Add ( "every_page" , True )
 
     Dim titleDesc As New Hashtable
     Dim titleLayoutDesc As New Hashtable
-    Dim titleRectDesc As New Hashtable
+    Dim titleFontDesc As New Hashtable
 
     titleDesc.Add ( "type" , "text" )
     titleDesc.Add ( "caption" , "タイトル" )
@@ -529,12 +529,12 @@ Public Class Wizard
     titleLayoutDesc.Add ( "rev_x2" , True )
     titleLayoutDesc.Add ( "y2" , 40 )
     titleDesc.Add ( "layout" , titleLayoutDesc )
-    titleRectDesc.Add ( "size" , 20 )
-    titleDesc.Add ( "font" , titleRectDesc )
+    titleFontDesc.Add ( "size" , 20 )
+    titleDesc.Add ( "font" , titleFontDesc )
     titleDesc.Add ( "halign" , "center" )
     titleDesc.Add ( "valign" , "center" )
     titleDesc.Add ( "text" , Title )
-    detailDesc.Add ( titleDesc )
+    headerElements.Add ( titleDesc )
 
     Dim captionLeft As Integer = 0
     For idx As Integer = 0 To Me.ColsSetting.Count - 1
@@ -562,22 +562,22 @@ Public Class Wizard
       End If
       captionRectDesc.Add ( "fill_color" , "lightgray" )
       captionDesc.Add ( "rect" , captionRectDesc )
-      detailDesc.Add ( captionDesc )
+      headerElements.Add ( captionDesc )
       captionLeft += colWidth
     Next
-    groupDesc___.Add ( "caption" , "ボディ" )
-    groupDesc_.Add ( "caption" , "明細グループ" )
-    groupDesc_.Add ( "detail" , True )
-    Dim detailGroupLayoutDesc_ As New HashTable
+    bodyContentDesc.Add ( "caption" , "ボディ" )
+    detailGroupDesc.Add ( "caption" , "明細グループ" )
+    detailGroupDesc.Add ( "detail" , True )
+    Dim detailGroupLayoutDesc As New HashTable
     ' Caps the detail rows per group at the MaxRows chosen for the paper. This needs
     ' MultiLayout, which UpdateLayout sets only for MULTI with a known paper type.
-    detailGroupLayoutDesc_.Add ( "max_count" , Me.MultiLayout.MaxRows )
-    groupDesc_.Add ( "layout" , detailGroupLayoutDesc_ )
+    detailGroupLayoutDesc.Add ( "max_count" , Me.MultiLayout.MaxRows )
+    detailGroupDesc.Add ( "layout" , detailGroupLayoutDesc )
     bodyDesc.Add ( "caption" , "明細" )
-    Dim detailGroupSizeDesc_ = New Hashtable
+    Dim bodySizeDesc = New Hashtable
     ' Matches the 30-point height of each detail field.
-    detailGroupSizeDesc_.Add ( "initial" , 30 )
-    bodyDesc.Add ( "size" , detailGroupSizeDesc_ )
+    bodySizeDesc.Add ( "initial" , 30 )
+    bodyDesc.Add ( "size" , bodySizeDesc )
 
     Dim fieldLeft As Integer = 0
     For idx As Integer = 0 To Me.ColsSetting.Count - 1
@@ -598,38 +598,38 @@ Public Class Wizard
       fieldDesc.Add ( "exp" , "." + DesignerUtil.SanitizeField ( col ( "col_name" ) ) )
       _SetUpElement ( fieldDesc , col )
       fieldDesc.Add ( "rect" , fieldRectDesc )
-      detailsDesc.Add ( fieldDesc )
+      detailElements.Add ( fieldDesc )
       fieldLeft += colWidth
     Next
-    detailGroupDesc_.Add ( "caption" , "フッタ" )
+    footerDesc.Add ( "caption" , "フッタ" )
     Dim footerSizeDesc As New Hashtable
     footerSizeDesc.Add ( "initial" , 30 )
-    detailGroupDesc_.Add ( "size" , footerSizeDesc )
-    Dim captionLeft_ As Integer = 0
+    footerDesc.Add ( "size" , footerSizeDesc )
+    Dim sumLeft As Integer = 0
     For idx As Integer = 0 To Me.ColsSetting.Count - 1
       Dim col As Hashtable = Me.ColsSetting ( idx )
       Dim colWidth As Integer = unitWidth ( idx )
       If col ( "sum" ) Then
-        Dim captionDesc = New Hashtable
-        Dim captionLayoutDesc = New Hashtable
+        Dim sumFrameDesc = New Hashtable
+        Dim sumFrameLayoutDesc = New Hashtable
 
-        captionDesc.Add ( "type" , "rect" )
-        captionLayoutDesc.Add ( "x1" , captionLeft_ * UNIT )
-        captionLayoutDesc.Add ( "y1" , 0 )
-        captionLayoutDesc.Add ( "x2" , ( captionLeft_ + colWidth ) * UNIT )
-        captionLayoutDesc.Add ( "y2" , 30 )
-        captionDesc.Add ( "layout" , captionLayoutDesc )
-        captionDesc.Add ( "background" , True )
-        footerElementsDesc.Add ( captionDesc )
+        sumFrameDesc.Add ( "type" , "rect" )
+        sumFrameLayoutDesc.Add ( "x1" , sumLeft * UNIT )
+        sumFrameLayoutDesc.Add ( "y1" , 0 )
+        sumFrameLayoutDesc.Add ( "x2" , ( sumLeft + colWidth ) * UNIT )
+        sumFrameLayoutDesc.Add ( "y2" , 30 )
+        sumFrameDesc.Add ( "layout" , sumFrameLayoutDesc )
+        sumFrameDesc.Add ( "background" , True )
+        footerElementsDesc.Add ( sumFrameDesc )
 
 
         Dim labelDesc = New Hashtable
         Dim labelLayoutDesc = New Hashtable
 
         labelDesc.Add ( "type" , "text" )
-        labelLayoutDesc.Add ( "x1" , captionLeft_ * UNIT )
+        labelLayoutDesc.Add ( "x1" , sumLeft * UNIT )
         labelLayoutDesc.Add ( "y1" , 0 )
-        labelLayoutDesc.Add ( "x2" , ( captionLeft_ + 3 ) * UNIT )
+        labelLayoutDesc.Add ( "x2" , ( sumLeft + 3 ) * UNIT )
         labelLayoutDesc.Add ( "y2" , 30 )
         labelDesc.Add ( "layout" , labelLayoutDesc )
         labelDesc.Add ( "halign" , "center" )
@@ -644,9 +644,9 @@ Public Class Wizard
         fieldDesc.Add ( "type" , "field" )
         ' The "計" label takes the first 3 units (15 points). Widths from _GetUnitWidth are never
         ' below MIN_UNIT (6), so the sum field always keeps at least 3 units.
-        fieldLayoutDesc.Add ( "x1" , ( captionLeft_ + 3 ) * UNIT )
+        fieldLayoutDesc.Add ( "x1" , ( sumLeft + 3 ) * UNIT )
         fieldLayoutDesc.Add ( "y1" , 0 )
-        fieldLayoutDesc.Add ( "x2" , ( captionLeft_ + colWidth ) * UNIT )
+        fieldLayoutDesc.Add ( "x2" , ( sumLeft + colWidth ) * UNIT )
         fieldLayoutDesc.Add ( "y2" , 30 )
         fieldDesc.Add ( "layout" , fieldLayoutDesc )
         fieldDesc.Add ( "valign" , "center" )
@@ -656,7 +656,7 @@ Public Class Wizard
       End If
       ' Advances for every column, with or without a total, so each total stays under its own
       ' column.
-      captionLeft_ += colWidth
+      sumLeft += colWidth
     Next
 
     Dim pageCountDesc = New Hashtable
