@@ -131,8 +131,7 @@ Public Class DataSrcDB
     ' 備考     : 
     '-----------------------------------------------------------------------------
     Public Function GetQuery(ByVal runner As Runner, ByVal conditions As Conditions) As String
-        Dim provider As DataProvider = Me.GetDataProvider()
-        Return Me.Query.CreateQuery(runner, provider, conditions)
+        Return Me.Query.CreateQuery(runner, Me.GetDataProvider(), conditions)
     End Function
 
     '-----------------------------------------------------------------------------

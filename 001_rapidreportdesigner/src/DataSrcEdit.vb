@@ -48,8 +48,7 @@ Public Class DataSrcEdit
     ' 備考     : 
     '-----------------------------------------------------------------------------
     Public Function GetDesc() As Hashtable
-        Dim desc As Hashtable = New Hashtable()
-        Return desc
+        Return New Hashtable()
     End Function
 
     '-----------------------------------------------------------------------------

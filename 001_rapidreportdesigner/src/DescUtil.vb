@@ -185,7 +185,7 @@ Module DesignerUtil
         Dim tgtMock As Boolean = False
 
         For Each prop As Hashtable In elementDef("properties")
-            If prop("key") = "text" And (prop("type") = "text" Or prop("type") = "text") Then
+            If prop("key") = "text" And prop("type") = "text" Then
                 tgtText = True
             End If
             If prop("key") = "exp" And prop("type") = "expression" Then

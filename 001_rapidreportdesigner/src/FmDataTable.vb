@@ -265,9 +265,9 @@ Public Class FmDataTable
             Dim dt = CDate(v)
             ' A midnight time gives the date-only form.
             If dt.Hour = 0 And dt.Minute = 0 And dt.Second = 0 Then
-                Return CDate(v).ToString("yyyy/M/d")
+                Return dt.ToString("yyyy/M/d")
             Else
-                Return CDate(v).ToString("yyyy/M/d H:m:s")
+                Return dt.ToString("yyyy/M/d H:m:s")
             End If
         ElseIf TypeOf v Is Boolean Then
             ' The result becomes "1" or "0" once returned as String.

@@ -70,7 +70,7 @@ Public Class FmEditFormat
         Dim samples As New List(Of String)
         Try
             If type <> Fetch.EType.DATE Then
-                samples.Add(CDbl(1234567.891).ToString(format))
+                samples.Add(1234567.891.ToString(format))
             End If
             If type <> Fetch.EType.NUMBER Then
                 samples.Add(New DateTime(2024, 4, 1, 9, 5, 30).ToString(format))

@@ -141,7 +141,7 @@ Public Class FmSetupDBSelect
     ''' When still locked, the stored ConString and ProviderType are kept and only validated.
     ''' </summary>
     Private Function _Store_Odbc() As Boolean
-        If (Me.TabProvider.Enabled AndAlso Me.TabProvider.Enabled) Then
+        If Me.TabProvider.Enabled Then
             With Me.CmbConStringOdbc
                 If String.IsNullOrEmpty(.Text) Then
                     MessageBox.Show("接続文字列が入力されていません")

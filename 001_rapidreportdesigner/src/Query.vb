@@ -393,7 +393,7 @@ Public Class Query
 
         If conditions IsNot Nothing Then
             sb.AppendLine("where 1 = 1")
-            conditions.SetSql(runner, SQLGap.GetInstance(Me.DbType), sb)
+            conditions.SetSql(runner, gap, sb)
             sb.AppendLine()
         End If
 

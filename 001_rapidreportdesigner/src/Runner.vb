@@ -184,7 +184,7 @@ Public Class Runner
 		' Each pass shows the form or runs the setup for the current Step, and those set Me.Step
 		' to choose the next pass. The loop ends only on CANCEL or on a data source type outside
 		' the enum.
-		While True Or True
+		While True
 			Select Case Me.Step
 				Case EStep.CANCEL
 					Exit While

@@ -144,7 +144,7 @@ Public Class UConditionTable
             Dim c As InputRecordProvider = New InputRecordProvider
 
             Dim l As New CLayoutBuilder
-            With CType(c.AddField(MSCM.Bool.KeyIs(FLD_ENABLED), l.Next), UTable.CFieldDesc)
+            With c.AddField(MSCM.Bool.KeyIs(FLD_ENABLED), l.Next)
                 .Setting.TabStop = UTable.ETabStop.Normal
             End With
             c.AddField(MSCM.String(50, ImeMode.Disable).KeyIs(FLD_COND_COLNAME).FieldNameIs("field_name").ControlTypeIs(MEnum.EControlType.COMBOBOX).DropDownFieldsAre(MSCM.String(50, ImeMode.Disable).FieldNameIs("caption")).DropDownWithValueIs(False).ComboDisplayWithValueIs(False), l.Next).InputProvider.SelectTable = _CreateConditionFieldSelectTable
