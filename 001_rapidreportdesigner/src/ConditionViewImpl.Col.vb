@@ -405,7 +405,7 @@ Partial Public Class Conditions
                        ) As String
             If Me.[Alias] Is Nothing Then
                 Return sg.GetAliasColRef(
-                           "PRIMARY__",
+                           Query.PRIMARY_ALIAS,
                            Me.ColName
                            )
             End If

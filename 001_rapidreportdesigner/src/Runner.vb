@@ -266,7 +266,7 @@ Public Class Runner
 			End Select
 		End While
 
-		Return 0
+		Return RETURNCODE_OK
 	End Function
 
 
