@@ -499,8 +499,8 @@ Public Class CFieldProvider
         Dim font As Font = s.Font
         Dim f As StringFormat
         Dim tx As Integer = rect.X + 2
-        Dim y As Integer = 0
-        Dim ty As Integer = 0
+        Dim imageX As Integer = 0
+        Dim imageY As Integer = 0
         Dim iw As Integer = 0
         Dim ih As Integer = 0
 
@@ -526,29 +526,29 @@ Public Class CFieldProvider
             ' ͈̈ʒu̐Aecψ͈͓ɂB
             Select Case s.HorizontalAlignment
                 Case EHAlign.LEFT
-                    y = rect.X + 2 : tx = rect.X + 2 + iw
+                    imageX = rect.X + 2 : tx = rect.X + 2 + iw
                 Case EHAlign.MIDDLE
                     ' The image and text are centred as one block. For example, width 100, iw
                     ' 16 and tw 40 put the image at X+22 and the text at X+38.
-                    y = rect.X + Math.Max((rect.Width - iw - tw) / 2, 2)
+                    imageX = rect.X + Math.Max((rect.Width - iw - tw) / 2, 2)
                     tx = rect.X + Math.Max((rect.Width - iw - tw) / 2 + iw, iw + 2)
                 Case EHAlign.RIGHT
                     ' The text ends 2 px from the right edge with the image directly before
                     ' it. Both are kept at least 2 px from the left.
-                    y = rect.X + Math.Max(rect.Width - tw - iw - 2, 2)
+                    imageX = rect.X + Math.Max(rect.Width - tw - iw - 2, 2)
                     tx = rect.X + Math.Max(rect.Width - tw - 2, iw + 2)
             End Select
 
             ' c̈ʒu
             Select Case s.VerticalAlignment
                 Case EVAlign.TOP
-                    ty = rect.Y + 2
+                    imageY = rect.Y + 2
 
                 Case EVAlign.MIDDLE
-                    ty = rect.Y + Math.Max((rect.Height - ih) / 2, 2)
+                    imageY = rect.Y + Math.Max((rect.Height - ih) / 2, 2)
 
                 Case EVAlign.BOTTOM
-                    ty = rect.Y + Math.Max(rect.Height - ih - 2, 2)
+                    imageY = rect.Y + Math.Max(rect.Height - ih - 2, 2)
             End Select
         End If
 
@@ -567,7 +567,7 @@ Public Class CFieldProvider
             ' 摜\
             If image IsNot Nothing AndAlso iw > 0 And ih > 0 Then
                 g.DrawImage(image, _
-                    New Drawing.Rectangle(y, ty + e, iw, ih), _
+                    New Drawing.Rectangle(imageX, imageY + e, iw, ih), _
                     New Drawing.Rectangle(0, 0, image.Width, image.Height), GraphicsUnit.Pixel)
             End If
 
@@ -586,7 +586,7 @@ Public Class CFieldProvider
             ' 摜\
             If disabledImage IsNot Nothing AndAlso iw > 0 And ih > 0 Then
                 g.DrawImage(disabledImage, _
-                    New Drawing.Rectangle(y, ty, iw, ih), _
+                    New Drawing.Rectangle(imageX, imageY, iw, ih), _
                     New Drawing.Rectangle(0, 0, disabledImage.Width, disabledImage.Height), GraphicsUnit.Pixel)
             End If
 

@@ -407,17 +407,17 @@ Public Class CKeyboardOperation
     End Sub
 
     Protected Sub doNextField(ByVal table As UTable, ByVal editableOnly As Boolean)
-        Dim raised As Boolean = False
-        ' A handler that sets raised to True takes over the move, and the built-in step is
+        Dim handled As Boolean = False
+        ' A handler that sets handled to True takes over the move, and the built-in step is
         ' skipped.
-        table.raiseFocusNextField(table.FocusField, True, raised)
-        If Not raised Then Me.nextField(table, editableOnly)
+        table.raiseFocusNextField(table.FocusField, True, handled)
+        If Not handled Then Me.nextField(table, editableOnly)
     End Sub
 
     Protected Sub doPrevField(ByVal table As UTable, ByVal editableOnly As Boolean)
-        Dim raised As Boolean = False
-        table.raiseFocusNextField(table.FocusField, False, raised)
-        If Not raised Then Me.prevField(table, editableOnly)
+        Dim handled As Boolean = False
+        table.raiseFocusNextField(table.FocusField, False, handled)
+        If Not handled Then Me.prevField(table, editableOnly)
     End Sub
 
     Protected Overridable Sub nextField(ByVal table As UTable, ByVal editableOnly As Boolean)
@@ -471,39 +471,39 @@ Public Class CKeyboardOperation
         ' The same field key is kept in the neighbouring record so the column is preserved. A
         ' record without that key falls back to its default field, and at the last record nothing
         ' happens.
-        Dim g As UTable.CRecord = table.FocusRecord.LayoutCache.NextRecord
-        If Not g Is Nothing Then
-            If (g.Fields.ContainsKey(table.FocusField.Key)) Then
-                table.FocusField = g.Fields(table.FocusField.Key)
+        Dim rec As UTable.CRecord = table.FocusRecord.LayoutCache.NextRecord
+        If Not rec Is Nothing Then
+            If (rec.Fields.ContainsKey(table.FocusField.Key)) Then
+                table.FocusField = rec.Fields(table.FocusField.Key)
             Else
-                table.FocusField = g.DefaultField()
+                table.FocusField = rec.DefaultField()
             End If
         End If
     End Sub
 
     Protected Overridable Sub prevRecord(ByVal table As UTable)
-        Dim g As UTable.CRecord = table.FocusRecord.LayoutCache.PrevRecord
-        If Not g Is Nothing Then
-            If (g.Fields.ContainsKey(table.FocusField.Key)) Then
-                table.FocusField = g.Fields(table.FocusField.Key)
+        Dim rec As UTable.CRecord = table.FocusRecord.LayoutCache.PrevRecord
+        If Not rec Is Nothing Then
+            If (rec.Fields.ContainsKey(table.FocusField.Key)) Then
+                table.FocusField = rec.Fields(table.FocusField.Key)
             Else
-                table.FocusField = g.DefaultField()
+                table.FocusField = rec.DefaultField()
             End If
         End If
     End Sub
 
     Protected Sub doNextControl(ByVal table As UTable)
-        Dim raised As Boolean = False
+        Dim handled As Boolean = False
         ' The handler is raised only when a field has focus; with none, the built-in move runs
         ' directly.
-        If Not table.FocusField Is Nothing Then table.raiseFocusNextControl(table.FocusField, True, raised)
-        If Not raised Then Me.nextControl(table)
+        If Not table.FocusField Is Nothing Then table.raiseFocusNextControl(table.FocusField, True, handled)
+        If Not handled Then Me.nextControl(table)
     End Sub
 
     Protected Sub doPrevControl(ByVal table As UTable)
-        Dim raised As Boolean = False
-        If Not table.FocusField Is Nothing Then table.raiseFocusNextControl(table.FocusField, False, raised)
-        If Not raised Then Me.prevControl(table)
+        Dim handled As Boolean = False
+        If Not table.FocusField Is Nothing Then table.raiseFocusNextControl(table.FocusField, False, handled)
+        If Not handled Then Me.prevControl(table)
     End Sub
 
     Protected Overridable Sub nextControl(ByVal table As UTable)

@@ -86,9 +86,9 @@ Partial Public Class UTable
         ''' Fields is rebuilt only when the record provider changes. Entries for keys that are still
         ''' merged are kept, so an open run can continue.
         ''' </summary>
-        Dim lastrp As CRecordProvider = Nothing
+        Dim lastRecordProvider As CRecordProvider = Nothing
         Private Sub addFieldEntry(ByVal c As CContent)
-            If c.RecordProvider IsNot Nothing AndAlso c.RecordProvider IsNot Me.lastrp Then
+            If c.RecordProvider IsNot Nothing AndAlso c.RecordProvider IsNot Me.lastRecordProvider Then
                 Dim oldcache As Dictionary(Of Object, CVerticalMergeEntry) = Me.Fields
                 Me.Fields = New Dictionary(Of Object, CVerticalMergeEntry)()
                 For Each key As Object In c.RecordProvider.FieldDescs.Keys
@@ -100,7 +100,7 @@ Partial Public Class UTable
                         End If
                     End If
                 Next
-                Me.lastrp = c.RecordProvider
+                Me.lastRecordProvider = c.RecordProvider
             End If
         End Sub
 
@@ -109,17 +109,17 @@ Partial Public Class UTable
         ''' comparison, including those made during the forward scan.
         ''' </summary>
         Private Function isBreak(ByVal f1 As CField, ByVal f2 As CField) As Boolean
-            Dim breaked As Boolean
+            Dim broken As Boolean
             If Not f2.Desc.VerticalMerge Then
-                breaked = True
+                broken = True
             ElseIf f1.Value Is Nothing Then
-                breaked = True
+                broken = True
             Else
-                breaked = Not f1.Value.Equals(f2.Value)
+                broken = Not f1.Value.Equals(f2.Value)
             End If
 
-            f1.Table.raiseVerticalMergingBreak(f1, f2, breaked)
-            Return breaked
+            f1.Table.raiseVerticalMergingBreak(f1, f2, broken)
+            Return broken
         End Function
 
         ''' <summary>

@@ -332,46 +332,46 @@ Public Class CBorder
     'カラムリストを作成
     If record.Table.Cols.Count > 0 Then
       Dim j As Integer = 0
-      Dim _visback As Integer = -1
-      Dim _v As Integer = -1
+      Dim visibleIndex As Integer = -1
+      Dim lineIndex As Integer = -1
       For Each recCol As CGrid In record.Table.Cols
-        If _v = -1 And recCol.Visible Then
+        If lineIndex = -1 And recCol.Visible Then
           'visible復帰
-          _v = 0
+          lineIndex = 0
         End If
-        VerticalMap.Add(_v)
+        VerticalMap.Add(lineIndex)
 
         If recCol.Visible Then
-          _visback += 1
-          _v += 1
+          visibleIndex += 1
+          lineIndex += 1
           VisibleCols.Add(j)
         End If
-        VisibleColsMap.Add(_visback)
+        VisibleColsMap.Add(visibleIndex)
         j += 1
       Next
-      VerticalMap.Add(_v)
+      VerticalMap.Add(lineIndex)
     End If
 
     If record.Rows.Count > 0 Then
       Dim i As Integer = 0
-      Dim _visback As Integer = -1
-      Dim _v As Integer = -1
-      For Each reccRow As CGrid In record.Rows
-        If _v = -1 And reccRow.Visible Then
+      Dim visibleIndex As Integer = -1
+      Dim lineIndex As Integer = -1
+      For Each recRow As CGrid In record.Rows
+        If lineIndex = -1 And recRow.Visible Then
           'visible復帰
-          _v = 0
+          lineIndex = 0
         End If
-        HorizontalMap.Add(_v)
+        HorizontalMap.Add(lineIndex)
 
-        If reccRow.Visible Then
-          _visback += 1
-          _v += 1
+        If recRow.Visible Then
+          visibleIndex += 1
+          lineIndex += 1
           VisibleRows.Add(i)
         End If
-        VisibleRowsMap.Add(_visback)
+        VisibleRowsMap.Add(visibleIndex)
         i += 1
       Next
-      HorizontalMap.Add(_v)
+      HorizontalMap.Add(lineIndex)
     End If
     RowCount = record.Rows.Count
 
@@ -412,12 +412,12 @@ Public Class CBorder
   ''' </summary>
   Public Sub SetVertical(ByVal row As Integer, ByVal col As Integer, ByVal type As EBorderType)
     'テーブルのrow,colをレコードのrow,colに変換
-    Dim tc As Integer = Me.VisibleRowsMap.Item(row)
-    Dim tr As Integer = Me.VerticalMap.Item(col)
-    If tc = -1 OrElse tr = -1 Then Return
+    Dim tr As Integer = Me.VisibleRowsMap.Item(row)
+    Dim tc As Integer = Me.VerticalMap.Item(col)
+    If tr = -1 OrElse tc = -1 Then Return
 
-    If Me.Vertical.Item(tc).Item(tr) < type Then
-      Me.Vertical.Item(tc).Item(tr) = type
+    If Me.Vertical.Item(tr).Item(tc) < type Then
+      Me.Vertical.Item(tr).Item(tc) = type
     End If
   End Sub
 

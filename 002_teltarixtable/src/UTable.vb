@@ -203,21 +203,21 @@ Partial Public Class UTable
         End If
     End Function
 
-    Private Overloads Function resize_col(ByVal cursorPos As Point, ByVal resizableCorsor As Cursor) As Boolean
+    Private Overloads Function resize_col(ByVal cursorPos As Point, ByVal resizableCursor As Cursor) As Boolean
         'get mouse cursor
-        Dim MouseCursor As CField = Nothing
+        Dim hoverField As CField = Nothing
         If RenderCache IsNot Nothing Then
             Dim cache As CRenderCache.CField = RenderCache.FindField(cursorPos)
             If cache IsNot Nothing Then
-                MouseCursor = cache.Field
+                hoverField = cache.Field
             End If
         End If
 
         'set cursor
-        If MouseCursor IsNot Nothing Then
+        If hoverField IsNot Nothing Then
             ' The cursor is updated before the editor check, so it still follows the field while
             ' editing.
-            Cursor = MouseCursor.DynamicSetting().Cursor
+            Cursor = hoverField.DynamicSetting().Cursor
         Else
             Cursor = Setting.Cursor
         End If
@@ -242,7 +242,7 @@ Partial Public Class UTable
                             ' A handler can veto resizing this column by setting cancel.
                             RaiseEvent UserResizeStarting(Me, i, cursorPos, cancel)
                             If cancel = False Then
-                                Cursor = resizableCorsor
+                                Cursor = resizableCursor
                                 cursor_resizing = New CResizing
                                 cursor_resizing.Col = i
                             End If
@@ -255,7 +255,7 @@ Partial Public Class UTable
             Return False
         End If
 
-        Cursor = resizableCorsor
+        Cursor = resizableCursor
         ' The width is measured from the column's left edge and is never less than 1. It is stored
         ' only in resizing; Cols is not changed until MouseUp.
         Dim size As Integer = Math.Max(cursorPos.X - RenderCache.Cols(resizing.Col).From, 1)
