@@ -642,15 +642,15 @@ Public Class CSQL
             Add("order by", dml.Order)
         Else
             Dim orderBuffer As New List(Of Object)
-            Dim tName2 = dml.TableSchema.FieldNames
-            Dim flagAddOrderBuy As Boolean = False
+            Dim fieldNames = dml.TableSchema.FieldNames
+            Dim orderByAdded As Boolean = False
             For Each f In dml.TableSchema.SqlFactory.OrderFields
-                If tName2.Contains(f) Then
-                    If flagAddOrderBuy Then
+                If fieldNames.Contains(f) Then
+                    If orderByAdded Then
                         orderBuffer.Add(",")
                     Else
                         orderBuffer.Add("order by")
-                        flagAddOrderBuy = True
+                        orderByAdded = True
                     End If
                     ' Q defers quoting to Add, which applies FieldQuote.
                     orderBuffer.Add(Q(f))
@@ -720,13 +720,13 @@ Public Class CSQL
             If Not dml(fname) Is Nothing Then
                 Dim value = dml(fname)
 
-                Dim value2 = TryCast(value, CSQLParam)
+                Dim param = TryCast(value, CSQLParam)
 
                 ' A CSQLParam is written as a placeholder, and its parameter is collected so
                 ' GetCommand attaches it to the command.
-                If value2 IsNot Nothing Then
-                    Add(IIf(flg, ",", ""), _Param(value2.ParamName))
-                    Me.Parameters.Add(value2.Param)
+                If param IsNot Nothing Then
+                    Add(IIf(flg, ",", ""), _Param(param.ParamName))
+                    Me.Parameters.Add(param.Param)
                 Else
                     Add(IIf(flg, ",", ""), value)
                 End If
@@ -757,11 +757,11 @@ Public Class CSQL
                 Dim prefix As String = IIf(flg, ",", "") + FieldQuote(fname) + " = "
                 Dim value = dml.Updates(fname)
 
-                Dim value2 = TryCast(value, CSQLParam)
+                Dim param = TryCast(value, CSQLParam)
 
-                If value2 IsNot Nothing Then
-                    Add(prefix, _Param(value2.ParamName))
-                    Me.Parameters.Add(value2.Param)
+                If param IsNot Nothing Then
+                    Add(prefix, _Param(param.ParamName))
+                    Me.Parameters.Add(param.Param)
                 Else
                     Add(prefix, value)
                 End If

@@ -176,7 +176,7 @@ Public MustInherit Class UFunctionKey
     ''' If the form loses focus while a modifier is held, the key-up goes elsewhere, so the bar
     ''' resets here.
     ''' </summary>
-    Private Sub _Deactive(ByVal sender As Object, ByVal e As EventArgs) Handles Form.Deactivate
+    Private Sub _Deactivate(ByVal sender As Object, ByVal e As EventArgs) Handles Form.Deactivate
         If Not shiftKeyCode = Keys.None Then
             _shift(Keys.None)
         End If

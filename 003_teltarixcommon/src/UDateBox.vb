@@ -369,17 +369,17 @@ Public Class UDateBox
                 Dim handled As Boolean = False
                 ' A positive Delta increases and anything else decreases, the same as Up and Down.
                 If e.Delta > 0 Then
-                    Dim cmrHandled As Boolean = False
-                    RaiseEvent Increasing(Me, cmdToken, cmrHandled)
-                    If cmrHandled Then
+                    Dim eventHandled As Boolean = False
+                    RaiseEvent Increasing(Me, cmdToken, eventHandled)
+                    If eventHandled Then
                         handled = True
                     Else
                         handled = cmdToken.Increase(Me)
                     End If
                 Else
-                    Dim cmrHandled As Boolean = False
-                    RaiseEvent Decreasing(Me, cmdToken, cmrHandled)
-                    If cmrHandled Then
+                    Dim eventHandled As Boolean = False
+                    RaiseEvent Decreasing(Me, cmdToken, eventHandled)
+                    If eventHandled Then
                         handled = True
                     Else
                         handled = cmdToken.Decrease(Me)

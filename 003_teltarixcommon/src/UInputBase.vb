@@ -552,7 +552,7 @@ Public MustInherit Class UInputBase
         End If
     End Sub
 
-    Private Sub UInput_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Resize
+    Private Sub UInputBase_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Resize
         If InnerControl() IsNot Nothing Then
             ' The inner control is resized to fill the outer control on every resize, including
             ' the ones caused by UpdateSize.

@@ -313,10 +313,10 @@ Public MustInherit Class UInputTableBase
             ' and the remaining fields still load.
             If TypeOf field Is CInputField OrElse TypeOf field Is CLightField Then
                 Try
-                    Dim index As String = key.ToString().ToUpper()
-                    If colMap.ContainsKey(index) Then
+                    Dim columnName As String = key.ToString().ToUpper()
+                    If colMap.ContainsKey(columnName) Then
                         '指定されたテーブルのフィールドに値設定
-                        field.Value = MCast.NullToNothing(row(colMap(index)))
+                        field.Value = MCast.NullToNothing(row(colMap(columnName)))
                     End If
                 Catch ex As Exception
                 End Try

@@ -238,7 +238,7 @@ Public Class UNumberBox
     End Sub
 
 
-    Private Sub UNumberBox_TextCommited(ByVal sender As System.Windows.Forms.TextBox) Handles MyBase.TextCommitted
+    Private Sub UNumberBox_TextCommitted(ByVal sender As System.Windows.Forms.TextBox) Handles MyBase.TextCommitted
         ' Reformatting on Enter or Leave sets ignoreChanged, so it does not raise
         ' NumberCommitted.
         If Not ignoreChanged Then

@@ -31,7 +31,7 @@ Public Class _innerCombo
   ' //========================================================================================
   ' //     member definition
   ' //========================================================================================
-  ' // == Class Variavle ==
+  ' // == Class Variable ==
 
   '* リーブフラグ
   Protected LeaveEditByCursorKey As Boolean = FrameworkSettings.MFrameworkSettings.LeaveEditByCursorKey
@@ -45,7 +45,7 @@ Public Class _innerCombo
   '* 編集状態
   Private _IsEditor As Boolean = False
 
-  ' == Local Variavle ==
+  ' == Local Variable ==
 
   Private _value_flg As Boolean = False
 
@@ -176,9 +176,9 @@ Public Class _innerCombo
       End Select
     End If
 		' A handler sets this to consume the key; otherwise base processing runs.
-		Dim enterKeyFoundExit As Boolean = False
-		RaiseEvent IInnerControlProcessDialogKey(Me, keyData, enterKeyFoundExit)
-		If enterKeyFoundExit Then
+		Dim handled As Boolean = False
+		RaiseEvent IInnerControlProcessDialogKey(Me, keyData, handled)
+		If handled Then
 			Return True
 		Else
 			Return MyBase.ProcessDialogKey(keyData)

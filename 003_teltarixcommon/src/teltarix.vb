@@ -112,27 +112,27 @@ Public Class URichComboBox : Inherits UTextBox
     Public DisplayProviders As Dictionary(Of String, IInputProvider) = Nothing
 
     Public Shared Function DisplayString(row As DataRow, displayFields As List(Of String), displayProviders As Dictionary(Of String, IInputProvider), splitString As String) As String
-        Dim sb As String = ""
-        ' Despite its name, "first" is True after the first field, so the separator goes between
-        ' fields only. For fields CODE and NAME with " ", the result is "001 Apple".
-        Dim first As Boolean = False
+        Dim result As String = ""
+        ' The separator goes between fields only. For fields CODE and NAME with " ", the result
+        ' is "001 Apple".
+        Dim needsSeparator As Boolean = False
         For Each key As String In displayFields
-            If first Then
-                sb &= splitString
+            If needsSeparator Then
+                result &= splitString
             End If
             ' A provider registered for a field formats that field. Other fields are appended as
             ' raw values.
             If displayProviders IsNot Nothing AndAlso displayProviders.ContainsKey(key) Then
-                sb &= displayProviders(key).FormatValue(NullToNothing(row(key)), Nothing)
+                result &= displayProviders(key).FormatValue(NullToNothing(row(key)), Nothing)
             Else
-                sb &= NullToNothing(row(key))
+                result &= NullToNothing(row(key))
             End If
-            first = True
+            needsSeparator = True
         Next
-        Return sb
+        Return result
     End Function
 
-    Private Sub URitchComboBox_TextCommitted(sender As TextBox) Handles Me.TextCommitted
+    Private Sub URichComboBox_TextCommitted(sender As TextBox) Handles Me.TextCommitted
         ' Any edit not made through the Value setter drops the selected value, so typed text never
         ' keeps a stale key.
         If Not _ignoreCommitted Then
@@ -143,7 +143,7 @@ Public Class URichComboBox : Inherits UTextBox
 
     Public AutoSelectValue As Boolean = True
 
-    Private Sub URitchComboBox_Validating(sender As Object, e As CancelEventArgs) Handles Me.Validating
+    Private Sub URichComboBox_Validating(sender As Object, e As CancelEventArgs) Handles Me.Validating
         ' When the typed text matches no row, the box falls back to the default value instead of
         ' keeping free text.
         If AutoSelectValue AndAlso Not SelectValue() Then
