@@ -42,9 +42,7 @@ Public Class CButtonFieldProvider
 
     Protected Overrides Sub renderForeground(ByVal g As Graphics, ByVal field As CField, ByVal s As CDynamicSetting, ByVal rect As Rectangle, ByVal alter As Boolean)
         Dim down As Boolean = field.Table.MouseDownField Is field AndAlso (System.Windows.Forms.Control.MouseButtons And System.Windows.Forms.MouseButtons.Left) <> 0
-        Dim disabled As Image = Nothing
-        If _Image IsNot Nothing Then disabled = _Image
-        renderButton(g, down, buttonText(field), _Image, disabled, s, rect)
+        renderButton(g, down, buttonText(field), _Image, _Image, s, rect)
     End Sub
 
     Public Overrides Function GetAdjustSize(ByVal g As Graphics, ByVal field As CField, ByVal colFix As Boolean) As Size

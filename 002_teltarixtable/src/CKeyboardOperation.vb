@@ -581,8 +581,7 @@ Public Class CKeyboardOperation
             g.Row += 1
         End While
         If Not record.LayoutCache.NextRecord Is Nothing Then
-            Dim r As UTable.CRecord = record.LayoutCache.NextRecord
-            Return Me.nextRowField(New UTable.CGrid.CPoint(-1, point.Col), r)
+            Return Me.nextRowField(New UTable.CGrid.CPoint(-1, point.Col), record.LayoutCache.NextRecord)
         End If
         Return Nothing
     End Function
@@ -681,8 +680,7 @@ Public Class CKeyboardOperation
             If Not orig Is Nothing Then
                 ' Shift+Home extends the range to column 0 and Shift+End to the last selectable
                 ' column; the rows stay as they are.
-                Dim c As Integer = 0
-                table.SelectRange = table.CreateRange(orig.TopContent, orig.StartRow, orig.StartCol, orig.EndRow, c)
+                table.SelectRange = table.CreateRange(orig.TopContent, orig.StartRow, orig.StartCol, orig.EndRow, 0)
                 table.SelectRange.ScrollToEnd()
             End If
         End Using

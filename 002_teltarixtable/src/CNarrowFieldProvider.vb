@@ -97,8 +97,7 @@ Public Class CNarrowTreeFieldProvider
     End Sub
 
     Public Overrides Sub SetBorder(ByVal field As UTable.CField, ByVal border As UTable.CBorder, ByVal merged As Boolean)
-        Dim typical_mask As Integer = 12
-        SetFieldBorder(field, border, merged, BorderLine And typical_mask)
+        SetFieldBorder(field, border, merged, BorderLine And (EBorder.LEFT Or EBorder.RIGHT))
     End Sub
 
     Protected Overrides Sub renderForeground(ByVal g As Graphics, ByVal field As UTable.CField, ByVal s As UTable.CDynamicSetting, ByVal rect As System.Drawing.Rectangle, ByVal alter As Boolean)

@@ -269,7 +269,7 @@ Partial Public Class CField
   Public Sub ClipboardCopy()
     Dim val As String = Desc.Provider.Clipboard(Me)
     ' The copied text always ends with CR LF.
-    System.Windows.Forms.Clipboard.SetText(_SanitizeClipboard(val) & Chr(13) & Chr(10))
+    System.Windows.Forms.Clipboard.SetText(_SanitizeClipboard(val) & ControlChars.CrLf)
   End Sub
 
   Public Sub ClipboardPaste()

@@ -519,7 +519,6 @@ Partial Public Class UTable
             ' missing back buffer therefore changes nothing.
             If Desc.Layout IsNot Nothing And (Table.AutoExtend.Col Or Table.AutoExtend.Row) Then
                 Dim layout As CGrid.CRegion = Desc.Layout
-                Dim auto_extend_X As Boolean = Table.AutoExtend.Col
                 Dim adjustSize As CGrid.CSize = GetAdjustSize(New CGrid.CPoint(layout.Row + layout.Rows - 1, layout.Col + layout.Cols - 1), True)
                 If Table.AutoExtend.Row Then
                     Dim bottom_row As CGrid = Me.BottomRow()

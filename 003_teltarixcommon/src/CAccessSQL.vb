@@ -23,8 +23,7 @@ Public Class CAccessSQL
                 Case MEnum.EValueType.DATETIME, MEnum.EValueType.DATEMINUTE, MEnum.EValueType.TIME, MEnum.EValueType.MINUTE
                     Return "#" & ToDateTimeStr(v) & "#"
                 Case MEnum.EValueType.BOOL
-                    Dim bl As Boolean = CBool(v)
-                    If bl Then
+                    If CBool(v) Then
                         Return "true"
                     Else
                         Return "false"

@@ -76,8 +76,8 @@ Public Class CInputField
             ' A value set in code counts as unedited, so both flags are cleared before assigning.
             ' Ignored while Locked.
             Using Me.Table.RenderBlock()
-                CType(Me, IInput).IsChanged = False
-                CType(Me, IInput).IsEdited = False
+                Me.IsChanged = False
+                Me.IsEdited = False
                 MyBase.Value = newValue
             End Using
         End Set
@@ -431,7 +431,7 @@ Public Class CInputField
                 CType(Me.InputFieldProvider.SelectTarget, IInput).Select()
             Else
                 Dim field As teltarix.table.UTable.CField = _
-                    DirectCast(Me.Record.Fields, System.Collections.Generic.Dictionary(Of Object, teltarix.table.UTable.CField))(Me.InputFieldProvider.SelectTarget)
+                    Me.Record.Fields(Me.InputFieldProvider.SelectTarget)
                 If TypeOf field Is IInput Then
                     DirectCast(field, IInput).Select()
                 End If
@@ -634,7 +634,7 @@ Public Class CInputField
             If TypeOf value Is _CUndoBuffer Then
                 With DirectCast(value, _CUndoBuffer)
                     MyBase.ValueCommit(.Value)
-                    CType(Me, IInput).IsChanged = .IsChanged
+                    Me.IsChanged = .IsChanged
                 End With
             End If
         End Set

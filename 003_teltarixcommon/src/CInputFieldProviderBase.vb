@@ -67,7 +67,7 @@ Public MustInherit Class CInputFieldProviderBase
 
             ' The provider must exist before the setting can be read, so UpdateSchema always comes
             ' after the assignment.
-            CType(Me, CInputFieldProviderBase).UpdateSchema()
+            Me.UpdateSchema()
         End Set
     End Property
 

@@ -89,7 +89,7 @@ Public MustInherit Class CInputProvider
         Dim s As CSetting = Nothing
         If Style.MStyle.Style IsNot Nothing Then s = Style.MStyle.GetTableSetting(Me.StyleClass)
         If s Is Nothing Then s = New CSetting
-        If Me.Schema.Relation.HAlign <> MEnum.EHAlign.DEFAULT OrElse CInt(s.HorizontalAlignment) = 0 Then
+        If Me.Schema.Relation.HAlign <> MEnum.EHAlign.DEFAULT OrElse s.HorizontalAlignment = UTable.EHAlign.NONE Then
             Select Case Me.HAlign
                 Case MEnum.EHAlign.LEFT
                     s.HorizontalAlignment = UTable.EHAlign.LEFT

@@ -793,7 +793,7 @@ Public Class CInputSchema
     Public Function ActualControlType() As EControlType
         ' Any nonzero ControlType wins over the type-based default. This reads Me.ControlType,
         ' while ControlTypeIs and Strip write Relation.ControlType.
-        If Me.ControlType <> 0 Then Return Me.ControlType
+        If Me.ControlType <> EControlType.DEFAULT Then Return Me.ControlType
         Return DefaultControlType()
     End Function
 

@@ -18,11 +18,11 @@ Public Class CPostalHandler
             ' The three address parts are concatenated in order 1, 2, 3.
             Dim address As UPostal.CAddress = UPostal.GetAddress(CType(sender.Value(Nothing), String))
             If address IsNot Nothing Then
-                If Me.Fields.ContainsKey("ADDR_KANJI") Then
-                    Me.Fields("ADDR_KANJI").Value(Nothing) = address.Kanji1 + address.Kanji2 + address.Kanji3
+                If Me.Fields.ContainsKey(Postal.MPostal.ADDRESS_KANJI) Then
+                    Me.Fields(Postal.MPostal.ADDRESS_KANJI).Value(Nothing) = address.Kanji1 + address.Kanji2 + address.Kanji3
                 End If
-                If Me.Fields.ContainsKey("ADDR_KANA") Then
-                    Me.Fields("ADDR_KANA").Value(Nothing) = address.Kana1 + address.Kana2 + address.Kana3
+                If Me.Fields.ContainsKey(Postal.MPostal.ADDRESS_KANA) Then
+                    Me.Fields(Postal.MPostal.ADDRESS_KANA).Value(Nothing) = address.Kana1 + address.Kana2 + address.Kana3
                 End If
             End If
         Catch ex As Exception

@@ -1219,7 +1219,7 @@ Public Class UDateBox
         ''' </summary>
         Public Overrides Function GetMask(ByVal era As Integer, ByVal value As Object) As String
             If GetEraData.ShortNames.ContainsKey(era) Then
-                Return GetEraData.ShortNames(CInt(era.ToString()))
+                Return GetEraData.ShortNames(era)
             Else
                 Return "?"
             End If
@@ -1295,8 +1295,7 @@ Public Class UDateBox
                     cc = c.ToString()
                 End If
                 Dim dc As DateTime = DateTime.ParseExact(cc, "yy", Nothing)
-                Dim s As String = dc.ToString("yyyy")
-                Return s
+                Return dc.ToString("yyyy")
             ElseIf c <= 999 Then
                 Return "2" & c.ToString()
             Else
@@ -1818,7 +1817,7 @@ Public Class UDateBox
             ' Placed right-aligned under the box. It flips above the box when it would pass the
             ' bottom of the working area, and X is kept at 0 or more.
             Dim def As Point = Me.target.Parent.PointToScreen(New Point(Me.target.Right - Me.Width, Me.target.Bottom))
-            If def.Y + Me.Size.Height > Screen.GetWorkingArea(DirectCast(Me.target, Control)).Bottom Then
+            If def.Y + Me.Size.Height > Screen.GetWorkingArea(Me.target).Bottom Then
                 Me.Location = Me.target.Parent.PointToScreen(New Point(Me.target.Right - Me.Width, Me.target.Top - Me.Size.Height))
             Else
                 Me.Location = def

@@ -195,7 +195,7 @@ Public Class _innerNumber
                 If Me.Value < 0 Then
                     _len += 1
                 End If
-                If Me.Text.ToString.Length = _len Then
+                If Me.Text.Length = _len Then
                     RaiseEvent InnerFill(Me)
                     RaiseEvent EditorFill(Me)
                 End If

@@ -30,9 +30,7 @@ Public Class URichComboBox : Inherits UTextBox
                     ' to a key with code "001" displays "001".
                     Dim fields As List(Of String) = DisplayFields
                     If fields Is Nothing Then
-                        Dim v As New List(Of String)
-                        v.Add(DropDown.ValueField)
-                        fields = v
+                        fields = New List(Of String) From {DropDown.ValueField}
                     End If
                     Try
                         ' The flag stops the text change below from reaching the TextCommitted
@@ -395,7 +393,7 @@ Public Class UTextBox : Inherits TextBox : Implements IDropDownAttachable
     End Function
 
     Private Function Control() As Control Implements IDropDownAttachable.Control
-        Return DirectCast(Me, Control)
+        Return Me
     End Function
 
     Private Function ButtonRect() As System.Drawing.Rectangle Implements IDropDownAttachable.ButtonRect

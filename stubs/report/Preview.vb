@@ -384,7 +384,7 @@ Namespace jp.co.teltarix.report.renderer.gdi
 
         Private Sub _Go(ByVal i As Integer)
             If Me.PrintPreview Is Nothing Then Return
-            Me.PrintPreview.PageIndex = CInt(Math.Min(CLng(i), Me.PrintPreview.PageCount - 1))
+            Me.PrintPreview.PageIndex = Math.Min(i, Me.PrintPreview.PageCount - 1)
             Me.UpdateView()
         End Sub
 

@@ -803,8 +803,7 @@ Namespace Map
         ''' </summary>
         Public Sub Apply(ByVal list As System.Collections.ICollection, ByVal proc As IProcedure)
             For Each v As Object In list
-                Dim o As Object = v
-                proc.Proc(o)
+                proc.Proc(v)
             Next
         End Sub
     End Module
