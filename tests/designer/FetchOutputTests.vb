@@ -298,8 +298,9 @@ Public Class FetchOutputTests
         Using robot As New DataSourceTests.Robot()
             robot.On(Of FmFetchFile)(Sub(f)
                                          ' Picked twice: the second pick keeps the file.
-                                         f.GetType().GetMethod("_LoadCsv", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {other})
-                                         f.GetType().GetMethod("_LoadCsv", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {other})
+                                         Dim loadCsv = f.GetType().GetMethod("_LoadCsv", BindingFlags.NonPublic Or BindingFlags.Instance)
+                                         loadCsv.Invoke(f, {other})
+                                         loadCsv.Invoke(f, {other})
                                          f.BtnPreview.PerformClick()
                                      End Sub)
             robot.On(Of FmPrintPreview)(Sub(f)
