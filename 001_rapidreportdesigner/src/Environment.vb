@@ -375,6 +375,9 @@ Public Class Environment
 
         '--- 要素レンダラ(PDF)
         Dim pdfRendererMap As Dictionary(Of String, jp.co.teltarix.report.renderer.pdf.elementrenderer.IElementRenderer) = (New jp.co.teltarix.report.renderer.pdf.PdfRendererSetting()).ElementRendererMap
+        For Each initRenderer In Me.PdfElementRendererMap
+            pdfRendererMap(initRenderer.Key) = initRenderer.Value
+        Next
         ' Unlike the GDI map, the PDF, XLS and XLSX maps have no dummy. A type with no class
         ' and no default in a fresh renderer setting simply has no entry.
         Me.PdfElementRendererMap = New Dictionary(Of String, jp.co.teltarix.report.renderer.pdf.elementrenderer.IElementRenderer)()
@@ -395,7 +398,8 @@ Public Class Environment
                     Me.StartupLog.Errors.Add("要素レンダラクラス(PDF): " & rendererClass & "のロードに失敗しました" & vbCrLf & ex.Message)
                 End Try
             End If
-            ' The fallback here is the set of defaults in a newly created PdfRendererSetting.
+            ' The fallback here is the set of defaults in a newly created PdfRendererSetting,
+            ' with the renderers registered in _InitSettings over them.
             If (Not Me.PdfElementRendererMap.ContainsKey(type)) AndAlso pdfRendererMap.ContainsKey(type) Then
                 Me.PdfElementRendererMap.Add(type, pdfRendererMap(type))
             End If
@@ -1181,6 +1185,7 @@ Public Class Environment
         ' This writes back into the same table that was loaded, overwriting each known key.
         ' Directory values may be Nothing.
         Me.SettingDesc("recentfiles") = Me.RecentFiles
+        Me.SettingDesc("recentreportfiles") = Me.RecentReportFiles
         Me.SettingDesc("recentconstrings_oracle") = Me._EncryptConStrings(Me.RecentConStringsOracle)
         Me.SettingDesc("recentconstrings_mysql") = Me._EncryptConStrings(Me.RecentConStringsMySql)
         Me.SettingDesc("recentconstrings_postgres") = Me._EncryptConStrings(Me.RecentConStringsPostgres)

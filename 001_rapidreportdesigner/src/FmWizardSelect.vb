@@ -129,6 +129,8 @@ Public Class FmWizardSelect
                     If Me.Wizard.SelectSetting.Contains(col_name) Then
                         Dim sc As Hashtable = Me.Wizard.SelectSetting.Item(col_name)
                         rc.Fields("caption").Value = sc.Item("caption")
+                        rc.Fields("format").Value = New FmEditFormat.ResultClass(sc.Item("format"))
+                        rc.Fields("align").Value = sc.Item("align")
                         ' The limit is applied again when restoring. The layout may have changed
                         ' on the setup step since the setting was saved, and any columns past the
                         ' new limit come back unchecked.

@@ -143,9 +143,9 @@ Public Class FrmEditText
 
         If Not String.IsNullOrEmpty(result.Mock) Then
             ' Quoting keeps a "}" or "," in the sample value from ending the expression or
-            ' starting another part.
+            ' starting another part. Inside the quotes, "'" and "\" are escaped with "\".
             If result.Mock.Contains("}") Or result.Mock.Contains(",") Or result.Mock.Contains("'") Then
-                lExp = lExp & ",'" & result.Mock & "'"
+                lExp = lExp & ",'" & result.Mock.Replace("\", "\\").Replace("'", "\'") & "'"
             Else
                 lExp = lExp & "," & result.Mock
             End If
@@ -166,7 +166,7 @@ Public Class FrmEditText
         If Not String.IsNullOrEmpty(result.Mock) Then
             lLength = lLength + result.Mock.Length + 1
             If result.Mock.Contains("}") Or result.Mock.Contains(",") Or result.Mock.Contains("'") Then
-                lLength = lLength + 2
+                lLength = lLength + 2 + result.Mock.Length - result.Mock.Replace("\", "").Replace("'", "").Length
             End If
         End If
 
@@ -267,7 +267,7 @@ Public Class FrmEditText
     End Function
 
     ''' <summary>
-    ''' Returns the text after the first unquoted comma, without its surrounding quotes, or Nothing
+    ''' Returns the text after the first unquoted comma, without its surrounding quotes and escapes, or Nothing
     ''' when there is no comma.
     ''' </summary>
     Private Function extMock(ByVal expAndMock As String) As String
@@ -278,7 +278,7 @@ Public Class FrmEditText
                 If lChar = "," Then
                     Dim lMock As String = expAndMock.Substring(i + 1)
                     If (lMock.Length > 1 And lMock.StartsWith("'") And lMock.EndsWith("'")) Then
-                        lMock = lMock.Substring(1, lMock.Length - 2)
+                        lMock = System.Text.RegularExpressions.Regex.Replace(lMock.Substring(1, lMock.Length - 2), "\\(.)", "$1")
                     End If
                     return lMock
                 ElseIf lChar = "'" Then

@@ -155,13 +155,28 @@ Public Class DesignerCanvasTests
             Assert.True(fm.UComponentTree.GetReportNode().GetNodeCount(True) > elements.Count)
 
             ' The list form: a detail group of at most 20 rows on A4 portrait, one field per column.
+            ' The price's format and alignment, set before Back, are kept when the step comes again.
             Dim w As New Wizard(runner)
-            Drive(Sub() w.Run(), New Dictionary(Of String, String) From {
-                      {"FmWizardStart", "BtnMulti"}, {"FmWizardSetUp", "BtnNext"}, {"FmWizardSelect", "BtnExecute"}})
+            Dim selectVisits As Integer = 0
+            Drive(Sub() w.Run(), New Dictionary(Of String, Action(Of Form)) From {
+                      {"FmWizardStart", Sub(f) CType(f.Controls.Find("BtnMulti", True)(0), Button).PerformClick()},
+                      {"FmWizardSetUp", Sub(f) CType(f.Controls.Find("BtnNext", True)(0), Button).PerformClick()},
+                      {"FmWizardSelect", Sub(f)
+                                             selectVisits += 1
+                                             If selectVisits = 1 Then
+                                                 Dim price = CType(f.Controls.Find("TblCols", True)(0), teltarix.table.UTable).Content.Records.Cast(Of teltarix.table.UTable.CRecord)().First(Function(r) CStr(r.Fields("col_name").Value) = "price")
+                                                 price.Fields("format").Value = New FmEditFormat.ResultClass("#,##0")
+                                                 price.Fields("align").Value = "center"
+                                             End If
+                                             CType(f.Controls.Find(If(selectVisits = 1, "BtnBack", "BtnExecute"), True)(0), Button).PerformClick()
+                                         End Sub}})
             Dim detail = c.Env.ReportDesign.GroupDesign.ContentDesigns(0).GroupDesign.ContentDesigns(1).GroupDesign
             Assert.Equal(20, CInt(detail.Desc("layout")("max_count")))
             Dim fields = AllElements(detail).Select(Function(e) CStr(e("exp"))).ToList()
             Assert.Equal({".name", ".price"}, fields.ToArray())
+            Dim priceField = AllElements(detail).Single(Function(e) CStr(e("exp")) = ".price")
+            Assert.Equal("center", priceField("halign"))
+            Assert.Equal("#,##0", priceField("formatter")("format"))
         Finally
             Close(fm)
         End Try

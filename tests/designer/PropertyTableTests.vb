@@ -1,4 +1,4 @@
-Imports System.Reflection
+﻿Imports System.Reflection
 Imports System.Windows.Forms
 Imports rapidreport.designer
 Imports teltarix.common
@@ -118,12 +118,31 @@ Public Class PropertyTableTests
             Dim cd = c.Env.ReportDesign.GroupDesign.ContentDesigns(0)
             Using robot As New DataSourceTests.Robot()
                 c.SelectElement(cd, Elem(c, 0))
+                ' A sample value with a quote and a brace is embedded, then opened again from inside
+                ' its expression.
+                Dim mocks As New List(Of String)
                 robot.On(Of FrmEditText)(Sub(f)
-                                             SetText(f, "TxtText", "TOTAL" & vbCrLf & "#{.name}")
+                                             Dim box = CType(f.Controls.Find("TxtText", True)(0), TextBox)
+                                             SetText(f, "TxtText", "TOTAL" & vbCrLf)
+                                             box.SelectionStart = box.Text.Length
+                                             Ok(f, "BtnEmbedExp")
+                                             robot.On(Of FrmEditExpWithMock)(Sub(g)
+                                                                                  mocks.Add(g.Controls.Find("TxtExp", True)(0).Text)
+                                                                                  mocks.Add(g.Controls.Find("TxtMock", True)(0).Text)
+                                                                                  Ok(g, "BtnCancel")
+                                                                              End Sub)
+                                             box.SelectionStart = box.Text.Length - 2
+                                             Ok(f, "BtnEmbedExp")
                                              Ok(f, "BtnOK")
                                          End Sub)
+                robot.On(Of FrmEditExpWithMock)(Sub(f)
+                                                     SetText(f, "TxtExp", ".name")
+                                                     SetText(f, "TxtMock", "it's}")
+                                                     Ok(f, "BtnOK")
+                                                 End Sub)
                 PushButton(t, "text")
-                Assert.Equal("TOTAL" & vbCrLf & "#{.name}", Elem(c, 0)("text"))
+                Assert.Equal("TOTAL" & vbCrLf & "#{.name,'it\'s}'}", Elem(c, 0)("text"))
+                Assert.Equal({".name", "it's}"}, mocks.ToArray())
 
                 c.SelectElement(cd, Elem(c, 1))
                 robot.On(Of FrmEditExpWithMock)(Sub(f)
