@@ -221,7 +221,7 @@ Namespace jp.co.teltarix.report.expression
                     exp = text.Substring(0, i).Trim()
                     mock = text.Substring(i + 1).Trim()
                     If mock.Length >= 2 AndAlso mock.StartsWith("'") AndAlso mock.EndsWith("'") Then
-                        mock = mock.Substring(1, mock.Length - 2)
+                        mock = RegularExpressions.Regex.Replace(mock.Substring(1, mock.Length - 2), "\\(.)", "$1")
                     End If
                     Return
                 End If
@@ -232,7 +232,8 @@ Namespace jp.co.teltarix.report.expression
 
         ''' <summary>
         ''' Calls f for each part of a text: literal runs with isExp False, the insides of #{...}
-        ''' with isExp True.
+        ''' with isExp True. Inside single quotes "}" does not end the part, and "\" makes the next
+        ''' character literal.
         ''' </summary>
         Public Shared Function ExpandText(ByVal text As String, ByVal f As Func(Of String, Boolean, String)) As String
             Dim sb As New StringBuilder
@@ -244,8 +245,17 @@ Namespace jp.co.teltarix.report.expression
                     Exit While
                 End If
                 If st > i Then sb.Append(f(text.Substring(i, st - i), False))
-                Dim en As Integer = text.IndexOf("}"c, st + 2)
-                If en < 0 Then en = text.Length
+                Dim en As Integer = st + 2
+                Dim inQuote As Boolean = False
+                While en < text.Length AndAlso (inQuote OrElse text(en) <> "}"c)
+                    If inQuote AndAlso text(en) = "\"c Then
+                        en += 1
+                    ElseIf text(en) = "'"c Then
+                        inQuote = Not inQuote
+                    End If
+                    en += 1
+                End While
+                en = Math.Min(en, text.Length)
                 sb.Append(f(text.Substring(st + 2, en - st - 2), True))
                 i = en + 1
             End While
